@@ -1,0 +1,10 @@
+namespace Evdavia.NET.WPFUI.Metro
+{
+    public class PlaceholderClass
+    {
+        public PlaceholderClass()
+        {
+            
+        }
+    }
+}

@@ -1,0 +1,14 @@
+''' <summary>
+''' WinForms host for WizardPaneFloatUI; the ElementHost fills the control.
+''' </summary>
+Public Class WizardPaneFloat
+    Public Sub New()
+
+        ' This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        ' Add any initialization after the InitializeComponent() call.
+
+    End Sub
+
+End Class

@@ -1,0 +1,5 @@
+Partial Public Class WizardReportLayoutMetro
+    Inherits System.Windows.Controls.UserControl
+    Implements iMenuChild
+
+End Class

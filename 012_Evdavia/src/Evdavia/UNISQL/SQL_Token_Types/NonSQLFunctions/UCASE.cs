@@ -1,0 +1,64 @@
+using System;
+using SQL_Planner.Interfaces;
+
+namespace Evdavia.UNISQL.SQL_Token_Types.NonSQLFunctions
+{
+    /// <summary>
+    /// Maps the non-SQL UCASE function to UPPER.
+    /// </summary>
+    public class UCASE : ISQLEater, IFunction1Arg, IFunction
+    {
+        #region ISQLEater Members
+
+        public SQL_Planner.EatResult TryEat(string SQLDinner)
+        {
+            SQL_Planner.EatResult result = new SQL_Planner.EatResult();
+            result.Eater = this;
+            result.AteSomething = false;
+            result.AtePortion = "";
+
+            if (SQLDinner.Length >= 6)
+            {
+                // The opening bracket is required, so a bare identifier named UCASE is not taken
+                // as this function.
+                if (String.Compare(SQLDinner.Substring(0, 6), "UCASE(", true) == 0)
+                {
+                    result.AteSomething = true;
+                    // Only the five-letter name is eaten, and "(" is left for the next eater. For
+                    // example, "ucase(x)" eats "ucase".
+                    result.AtePortion = SQLDinner.Substring(0, 5);
+                }
+            }
+
+            AtePortion = result.AtePortion;
+            AteResult = result;
+            return result;
+        }
+
+        private SQL_Planner.EatResult ateResult;
+
+        public SQL_Planner.EatResult AteResult
+        {
+            get { return ateResult; }
+            set { ateResult = value; }
+        }
+
+        private string atePortion;
+
+        public string AtePortion
+        {
+            get { return atePortion; }
+            set { atePortion = value; }
+        }
+
+        #endregion
+
+        /// <summary>
+        /// Always emits UPPER, whatever casing was eaten.
+        /// </summary>
+        public override string ToString()
+        {
+            return "UPPER";
+        }
+    }
+}

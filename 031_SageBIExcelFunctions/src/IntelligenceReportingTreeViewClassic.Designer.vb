@@ -1,0 +1,96 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class IntelligenceReportingTreeViewClassic
+    Inherits System.Windows.Forms.UserControl
+
+    'UserControl overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(IntelligenceReportingTreeViewClassic))
+        Me.lblFinancialsHeading = New System.Windows.Forms.Label()
+        Me.lblTreeName = New System.Windows.Forms.Label()
+        Me.cmdBack = New System.Windows.Forms.Button()
+        Me.tvwReportingTree = New System.Windows.Forms.TreeView()
+        Me.SuspendLayout()
+        '
+        'lblFinancialsHeading
+        '
+        Me.lblFinancialsHeading.AutoSize = True
+        Me.lblFinancialsHeading.Font = New System.Drawing.Font("Segoe UI", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lblFinancialsHeading.Location = New System.Drawing.Point(6, 8)
+        Me.lblFinancialsHeading.Name = "lblFinancialsHeading"
+        Me.lblFinancialsHeading.Size = New System.Drawing.Size(99, 15)
+        Me.lblFinancialsHeading.TabIndex = 23
+        Me.lblFinancialsHeading.Text = "REPORTING TREE"
+        '
+        'lblTreeName
+        '
+        Me.lblTreeName.AutoSize = True
+        Me.lblTreeName.Font = New System.Drawing.Font("Segoe UI", 21.75!)
+        Me.lblTreeName.Location = New System.Drawing.Point(0, 19)
+        Me.lblTreeName.Name = "lblTreeName"
+        Me.lblTreeName.Size = New System.Drawing.Size(138, 40)
+        Me.lblTreeName.TabIndex = 22
+        Me.lblTreeName.Text = "treename"
+        '
+        'cmdBack
+        '
+        Me.cmdBack.FlatAppearance.BorderSize = 0
+        Me.cmdBack.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+        Me.cmdBack.Image = CType(resources.GetObject("cmdBack.Image"), System.Drawing.Image)
+        Me.cmdBack.Location = New System.Drawing.Point(6, 62)
+        Me.cmdBack.Name = "cmdBack"
+        Me.cmdBack.Size = New System.Drawing.Size(28, 31)
+        Me.cmdBack.TabIndex = 21
+        Me.cmdBack.UseVisualStyleBackColor = True
+        '
+        'tvwReportingTree
+        '
+        Me.tvwReportingTree.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+                    Or System.Windows.Forms.AnchorStyles.Left) _
+                    Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.tvwReportingTree.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.tvwReportingTree.Font = New System.Drawing.Font("Segoe UI", 9.75!)
+        Me.tvwReportingTree.Location = New System.Drawing.Point(0, 115)
+        Me.tvwReportingTree.Name = "tvwReportingTree"
+        Me.tvwReportingTree.Size = New System.Drawing.Size(227, 340)
+        Me.tvwReportingTree.TabIndex = 24
+        '
+        'IntelligenceReportingTreeViewClassic
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.BackColor = System.Drawing.Color.White
+        Me.Controls.Add(Me.tvwReportingTree)
+        Me.Controls.Add(Me.lblFinancialsHeading)
+        Me.Controls.Add(Me.lblTreeName)
+        Me.Controls.Add(Me.cmdBack)
+        Me.Name = "IntelligenceReportingTreeViewClassic"
+        Me.Size = New System.Drawing.Size(232, 455)
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+
+    Friend WithEvents lblFinancialsHeading As System.Windows.Forms.Label
+    Friend WithEvents lblTreeName As System.Windows.Forms.Label
+    Friend WithEvents cmdBack As System.Windows.Forms.Button
+    Friend WithEvents tvwReportingTree As System.Windows.Forms.TreeView
+
+End Class

@@ -1,0 +1,2 @@
+Namespace Sage.BI.ExcelFunctions.Financial.GLYear
+End Namespace
