@@ -51,11 +51,11 @@ Class RDACommsIPCServer
         '(so even if the client connects and sends data, we fall to this next statement)
         _npserver.ReadMode = PipeTransmissionMode.Byte
         Try
-            ' Any failure in reading or handling the request becomes an Exception reply, so the
+            ' Any failure in reading or handling the request becomes a FAIL reply, so the
             ' client always gets an answer.
             request = Protocol.GetRequest(_npserver)
             Select Case request.RequestType
-                Case Request.RequestTypes.ReloadAddinWithConfig
+                Case RDAToRDRequest.RequestTypes.ReloadRDAAddIn
                     ' Kept so a later GetReloadAddinConfigName request can return it.
                     _reloadrdadddin_confignametoactivate = request.Data
 
@@ -69,21 +69,21 @@ Class RDACommsIPCServer
                     Dim start1 As ThreadStart = New ThreadStart(AddressOf BeginReloadAddIn)
                     thread1 = New Thread(start1)
                     thread1.Start()
-                    data = Protocol.MakeResponseMessage(Response.ResponseTypes.Data, " ") ' so that we have something to interpret
+                    data = Protocol.MakeResponseMessage(Response.ResponseTypes.SUCCESS, " ") ' so that we have something to interpret
                     'at the client...if this text, well, we are lucky.
-                Case Request.RequestTypes.GetReloadAddinConfigName
+                Case RDAToRDRequest.RequestTypes.ReloadRDAAddIn_GetMultiVerConfigNameToActivate
                     ' An unset name is sent as a single space, the same placeholder the other
                     ' replies use.
-                    data = Protocol.MakeResponseMessage(Response.ResponseTypes.Data, If(String.IsNullOrEmpty(_reloadrdadddin_confignametoactivate), " ", _reloadrdadddin_confignametoactivate))
-                Case Request.RequestTypes.LaunchWizard
+                    data = Protocol.MakeResponseMessage(Response.ResponseTypes.SUCCESS, If(String.IsNullOrEmpty(_reloadrdadddin_confignametoactivate), " ", _reloadrdadddin_confignametoactivate))
+                Case RDAToRDRequest.RequestTypes.OpenManageLayouts
                     Dim thread2 As Thread
                     Dim start2 As ThreadStart = New ThreadStart(AddressOf BeginLaunchWizard)
                     thread2 = New Thread(start2)
                     thread2.SetApartmentState(ApartmentState.STA)
                     thread2.Start()
-                    data = Protocol.MakeResponseMessage(Response.ResponseTypes.Data, " ") ' so that we have something to interpret
+                    data = Protocol.MakeResponseMessage(Response.ResponseTypes.SUCCESS, " ") ' so that we have something to interpret
                     'at the client...if this text, well, we are lucky.
-                Case Request.RequestTypes.GetLayouts
+                Case RDAToRDRequest.RequestTypes.GetListOfLayouts
                     'We need to get the layout list from the evdaviacontrol
                     'on the UI thread - if this turns out to be a problem with
                     'deadlocks, then make this call into an asynchronous one
@@ -101,21 +101,21 @@ Class RDACommsIPCServer
                     ' For example, {"A", "B"} becomes "A^%&LISTDELIMITER&%^B", and no layouts give
                     ' an empty string.
                     result = String.Join(CONST_LIST_DELIMITER, layoutNameList)
-                    data = Protocol.MakeResponseMessage(Response.ResponseTypes.Data, result)
-                Case Request.RequestTypes.GenerateLayout
+                    data = Protocol.MakeResponseMessage(Response.ResponseTypes.SUCCESS, result)
+                Case RDAToRDRequest.RequestTypes.GenerateThisLayout
                     Dim thread3 As Thread
                     Dim start3 As ThreadStart = New ThreadStart(Sub() BeginGenerateLayout(request.Data))
                     thread3 = New Thread(start3)
                     thread3.SetApartmentState(ApartmentState.STA)
                     thread3.Start()
-                    data = Protocol.MakeResponseMessage(Response.ResponseTypes.Data, " ") ' so that we have something to interpret
+                    data = Protocol.MakeResponseMessage(Response.ResponseTypes.SUCCESS, " ") ' so that we have something to interpret
                     'at the client...if this text, well, we are lucky.
                 Case Else
-                    ' Lands in the catch below and goes back as an Exception reply.
+                    ' Lands in the catch below and goes back as a FAIL reply.
                     Throw New Exception("Unhandled IPC request type " + request.RequestType.ToString)
             End Select
         Catch ex As Exception
-            data = Protocol.MakeResponseMessage(Response.ResponseTypes.Exception, ex.Message)
+            data = Protocol.MakeResponseMessage(Response.ResponseTypes.FAIL, ex.Message)
         End Try
         _npserver.Write(data, 0, data.Length)
         ' Waits until the client has read the reply, so disconnecting does not cut it off.

@@ -95,7 +95,7 @@ Class IPCServer
 
 
     ''' <summary>
-    ''' Any exception while reading or handling the request becomes an ErrorOccured response
+    ''' Any exception while reading or handling the request becomes a FAIL response
     ''' carrying its message, so the client still gets a reply.
     ''' </summary>
     Private Shared Sub ListenForRequest()
@@ -115,21 +115,21 @@ Class IPCServer
             Dim req As Request = Protocol.GetRequest(_npserver)
 
             Select Case req.RequestType
-                Case Request.RequestTypes.ExecuteIMDBXMLQuery
+                Case Request.RequestTypes.ExecuteXMLQuery
                     rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, ExecuteIMDBXMLQueryRequestAndGetSerializedResultSet(req.Data))
                     Exit Select
 
-                Case Request.RequestTypes.ShowRDATaskPane
+                Case Request.RequestTypes.ShowTaskPane
                     ' Task pane and data-load work goes through ThisAddIn.Invoke instead of
                     ' running on this pipe thread. A single space is sent as the payload.
                     ThisAddIn.Invoke(New MethodInvoker(AddressOf ShowRDATaskPane))
                     rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, " ")
 
-                Case Request.RequestTypes.GetCurrentWorkbookRDAConfigFile
+                Case Request.RequestTypes.GetConfigFileText
                     Dim fullPath As String = ""
                     fullPath = ThisAddIn.CurrentWorkbookRDAConfigFilePath
                     ' If the path is empty or the file is missing, the exception is returned to
-                    ' the client as ErrorOccured.
+                    ' the client as FAIL.
                     Dim fileContents = IO.File.ReadAllText(fullPath)
                     fileContents = IntegratedStringResourceTable.ReplaceTemplateStringResourceID(fileContents)
                     rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, fileContents)
@@ -143,16 +143,16 @@ Class IPCServer
                     rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, result)
 
 
-                Case Request.RequestTypes.StartManualDataLoad
+                Case Request.RequestTypes.StartRDAddInDataLoad
                     ThisAddIn.Invoke(New MethodInvoker(AddressOf StartRDAddInDataLoad))
                     rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, " ")
 
-                Case Request.RequestTypes.ConnectionEstablished
+                Case Request.RequestTypes.TurnOnAutoDataLoad
                     ' Only the flag is set here, directly on the pipe thread and without Invoke.
                     ThisAddIn.AutoLoadData = True
                     rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, " ")
 
-                Case Request.RequestTypes.ConnectionClosed
+                Case Request.RequestTypes.TurnOffAutoDataLoad
                     ThisAddIn.AutoLoadData = False
                     rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, " ")
 
@@ -160,7 +160,7 @@ Class IPCServer
                     Dim lines As String = ThisAddIn.Invoke2(New Del2(AddressOf GetAccountsForAttribute), req.Data)
                     rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, lines)
 
-                Case Request.RequestTypes.BeginGetLayoutList
+                Case Request.RequestTypes.UpdateLayoutsList
                     ' Success is returned at once. The layout list is filled later on a separate
                     ' STA thread, so errors raised while filling it are never sent back over this
                     ' pipe.
@@ -175,7 +175,7 @@ Class IPCServer
             End Select
 
         Catch ex As Exception
-            rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.ErrorOccured, ex.Message)
+            rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.FAIL, ex.Message)
         End Try
 
         'Send the response

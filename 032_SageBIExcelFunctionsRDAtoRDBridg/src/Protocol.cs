@@ -11,7 +11,7 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
     /// Frame layout: 4-byte length, 4-byte type, then UTF-8 body, with integers in BitConverter's
     /// machine byte order. For "ab" with type 4 the frame is 10 bytes: length 2, type 4, 'a', 'b'.
     /// </summary>
-    class Protocol
+    public class Protocol
     {
  
         internal static byte[] MakeRequestMessage(Request.RequestTypes requestType, String messageText)
@@ -52,7 +52,7 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
         /// <summary>
         /// Unlike requests, null text throws here.
         /// </summary>
-        internal static byte[] MakeResponseMessage(Response.ResponseTypes responseType, String messageText)
+        public static byte[] MakeResponseMessage(Response.ResponseTypes responseType, String messageText)
         {
             UTF8Encoding encoding = new UTF8Encoding();
             List<byte> messageBytes = encoding.GetBytes(messageText.ToCharArray()).ToList();
@@ -70,7 +70,7 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
         }
 
 
-        internal static Request GetRequest(NamedPipeServerStream fromPipeServer)
+        public static Request GetRequest(NamedPipeServerStream fromPipeServer)
         {
 
             // Only four bytes are read; the fifth byte is unused.
