@@ -349,7 +349,7 @@ Public Class Worksheet
                     cellTextValue.Add(New XAttribute(nm_CellName, GetColumnNameFromInt(colIndex) & rowNum))  'add r attribute to row
                     cellTextValue.Add(New XAttribute(nm_CellStyleAttr, "0")) 'setting s is for 0
                     cellTextValue.Add(New XAttribute(nm_XMLAttribute, ns))
-                    cellTextValue.Add(New XElement(nm_CellFormulaValue, val.ToString)) 'set as formula
+                    cellTextValue.Add(New XElement(nm_CellFormulaValue, Mid(val.ToString, 2))) 'set as formula, without its leading "="
                     readyCell = cellTextValue
                 End If
 
@@ -584,7 +584,7 @@ Public Class Worksheet
                     cellTextValue.Add(New XAttribute(nm_CellStyleAttr, "0"))
 
                     cellTextValue.Add(New XAttribute(nm_XMLAttribute, ns))
-                    cellTextValue.Add(New XElement(nm_CellFormulaValue, val.ToString)) 'set as formula
+                    cellTextValue.Add(New XElement(nm_CellFormulaValue, Mid(val.ToString, 2))) 'set as formula, without its leading "="
                     readyCell = cellTextValue
                 End If
 

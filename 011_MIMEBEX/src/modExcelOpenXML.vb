@@ -32,15 +32,15 @@ Module modExcelOpenXML
         Dim xnHidden As XName = XNamespace.Get("").GetName("hidden")
         Dim definedNamesElement As XElement
 
-        ' When the workbook has no definedNames element, one is created and appended to the
-        ' workbook element.
+        ' When the workbook has no definedNames element, one is created and placed after the
+        ' sheets (and any functionGroups or externalReferences), where the schema orders it.
         definedNamesElement = wb.WBXDocument.Descendants(xnDefinedNames).Select(Function(node) node).FirstOrDefault
         If definedNamesElement Is Nothing Then
             Dim newDefinedNamesElement = New XElement(xnDefinedNames, New XAttribute(xnXmlns, Schema), "")
             definedNamesElement = newDefinedNamesElement
             Dim workbookElement As XElement = wb.WBXDocument.Descendants(xnWorksheet).Select(Function(node) node).FirstOrDefault
 
-            workbookElement.Add(definedNamesElement)
+            workbookElement.Elements.Last(Function(e) {"sheets", "functionGroups", "externalReferences"}.Contains(e.Name.LocalName)).AddAfterSelf(definedNamesElement)
         End If
 
         Dim definedNameElement As XElement

@@ -1,0 +1,107 @@
+Imports System.IO
+Imports DocumentFormat.OpenXml
+Imports DocumentFormat.OpenXml.Packaging
+Imports S = DocumentFormat.OpenXml.Spreadsheet
+Imports DocumentFormat.OpenXml.Validation
+Imports Xunit
+
+Public Class WorkbookTests
+    Implements IDisposable
+
+    Private ReadOnly mstrDir As String = Path.Combine(Path.GetTempPath(), "mimebex-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly mobjXL As New MIMEBEX.ExcelOpenXML()
+
+    Public Sub New()
+        Directory.CreateDirectory(mstrDir)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(mstrDir, True)
+    End Sub
+
+    ''' <summary>A template with sheets Sheet1 and Sheet2 (rId1, rId2), calcPr, one plain cell format and empty title and author.</summary>
+    Private Function MakeTemplate(ByVal fileName As String, ByVal type As SpreadsheetDocumentType) As String
+        Dim fullName As String = Path.Combine(mstrDir, fileName)
+        Using doc = SpreadsheetDocument.Create(fullName, type)
+            Dim wbPart = doc.AddWorkbookPart()
+            Dim sheets As New S.Sheets()
+            For i = 1 To 2
+                doc.WorkbookPart.AddNewPart(Of WorksheetPart)("rId" & i).Worksheet = New S.Worksheet(New S.SheetData())
+                sheets.Append(New S.Sheet() With {.Name = "Sheet" & i, .SheetId = CUInt(i), .Id = "rId" & i})
+            Next
+            wbPart.Workbook = New S.Workbook(sheets, New S.CalculationProperties() With {.CalculationId = 191029UI})
+            wbPart.AddNewPart(Of WorkbookStylesPart)().Stylesheet = New S.Stylesheet(
+                New S.Fonts(New S.Font()) With {.Count = 1}, New S.Fills(New S.Fill()) With {.Count = 1},
+                New S.Borders(New S.Border()) With {.Count = 1},
+                New S.CellStyleFormats(New S.CellFormat()) With {.Count = 1}, New S.CellFormats(New S.CellFormat()) With {.Count = 1})
+            Using w As New StreamWriter(doc.AddCoreFilePropertiesPart().GetStream(FileMode.Create))
+                w.Write("<cp:coreProperties xmlns:cp=""http://schemas.openxmlformats.org/package/2006/metadata/core-properties"" " &
+                        "xmlns:dc=""http://purl.org/dc/elements/1.1/""><dc:title></dc:title><dc:creator></dc:creator></cp:coreProperties>")
+            End Using
+        End Using
+        Return fullName
+    End Function
+
+    Private Shared Function CellOf(ByVal doc As SpreadsheetDocument, ByVal sheetRelId As String, ByVal reference As String) As S.Cell
+        Dim part = CType(doc.WorkbookPart.GetPartById(sheetRelId), WorksheetPart)
+        Return part.Worksheet.Descendants(Of S.Cell)().FirstOrDefault(Function(c) c.CellReference.Value = reference)
+    End Function
+
+    <Fact>
+    Public Sub WorkbookFromTemplate_WritesCellsNamesPropertiesAndVisibility()
+        Dim template = MakeTemplate("Report.xltx", SpreadsheetDocumentType.Template)
+        Assert.Equal("xlsx", mobjXL.GetWorkbookExtensionFromTemplate(template))
+        Dim bookName = mobjXL.MakeWorkbookFromTemplate(template, Path.Combine(mstrDir, "Report"))
+        Assert.Equal(Path.Combine(mstrDir, "Report.xlsx"), bookName)
+
+        Dim wb = mobjXL.OpenWorkbook(bookName)
+        Dim ws = wb.Sheets("Sheet1")
+        ws.Cells(1, 2).Value = 12.5
+        ws.Cells(1, 1).Value = "Total"
+        ws.Cells(3, 1).Value = New Date(2024, 3, 15)
+        ws.Cells(2, 2).Value = "=B1*2"
+        Assert.Equal("Total", ws.Cells(1, 1).Value)
+        Assert.Equal(New Date(2024, 3, 15), ws.Cells(3, 1).Value)
+        Assert.Equal("$A$1:$B$3", ws.UsedRange.Address)
+
+        ws.SetRangeDotName(ws.Range("A1", "B2"), "Sheet1!Block")
+        Dim app As New MIMEBEX.Application() With {.ActiveWorkbook = wb}
+        Assert.Equal("$A$1:$B$2", app("Block").Address)
+        Assert.Equal("Sheet1", app("Block").Worksheet.Name)
+        Assert.Equal(1, ws.Names.Count)
+        Assert.Equal(0, wb.Sheets("Sheet2").Names.Count)
+        Assert.Throws(Of Exception)(Function() app("Missing"))
+
+        wb.BuiltinDocumentProperties("Title").Value = "Quarter"
+        wb.BuiltinDocumentProperties("author").Value = "Ann"
+        Assert.Equal("Quarter", wb.BuiltinDocumentProperties("title").Value)
+        Assert.Throws(Of Exception)(Function() wb.BuiltinDocumentProperties("Subject"))
+        wb.Sheets("Sheet2").Visible = False
+        Assert.False(wb.Sheets("Sheet2").Visible)
+        Assert.True(ws.Visible)
+        wb.Save()
+        wb.Close()
+
+        Using doc = SpreadsheetDocument.Open(bookName, False)
+            Assert.Empty(New OpenXmlValidator().Validate(doc).Select(Function(e) e.Description))
+            Assert.Equal(SpreadsheetDocumentType.Workbook, doc.DocumentType)
+            Assert.Equal("Total", CellOf(doc, "rId1", "A1").InlineString.Text.Text)
+            Assert.Equal("12.5", CellOf(doc, "rId1", "B1").CellValue.Text)
+            Assert.Equal("B1*2", CellOf(doc, "rId1", "B2").CellFormula.Text)
+            Dim dateCell = CellOf(doc, "rId1", "A3")
+            Assert.Equal(New Date(2024, 3, 15).ToOADate().ToString(), dateCell.CellValue.Text)
+            Dim fmt = CType(doc.WorkbookPart.WorkbookStylesPart.Stylesheet.CellFormats.ChildElements(CInt(dateCell.StyleIndex.Value)), S.CellFormat)
+            Assert.Equal(14UI, fmt.NumberFormatId.Value)
+            Dim definedName = doc.WorkbookPart.Workbook.DefinedNames.Elements(Of S.DefinedName)().Single()
+            Assert.Equal("Block", definedName.Name.Value)
+            Assert.Equal(0UI, definedName.LocalSheetId.Value)
+            Assert.Equal("'Sheet1'!$A$1:$B$2", definedName.Text)
+            Assert.Equal("Quarter", doc.PackageProperties.Title)
+            Assert.Equal("Ann", doc.PackageProperties.Creator)
+            Dim sheets = doc.WorkbookPart.Workbook.Sheets.Elements(Of S.Sheet)().ToList()
+            Assert.Null(sheets(0).State)
+            Assert.Equal(S.SheetStateValues.Hidden, sheets(1).State.Value)
+        End Using
+    End Sub
+
+End Class
