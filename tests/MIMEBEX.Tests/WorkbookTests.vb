@@ -104,4 +104,68 @@ Public Class WorkbookTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub CopyFromDataHolder_DataTable_ReplacesRowsFromStartRow()
+        Dim bookName = mobjXL.MakeWorkbookFromTemplate(MakeTemplate("Dump.xltx", SpreadsheetDocumentType.Template), Path.Combine(mstrDir, "Dump"))
+        Dim wb = mobjXL.OpenWorkbook(bookName)
+        Dim ws = wb.Sheets("Sheet1")
+        ws.Cells(1, 1).Value = "Name"
+        ws.Cells(5, 1).Value = "old"
+        Dim dt As New DataTable()
+        dt.Columns.Add("Name", GetType(String))
+        dt.Columns.Add("Amount", GetType(Double))
+        dt.Columns.Add("Paid", GetType(Boolean))
+        dt.Columns.Add("Due", GetType(Date))
+        dt.Rows.Add("Ann", 12.5, True, New Date(2024, 1, 31))
+        dt.Rows.Add("Bob", 7.0, False, New Date(2024, 2, 29))
+        dt.Rows.Add(DBNull.Value, -3.25, True, New Date(2024, 3, 31))
+        ws.CopyFromDataHolder(dt, 2)
+        ws.CopyFromDataHolder(dt, 7, 2)
+        Assert.Equal("$A$1:$D$8", ws.UsedRange.Address)
+        wb.Save()
+        wb.Close()
+
+        Using doc = SpreadsheetDocument.Open(bookName, False)
+            Assert.Empty(New OpenXmlValidator().Validate(doc).Select(Function(e) e.Description))
+            Dim rows = CType(doc.WorkbookPart.GetPartById("rId1"), WorksheetPart).Worksheet.Descendants(Of S.Row)()
+            Assert.Equal({1UI, 2UI, 3UI, 4UI, 7UI, 8UI}, rows.Select(Function(r) r.RowIndex.Value))
+            Assert.Equal("Name", CellOf(doc, "rId1", "A1").InlineString.Text.Text)
+            Assert.Equal("Bob", CellOf(doc, "rId1", "A3").InlineString.Text.Text)
+            Assert.Equal("", CellOf(doc, "rId1", "A4").InlineString.Text.Text)
+            Assert.Equal("-3.25", CellOf(doc, "rId1", "B4").CellValue.Text)
+            Assert.Equal(S.CellValues.Boolean, CellOf(doc, "rId1", "C3").DataType.Value)
+            Assert.Equal("0", CellOf(doc, "rId1", "C3").CellValue.Text)
+            Assert.Equal(New Date(2024, 2, 29).ToOADate().ToString(), CellOf(doc, "rId1", "D3").CellValue.Text)
+            Assert.NotNull(CellOf(doc, "rId1", "D3").StyleIndex)
+            Assert.Equal("Ann", CellOf(doc, "rId1", "A7").InlineString.Text.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WorkbookType_FollowsTemplate_AndChanges()
+        Dim macroTemplate = MakeTemplate("Macro.xltm", SpreadsheetDocumentType.MacroEnabledTemplate)
+        Assert.Equal("xlsm", mobjXL.GetWorkbookExtensionFromTemplate(macroTemplate))
+        Dim macroBook = mobjXL.MakeWorkbookFromTemplate(macroTemplate, Path.Combine(mstrDir, "Macro"))
+        Assert.Equal(Path.Combine(mstrDir, "Macro.xlsm"), macroBook)
+        Assert.Throws(Of IOException)(Function() mobjXL.MakeWorkbookFromTemplate(macroTemplate, Path.Combine(mstrDir, "Macro")))
+
+        Dim plainBook = mobjXL.MakeWorkbookFromTemplate(MakeTemplate("Plain.xltx", SpreadsheetDocumentType.Template), Path.Combine(mstrDir, "Plain"))
+        Dim changed = mobjXL.ChangeWorkbookType(plainBook, SpreadsheetDocumentType.MacroEnabledWorkbook)
+        Assert.Equal(Path.Combine(mstrDir, "Plain.xlsm"), changed)
+        Assert.False(File.Exists(plainBook))
+        Using doc = SpreadsheetDocument.Open(changed, False)
+            Assert.Equal(SpreadsheetDocumentType.MacroEnabledWorkbook, doc.DocumentType)
+        End Using
+        Using doc = SpreadsheetDocument.Open(macroBook, False)
+            Assert.Equal(SpreadsheetDocumentType.MacroEnabledWorkbook, doc.DocumentType)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GetNewAppDomainInstance_WorksThroughAProxy()
+        Dim other = mobjXL.GetNewAppDomainInstance()
+        Assert.True(System.Runtime.Remoting.RemotingServices.IsTransparentProxy(other))
+        Assert.Equal("xlsx", other.GetWorkbookExtensionFromTemplate(MakeTemplate("Other.xltx", SpreadsheetDocumentType.Template)))
+    End Sub
+
 End Class
