@@ -94,6 +94,8 @@ namespace System.Data.Jet
         private SqliteCommand Ready()
         {
             _inner.CommandText = JetSql.ToSqlite(CommandText);
+            for (int i = 0; i < _inner.Parameters.Count; i++)
+                if (string.IsNullOrEmpty(_inner.Parameters[i].ParameterName)) _inner.Parameters[i].ParameterName = "@p" + (i + 1);
             return _inner;
         }
 

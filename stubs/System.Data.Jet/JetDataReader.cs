@@ -42,7 +42,7 @@ namespace System.Data.Jet
             Type t = Declared(ordinal);
             if (t == null) return v is long && (long)v >= int.MinValue && (long)v <= int.MaxValue ? (object)(int)(long)v : v;
             if (t == typeof(bool)) return Convert.ToInt64(v, CultureInfo.InvariantCulture) != 0;
-            if (t == typeof(DateTime) && v is string) return DateTime.Parse((string)v, CultureInfo.InvariantCulture);
+            if (t == typeof(DateTime) && v is string) return DateTime.Parse((string)v, CultureInfo.CurrentCulture);   // as Jet reads a date string
             if (t == typeof(byte[]) || v.GetType() == t) return v;
             return Convert.ChangeType(v, t, CultureInfo.InvariantCulture);
         }

@@ -1,7 +1,7 @@
-// Part of the Jet stand-in: rewrites the Access SQL that the code sends into SQLite's dialect.
-// String literals and [bracketed] names pass through as they are (SQLite reads [names] itself).
+// Part of the Jet stand-in: rewrites the Access SQL that the code sends into SQLite's dialect
+// (UCASE/LCASE, SELECT TOP n, @@IDENTITY, positional ? parameters). String literals and
+// [bracketed] names pass through as they are: SQLite reads [names] itself.
 using System.Collections.Generic;
-using System.Globalization;
 using System.Text;
 
 namespace System.Data.Jet
@@ -10,14 +10,14 @@ namespace System.Data.Jet
     {
         private static readonly Dictionary<string, string> Functions = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase)
         {
-            { "UCASE", "UPPER" }, { "LCASE", "LOWER" }, { "MID", "SUBSTR" }, { "LEN", "LENGTH" }, { "NOW", "DATETIME" }
+            { "UCASE", "UPPER" }, { "LCASE", "LOWER" }
         };
 
         public static string ToSqlite(string sql)
         {
             var sb = new StringBuilder(sql.Length + 16);
             var limits = new Dictionary<int, string>();   // TOP n per parenthesis depth
-            int depth = 0, i = 0, n = sql.Length;
+            int depth = 0, i = 0, n = sql.Length, marks = 0;
             string lastWord = "";
             while (i < n)
             {
@@ -28,24 +28,16 @@ namespace System.Data.Jet
                     sb.Append(sql, i, end - i);
                     i = end;
                 }
-                else if (c == '"')
+                else if (c == '?')
                 {
-                    // Access reads "text" as a string literal.
-                    int end = Close(sql, i, '"');
-                    sb.Append('\'').Append(sql.Substring(i + 1, Math.Max(0, end - i - 2)).Replace("\"\"", "\"").Replace("'", "''")).Append('\'');
-                    i = end;
-                }
-                else if (c == '#')
-                {
-                    int end = sql.IndexOf('#', i + 1);
-                    DateTime d = DateTime.Parse(sql.Substring(i + 1, end - i - 1), CultureInfo.InvariantCulture);
-                    sb.Append('\'').Append(d.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)).Append('\'');
-                    i = end + 1;
-                }
-                else if (c == '&')
-                {
-                    sb.Append("||");
+                    // OLE DB's positional parameter marks, named in order for SQLite.
+                    sb.Append("@p").Append(++marks);
                     i++;
+                }
+                else if (string.Compare(sql, i, "@@IDENTITY", 0, 10, StringComparison.OrdinalIgnoreCase) == 0)
+                {
+                    sb.Append("last_insert_rowid()");
+                    i += 10;
                 }
                 else if (c == '(') { depth++; sb.Append(c); i++; lastWord = ""; }
                 else if (c == ')')
@@ -65,6 +57,7 @@ namespace System.Data.Jet
                     string f;
                     if (upper == "TOP" && (lastWord == "SELECT" || lastWord == "DISTINCT"))
                     {
+                        // SELECT TOP n ... becomes SELECT ... LIMIT n at the end of its (sub)query.
                         int k = j;
                         while (k < n && char.IsDigit(sql[k])) k++;
                         limits[depth] = sql.Substring(j, k - j);
@@ -73,7 +66,6 @@ namespace System.Data.Jet
                     }
                     if (j < n && sql[j] == '(' && Functions.TryGetValue(word, out f)) word = f;
                     sb.Append(word);
-                    if (upper == "DELETE" && j < n && sql[j] == '*') i = j + 1;   // DELETE * FROM
                     lastWord = upper;
                 }
                 else { sb.Append(c); i++; }
@@ -88,7 +80,7 @@ namespace System.Data.Jet
             return sb.ToString();
         }
 
-        // Index just past the closing quote or bracket, with doubled quotes read as one.
+        // Index just past the closing quote or bracket; a doubled quote inside a literal is one quote.
         private static int Close(string sql, int start, char close)
         {
             int i = start + 1;
@@ -96,7 +88,7 @@ namespace System.Data.Jet
             {
                 if (sql[i] == close)
                 {
-                    if (close != ']' && i + 1 < sql.Length && sql[i + 1] == close) { i += 2; continue; }
+                    if (close == '\'' && i + 1 < sql.Length && sql[i + 1] == '\'') { i += 2; continue; }
                     return i + 1;
                 }
                 i++;
