@@ -1,0 +1,49 @@
+// Stand-in for Excel (Office core): a workbook's custom XML parts, kept in memory and saved with the .xlsx.
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.Xml;
+
+namespace Microsoft.Office.Core
+{
+    public class CustomXMLParts : IEnumerable
+    {
+        internal readonly List<CustomXMLPart> Parts = new List<CustomXMLPart>();
+
+        public int Count => Parts.Count;
+
+        /// <summary>1-based, as in Office.</summary>
+        public CustomXMLPart this[object Index] => Parts[Convert.ToInt32(Index) - 1];
+
+        public CustomXMLPart Add(string XML = "", object SchemaCollection = null) =>
+            Keep(XML, "{" + Guid.NewGuid().ToString().ToUpper() + "}");
+
+        /// <summary>A part read from a file keeps its id.</summary>
+        internal CustomXMLPart Keep(string xml, string id)
+        {
+            var part = new CustomXMLPart(this, xml, id);
+            Parts.Add(part);
+            return part;
+        }
+
+        public IEnumerator GetEnumerator() => Parts.GetEnumerator();
+    }
+
+    public class CustomXMLPart
+    {
+        private readonly CustomXMLParts owner;
+        private readonly XmlDocument doc = new XmlDocument();
+
+        public CustomXMLPart(CustomXMLParts owner, string xml, string id)
+        {
+            this.owner = owner;
+            Id = id;
+            if (!string.IsNullOrEmpty(xml)) doc.LoadXml(xml);
+        }
+
+        public string Id { get; }
+        public string XML => doc.OuterXml;
+        public string NamespaceURI => doc.DocumentElement?.NamespaceURI ?? "";
+        public void Delete() => owner.Parts.Remove(this);
+    }
+}

@@ -1,0 +1,29 @@
+// Stand-in for Excel: the enumerations that the code passes (values as in Excel).
+namespace Microsoft.Office.Interop.Excel
+{
+    public enum XlFileFormat
+    {
+        xlWorkbookNormal = -4143,
+        xlHtml = 44,
+        xlWebArchive = 45,
+        xlOpenXMLWorkbook = 51,
+        xlOpenXMLWorkbookMacroEnabled = 52,
+        xlExcel8 = 56,
+        xlWorkbookDefault = 51
+    }
+
+    public enum XlCalculation
+    {
+        xlCalculationAutomatic = -4105,
+        xlCalculationManual = -4135,
+        xlCalculationSemiautomatic = 2
+    }
+
+    public enum XlFixedFormatType { xlTypePDF = 0, xlTypeXPS = 1 }
+
+    public enum XlFixedFormatQuality { xlQualityStandard = 0, xlQualityMinimum = 1 }
+
+    public enum XlSourceType { xlSourceWorkbook = 0, xlSourceSheet = 1, xlSourcePrintArea = 2, xlSourceRange = 4 }
+
+    public enum XlHtmlType { xlHtmlStatic = 0 }
+}
