@@ -13,6 +13,7 @@ namespace ExtendedMAPIWrapper
     /// outbox, creates a message there, adds recipients, subject, attachments and an HTML body, and
     /// submits it.
     /// </summary>
+    [ProgId("MapiWrapperWrapper.Helper")]
     public class Helper
     {
         /// <summary>

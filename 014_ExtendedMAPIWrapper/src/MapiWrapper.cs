@@ -8,6 +8,7 @@ namespace ExtendedMAPIWrapper
     /// <summary>
     /// A wrapper to make Common MAPI features easier.
     /// </summary>
+    [System.Runtime.InteropServices.ProgId("MapiWrapperWrapper.MapiWrapper")]
     public class MapiWrapper
     {
         //Settings for a MAPI object

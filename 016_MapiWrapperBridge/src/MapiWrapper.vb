@@ -5,7 +5,7 @@ Public Class Helper
         ' fail only when called.
         Dim MyContainer = DirectCast(CreateObject("MapiWrapperWrapper.Helper"), Object)
         Try
-            MyContainer.SendEmail(mailFrom, mailTo, cc, bcc, subject, body, attachments, attachByVal, MAPIProfileName)
+            MyContainer.SendEmail(mailFrom, mailTo, cc, bcc, subject, body, Join(attachments, ";"), attachByVal, MAPIProfileName)
         Finally
             MyContainer = Nothing
         End Try
