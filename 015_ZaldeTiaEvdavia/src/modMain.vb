@@ -151,8 +151,8 @@ Module modMain
             InstallExcelPropagation = False
             InstallAuditorExcelPropagation = False
 
-            ' Set path to caspol command
-            Dim StrPath As String = System.Environment.SystemDirectory
+            ' Set path to caspol command (Mono has no SystemDirectory: %SystemRoot%\System32 stands for it)
+            Dim StrPath As String = If(System.Environment.SystemDirectory <> "", System.Environment.SystemDirectory, Environment.GetEnvironmentVariable("SystemRoot") & "\System32")
             ' Cuts SystemDirectory back to its parent, for example C:\Windows\System32 becomes
             ' C:\Windows. The result is ...\Microsoft.NET\Framework\v4.0.30319\CasPol.exe, the
             ' Framework folder, not Framework64.
@@ -294,8 +294,8 @@ Module modMain
         For Each item As String In args
             Dim strArg As String = Trim(item)
 
-            ' Only an exact match on the trimmed argument selects a case.
-            Select Case strArg
+            ' Only an exact match on the trimmed argument selects a case; -N carries its name joined to it.
+            Select Case If(strArg.StartsWith("-N"), "-N", strArg)
                 Case "-V"
                     RunSilent = False
                 Case "-N"
