@@ -19,6 +19,44 @@ namespace ADODB
 
         public bool EOF => Position >= Rows.Count;
 
+        public int RecordCount => Rows.Count;
+
+        public CursorLocationEnum CursorLocation { get; set; } = CursorLocationEnum.adUseServer;
+
+        public int CacheSize { get; set; } = 1;
+
+        /// <summary>
+        /// With a Connection and SQL text, runs the query there and holds its fields and rows;
+        /// with neither, opens the fields appended so far as an empty recordset to add rows to.
+        /// </summary>
+        public void Open(object Source, object ActiveConnection, CursorTypeEnum CursorType, LockTypeEnum LockType, int Options)
+        {
+            Rows.Clear();
+            Position = 0;
+            if (Source is string && ActiveConnection is Connection)
+                ((Connection)ActiveConnection).Fill(this, (string)Source);
+        }
+
+        /// <summary>Adds an empty row and makes it the current one.</summary>
+        public void AddNew(object FieldList, object Values)
+        {
+            Rows.Add(new object[Fields.Count]);
+            Position = Rows.Count - 1;
+            if (FieldList != null && FieldList != Type.Missing)
+                Update(FieldList, Values);
+        }
+
+        /// <summary>Writes the values into the named fields of the current row.</summary>
+        public void Update(object Fields, object Values)
+        {
+            if (Fields == null || Fields == Type.Missing)
+                return;
+            object[] names = Fields as object[] ?? new[] { Fields };
+            object[] values = Values as object[] ?? new[] { Values };
+            for (int i = 0; i < names.Length; i++)
+                this.Fields[names[i]].Value = values[i];
+        }
+
         public void MoveNext()
         {
             if (EOF) throw new InvalidOperationException("Either BOF or EOF is True, or the current record has been deleted.");
@@ -38,6 +76,30 @@ namespace ADODB
 
         public int Count => Items.Count;
 
+        /// <summary>A field by position or by name (names ignore case).</summary>
+        public Field this[object Index]
+        {
+            get
+            {
+                if (Index is string)
+                {
+                    foreach (Field f in Items)
+                        if (string.Equals(f.Name, (string)Index, StringComparison.OrdinalIgnoreCase)) return f;
+                    throw new IndexOutOfRangeException("Item cannot be found in the collection corresponding to the requested name or ordinal.");
+                }
+                return Items[Convert.ToInt32(Index)];
+            }
+        }
+
+        /// <summary>Adds a field; a name already there is refused as ADO refuses it.</summary>
+        public void Append(string Name, DataTypeEnum Type, int DefinedSize, FieldAttributeEnum Attrib, object FieldValue)
+        {
+            foreach (Field f in Items)
+                if (string.Equals(f.Name, Name, StringComparison.OrdinalIgnoreCase))
+                    throw new InvalidOperationException("The field " + Name + " already exists.");
+            Items.Add(new Field(Owner, Items.Count) { Name = Name, Type = Type, DefinedSize = DefinedSize, Attributes = (int)Attrib });
+        }
+
         public IEnumerator GetEnumerator() => Items.GetEnumerator();
     }
 
@@ -52,12 +114,24 @@ namespace ADODB
             _ordinal = ordinal;
         }
 
+        public string Name { get; internal set; }
+        public DataTypeEnum Type { get; internal set; }
+        public int DefinedSize { get; internal set; }
+        public int Attributes { get; set; }
+        public byte Precision { get; set; }
+        public byte NumericScale { get; set; }
+
         public object Value
         {
             get
             {
                 if (_rs.EOF) throw new InvalidOperationException("Either BOF or EOF is True, or the current record has been deleted.");
                 return _rs.Rows[_rs.Position][_ordinal];
+            }
+            set
+            {
+                if (_rs.EOF) throw new InvalidOperationException("Either BOF or EOF is True, or the current record has been deleted.");
+                _rs.Rows[_rs.Position][_ordinal] = value;
             }
         }
     }

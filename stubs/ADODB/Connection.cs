@@ -1,0 +1,94 @@
+// Stands in for ADODB (ActiveX Data Objects, COM): a Connection that hands the SQL to the
+// ADO.NET provider that its OLE DB provider name stands for, and the enums the code uses.
+using System;
+using System.Data;
+using System.Data.Common;
+
+namespace ADODB
+{
+    public class Connection
+    {
+        private DbConnection _db;
+
+        public string ConnectionString { get; set; }
+
+        /// <summary>
+        /// "Provider=Microsoft.SQLSERVER.CE.OLEDB..." opens the SQL Server Compact database (its
+        /// ADO.NET classes, System.Data.SqlServerCe, take the same string without Provider).
+        /// </summary>
+        public void Open()
+        {
+            var b = new DbConnectionStringBuilder { ConnectionString = ConnectionString };
+            object provider;
+            b.TryGetValue("Provider", out provider);
+            if (!Convert.ToString(provider).StartsWith("Microsoft.SQLSERVER.CE.OLEDB", StringComparison.OrdinalIgnoreCase))
+                throw new NotSupportedException("Provider cannot be found. It may not be properly installed. (" + provider + ")");
+            b.Remove("Provider");
+            Type t = Type.GetType("System.Data.SqlServerCe.SqlCeConnection, System.Data.SqlServerCe", true);
+            _db = (DbConnection)Activator.CreateInstance(t);
+            _db.ConnectionString = b.ConnectionString;
+            _db.Open();
+        }
+
+        public void Close()
+        {
+            if (_db != null) _db.Close();
+            _db = null;
+        }
+
+        internal void Fill(Recordset rs, string sql)
+        {
+            using (DbCommand cmd = _db.CreateCommand())
+            {
+                cmd.CommandText = sql;
+                using (DbDataReader r = cmd.ExecuteReader())
+                {
+                    DataTable schema = r.GetSchemaTable();
+                    for (int i = 0; i < r.FieldCount; i++)
+                    {
+                        Type ft = r.GetFieldType(i);
+                        bool nullable = schema == null || !(schema.Rows[i]["AllowDBNull"] is bool) || (bool)schema.Rows[i]["AllowDBNull"];
+                        rs.Fields.Append(r.GetName(i), TypeOf(ft), ft == typeof(string) ? 536870910 : 8, nullable ? FieldAttributeEnum.adFldIsNullable : 0, null);
+                    }
+                    while (r.Read())
+                    {
+                        object[] row = new object[r.FieldCount];
+                        r.GetValues(row);
+                        for (int i = 0; i < row.Length; i++)
+                            if (row[i] is DBNull) row[i] = null;
+                        rs.Rows.Add(row);
+                    }
+                }
+            }
+        }
+
+        private static DataTypeEnum TypeOf(Type t)
+        {
+            if (t == typeof(int)) return DataTypeEnum.adInteger;
+            if (t == typeof(short)) return DataTypeEnum.adSmallInt;
+            if (t == typeof(long)) return DataTypeEnum.adBigInt;
+            if (t == typeof(byte)) return DataTypeEnum.adUnsignedTinyInt;
+            if (t == typeof(bool)) return DataTypeEnum.adBoolean;
+            if (t == typeof(double)) return DataTypeEnum.adDouble;
+            if (t == typeof(float)) return DataTypeEnum.adSingle;
+            if (t == typeof(decimal)) return DataTypeEnum.adNumeric;
+            if (t == typeof(DateTime)) return DataTypeEnum.adDBTimeStamp;
+            if (t == typeof(string)) return DataTypeEnum.adVarWChar;
+            return DataTypeEnum.adVariant;
+        }
+    }
+
+    public enum DataTypeEnum
+    {
+        adSmallInt = 2, adInteger = 3, adSingle = 4, adDouble = 5, adDate = 7, adBoolean = 11, adVariant = 12,
+        adUnsignedTinyInt = 17, adBigInt = 20, adNumeric = 131, adDBDate = 133, adDBTime = 134, adDBTimeStamp = 135, adVarWChar = 202
+    }
+
+    public enum FieldAttributeEnum { adFldIsNullable = 32 }
+
+    public enum CursorLocationEnum { adUseServer = 2, adUseClient = 3 }
+
+    public enum CursorTypeEnum { adOpenStatic = 3 }
+
+    public enum LockTypeEnum { adLockReadOnly = 1, adLockOptimistic = 3 }
+}
