@@ -26,4 +26,6 @@ namespace Microsoft.Office.Interop.Excel
     public enum XlSourceType { xlSourceWorkbook = 0, xlSourceSheet = 1, xlSourcePrintArea = 2, xlSourceRange = 4 }
 
     public enum XlHtmlType { xlHtmlStatic = 0 }
+
+    public enum XlSheetVisibility { xlSheetVisible = -1, xlSheetHidden = 0, xlSheetVeryHidden = 2 }
 }

@@ -95,6 +95,7 @@ namespace Microsoft.Office.Interop.Excel
         public string Name { get; set; }
         public string CodeName { get; internal set; }
         public int Index => Parent.SheetList.IndexOf(this) + 1;
+        public XlSheetVisibility Visible { get; set; } = XlSheetVisibility.xlSheetVisible;
 
         public Range Range(object Cell1, object Cell2 = null)
         {
