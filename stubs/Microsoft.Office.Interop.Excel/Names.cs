@@ -15,7 +15,10 @@ namespace Microsoft.Office.Interop.Excel
         public int Count => Items.Count;
         public Workbook Parent => wb;
 
-        /// <summary>By 1-based position or by name (any case).</summary>
+        /// <summary>By 1-based position or by name (any case); Item as the method that reflection callers invoke.</summary>
+        public Name Item(object Index) => this[Index];
+
+        [System.Runtime.CompilerServices.IndexerName("_Default")]
         public Name this[object Index] => Index is string name
             ? Items.Find(n => string.Equals(n.Name, name, StringComparison.OrdinalIgnoreCase)) ?? throw Workbook.Fail("No name " + name)
             : Items[Convert.ToInt32(Index) - 1];

@@ -8,6 +8,8 @@ using Microsoft.Office.Core;
 
 namespace Microsoft.Office.Interop.Excel
 {
+    public delegate void WorkbookEvents_SheetSelectionChangeEventHandler(object Sh, Range Target);
+
     public class Workbooks : IEnumerable
     {
         private readonly Application app;
@@ -62,7 +64,14 @@ namespace Microsoft.Office.Interop.Excel
         public IEnumerator GetEnumerator() => List.GetEnumerator();
     }
 
-    public class Workbook
+    /// <summary>Worksheets(index) as a late-bound caller passes it through reflection (Excel hands the index to the collection).</summary>
+    public abstract class WorkbookLateBound
+    {
+        [System.Runtime.CompilerServices.IndexerName("Worksheets")]
+        public object this[object Index] => ((Workbook)this).Worksheets[Index];
+    }
+
+    public class Workbook : WorkbookLateBound
     {
         internal readonly List<Worksheet> SheetList = new List<Worksheet>();
         internal string FilePath;
@@ -90,6 +99,14 @@ namespace Microsoft.Office.Interop.Excel
         public PublishObjects PublishObjects { get; }
         public XlFileFormat FileFormat { get; internal set; } = XlFileFormat.xlOpenXMLWorkbook;
         public bool Saved { get; set; }
+
+        /// <summary>Raised when a range on one of the workbook's sheets is selected (Range.Select), unless EnableEvents is off.</summary>
+        public event WorkbookEvents_SheetSelectionChangeEventHandler SheetSelectionChange;
+
+        internal void OnSheetSelectionChange(Worksheet sh, Range target)
+        {
+            if (Application.EnableEvents) SheetSelectionChange?.Invoke(sh, target);
+        }
 
         public Worksheet ActiveSheet
         {
