@@ -21,6 +21,11 @@ namespace Microsoft.Office.Interop.Excel
         public bool ScreenUpdating { get; set; } = true;
         public bool Visible { get; set; }
         public string Name => "Microsoft Excel";
+        public string Caption { get; set; } = "Microsoft Excel";
+        public double Left { get; set; }
+        public double Top { get; set; }
+        public double Width { get; set; } = 1024;
+        public double Height { get; set; } = 768;
 
         /// <summary>Host side: the macros and commands that add-ins register by name; Run and the host runner fire them.</summary>
         public readonly Dictionary<string, Delegate> Macros = new Dictionary<string, Delegate>(StringComparer.OrdinalIgnoreCase);

@@ -9,6 +9,7 @@ namespace Microsoft.Office.Interop.Excel
     public class Range : IEnumerable
     {
         private readonly Worksheet sheet;
+        private char by; // 'c' for Columns, 'r' for Rows: what Item(n) and Count count
 
         internal Range(Worksheet sheet, int row, int column, int lastRow, int lastColumn)
         {
@@ -26,15 +27,31 @@ namespace Microsoft.Office.Interop.Excel
         public Worksheet Worksheet => sheet;
         public Worksheet Parent => sheet;
         public Application Application => sheet.Application;
-        public int Count => (LastRow - Row + 1) * (LastColumn - Column + 1);
-        public Range Cells => this;
+        public int Count => by == 'c' ? LastColumn - Column + 1 : by == 'r' ? LastRow - Row + 1 : (LastRow - Row + 1) * (LastColumn - Column + 1);
+        public Range Cells => by == 0 ? this : new Range(sheet, Row, Column, LastRow, LastColumn);
+        public Range Columns => new Range(sheet, Row, Column, LastRow, LastColumn) { by = 'c' };
+        public Range Rows => new Range(sheet, Row, Column, LastRow, LastColumn) { by = 'r' };
+        public Range EntireColumn => new Range(sheet, 1, Column, Worksheet.MaxRows, LastColumn);
+        public Range EntireRow => new Range(sheet, Row, 1, LastRow, Worksheet.MaxColumns);
 
-        /// <summary>Item(row, column) counts from this range's first cell; Item(n) counts its cells row by row.</summary>
+        /// <summary>As a user's pick: makes the sheet active and raises the workbook's SheetSelectionChange.</summary>
+        public void Select()
+        {
+            sheet.Activate();
+            sheet.Parent.OnSheetSelectionChange(sheet, this);
+        }
+
+        /// <summary>Item(row, column) counts from this range's first cell; Item(n) counts its cells row by row (of Columns/Rows: the n-th column/row).</summary>
         public Range this[object RowIndex, object ColumnIndex = null]
         {
             get
             {
                 int r, c;
+                if (by != 0 && !Arg.Given(ColumnIndex))
+                {
+                    int n = Convert.ToInt32(RowIndex) - 1;
+                    return by == 'c' ? new Range(sheet, Row, Column + n, LastRow, Column + n) : new Range(sheet, Row + n, Column, Row + n, LastColumn);
+                }
                 if (Arg.Given(ColumnIndex))
                 {
                     r = Row + Convert.ToInt32(RowIndex) - 1;
@@ -54,7 +71,10 @@ namespace Microsoft.Office.Interop.Excel
         {
             bool ra = !Arg.Given(RowAbsolute) || Convert.ToBoolean(RowAbsolute), ca = !Arg.Given(ColumnAbsolute) || Convert.ToBoolean(ColumnAbsolute);
             string one(int r, int c) => (ca ? "$" : "") + RangeAddress.ColumnLetters(c) + (ra ? "$" : "") + r;
-            var a = one(Row, Column) + (Count > 1 ? ":" + one(LastRow, LastColumn) : "");
+            // Whole rows and whole columns as Excel writes them: $2:$3, $C:$C
+            var a = Column == 1 && LastColumn == Worksheet.MaxColumns ? (ra ? "$" : "") + Row + ":" + (ra ? "$" : "") + LastRow
+                  : Row == 1 && LastRow == Worksheet.MaxRows ? (ca ? "$" : "") + RangeAddress.ColumnLetters(Column) + ":" + (ca ? "$" : "") + RangeAddress.ColumnLetters(LastColumn)
+                  : one(Row, Column) + (Row != LastRow || Column != LastColumn ? ":" + one(LastRow, LastColumn) : "");
             return Arg.Given(External) && Convert.ToBoolean(External) ? "[" + sheet.Parent.Name + "]" + sheet.Name + "!" + a : a;
         }
 
