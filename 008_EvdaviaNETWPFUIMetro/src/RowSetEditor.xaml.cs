@@ -29,7 +29,7 @@ namespace Evdavia.NET.WPFUI.Metro
         /// Sentinel stored in a grid row's Type to mean an Account data link; any other Type value
         /// is treated as an attribute name from the configuration.
         /// </summary>
-        private const string ACCOUNT_TYPE_VALUE = "437fd528-6e5d-4a79-a92d-56fcb3249e05"; //RowSetDataRow.DataLinkTypeID(1) //Account - RowSetDataRow.DataLinkTypes.Account
+        private const string ACCOUNT_TYPE_VALUE = "437fd528-6e5d-4a79-a92d-56fcb3249e05"; //RowSetDataRow.DataLinkTypeID(1) //Account - RowSetDataRow.DataLinkTypes.rule
 
         public delegate void RowSetSavedHandler(object sender, RowSetEventArgs e);
 
@@ -79,7 +79,7 @@ namespace Evdavia.NET.WPFUI.Metro
                         RowSetDataRow dataRow = row as RowSetDataRow;
                         RowSetItem item = new RowSetItem((row as RowSetDataRow).ID,
                                                          (row as RowSetDataRow).Text,
-                                                         (dataRow.DataLinkType == RowSetDataRow.DataLinkTypes.Account) ? ACCOUNT_TYPE_VALUE : dataRow.DataLinkTypeName,
+                                                         (dataRow.DataLinkType == RowSetDataRow.DataLinkTypes.rule) ? ACCOUNT_TYPE_VALUE : dataRow.DataLinkTypeName,
                                                          (row as RowSetDataRow).DataLink,
                                                          false) {TypeList = rowSetGridData.DataSource.TypeList};
                         rowSetGridData.DataSource.RowSetItems.Add(item);
@@ -214,7 +214,7 @@ namespace Evdavia.NET.WPFUI.Metro
             // An empty rule skips the bridge and leads to an empty preview.
             if (!string.IsNullOrEmpty(rule))
             {
-                if (type == RowSetEditor.ACCOUNT_TYPE_VALUE) //type of RowSetDataRow.DataLinkTypes.Account
+                if (type == RowSetEditor.ACCOUNT_TYPE_VALUE) //type of RowSetDataRow.DataLinkTypes.rule
                     accs = rdabridge.GetAccountsForLink(rule, RowSetEditor.MAX_ACCOUNTS_FOR_PREVIEW);
                 else
                     accs = rdabridge.GetAccountsForAttribute(type, rule, RowSetEditor.MAX_ACCOUNTS_FOR_PREVIEW);
@@ -365,7 +365,7 @@ namespace Evdavia.NET.WPFUI.Metro
                     if (row.ID == item.Id)
                     {
                         (row as RowSetDataRow).Text = item.Description;
-                        (row as RowSetDataRow).DataLinkType = (item.Type == RowSetEditor.ACCOUNT_TYPE_VALUE) ? RowSetDataRow.DataLinkTypes.Account : RowSetDataRow.DataLinkTypes.Attribute;
+                        (row as RowSetDataRow).DataLinkType = (item.Type == RowSetEditor.ACCOUNT_TYPE_VALUE) ? RowSetDataRow.DataLinkTypes.rule : RowSetDataRow.DataLinkTypes.attribute;
                         (row as RowSetDataRow).DataLinkTypeName = item.Type;
                         (row as RowSetDataRow).DataLink = item.Rule;
                         (row as RowSetDataRow).RowCode = row.ID;
@@ -378,7 +378,7 @@ namespace Evdavia.NET.WPFUI.Metro
                 //add new rows
                 if (!match)
                 {
-                    RowSetDataRow rsr = new RowSetDataRow(item.Description, item.Rule, (item.Type == RowSetEditor.ACCOUNT_TYPE_VALUE) ? RowSetDataRow.DataLinkTypes.Account : RowSetDataRow.DataLinkTypes.Attribute, item.Type);
+                    RowSetDataRow rsr = new RowSetDataRow(item.Description, item.Rule, (item.Type == RowSetEditor.ACCOUNT_TYPE_VALUE) ? RowSetDataRow.DataLinkTypes.rule : RowSetDataRow.DataLinkTypes.attribute, item.Type);
                     // RowCode is kept equal to the row's ID, for new and updated rows alike.
                     rsr.RowCode = rsr.ID;
                     

@@ -38,6 +38,7 @@ Public Class RowSet
 
     Public Sub AddRow(row As RowSetRowBase)
         mlstRows.Add(row)
+        If TypeOf row Is RowSetCalcRow Then AddHandler CType(row, RowSetCalcRow).BeforeSettingCalc_Parse, AddressOf CalcRow_BeforeSettingCalc_Parse
     End Sub
 
     Public Function IsRowUsedInAnyReport(row As RowSetRowBase) As Boolean

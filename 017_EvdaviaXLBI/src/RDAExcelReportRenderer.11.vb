@@ -257,7 +257,7 @@ Partial Public Class RDAExcelReportRenderer
     Private Function ReplaceDIMENSIONAttributePlaceHolders(ByVal biExcelFunction As String, ByVal dataRow As RowSetDataRow, ByVal attributeCellR1C1Address As String) As String
         If String.IsNullOrEmpty(biExcelFunction) Then Return biExcelFunction
         Dim res As String = biExcelFunction
-        If dataRow.DataLinkType = RowSetDataRow.DataLinkTypes.AccountAttributeColumn Then
+        If dataRow.DataLinkType = RowSetDataRow.DataLinkTypes.attribute Then
             ' The placeholder becomes a same-row reference to the account attribute column, for
             ' example RC4. Rows of other link types keep it until it is removed later.
             res = res.Replace("@@DIMENSION::" & mobjCS.AccountAttributeColumnName & "[" & dataRow.DataLinkTypeName & "]@@", attributeCellR1C1Address)

@@ -29,7 +29,7 @@ Partial Public Class RDAExcelReportRenderer
 
                             If TypeOf rstRow Is RowSetDataRow Then
                                 Dim rstDataRow = CType(rstRow, RowSetDataRow)
-                                If rstDataRow.DataLinkType = RowSetDataRow.DataLinkTypes.DynamicAccount Then
+                                If rstDataRow.DataLinkType = RowSetDataRow.DataLinkTypes.rule Then
                                     ' The leading apostrophe makes Excel store the value as text,
                                     ' so an account number such as 0100 keeps its leading zero.
                                     strText = "'" & CType(rstRow, RowSetDataRow).DataLink
@@ -85,7 +85,7 @@ Partial Public Class RDAExcelReportRenderer
                                 Dim rstDataRow = CType(rstRow, RowSetDataRow)
                                 ' Only DynamicEntity links go into the attribute column; other
                                 ' data rows get a blank cell.
-                                If rstDataRow.DataLinkType = RowSetDataRow.DataLinkTypes.DynamicEntity Then
+                                If rstDataRow.DataLinkType = RowSetDataRow.DataLinkTypes.attribute Then
                                     strText = "'" & CType(rstRow, RowSetDataRow).DataLink
                                 Else
                                     strText = ""

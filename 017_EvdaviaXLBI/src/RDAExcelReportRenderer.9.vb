@@ -194,7 +194,7 @@ Partial Public Class RDAExcelReportRenderer
                                 Else
                                     bridge = New Sage.BI.ExcelFunctions.RDAtoRDBridge.RDAIPCClient
                                 End If
-                                If drow.DataLinkType = RowSetDataRow.DataLinkTypes.GLAccount Then
+                                If drow.DataLinkType = RowSetDataRow.DataLinkTypes.rule Then
                                     accts = bridge.GetAccountsForLink(drow.DataLink)
                                 Else
                                     accts = bridge.GetAccountsForAttribute(drow.DataLinkTypeName, drow.DataLink)
@@ -226,7 +226,7 @@ Partial Public Class RDAExcelReportRenderer
                                             bInCompany = True
                                         End If
                                         If bInCompany = False Then Continue For
-                                        Dim dataRowDetail As New RowSetDataRow(acctDetails(1), acctDetails(0), RowSetDataRow.DataLinkTypes.GLAccount, "")
+                                        Dim dataRowDetail As New RowSetDataRow(acctDetails(1), acctDetails(0), RowSetDataRow.DataLinkTypes.rule, "")
                                         dataRowDetail.SwitchSign = drow.SwitchSign
                                         Dim attributes As Object = GetAccountAttributesDictionaryFromAccountDetailsArray(acctDetails)
                                         Dim newValue As New KeyValuePair(Of RowSetRowBase, Dictionary(Of String, String))(dataRowDetail, attributes)

@@ -272,7 +272,7 @@ Partial Public Class RDAExcelReportRenderer
 				If blnNoParams Then
 					' For a mandatory parameter with a non-DataProvider lookup, the first
 					' lookup row (index 0) is selected as its displayed default.
-					If prm.IsMandatory AndAlso prm.Lookup IsNot Nothing AndAlso prm.Lookup.Type <> ParameterLookup.LookupTypes.DataProvider Then
+					If prm.IsMandatory AndAlso prm.Lookup IsNot Nothing AndAlso prm.Lookup.Type <> ParameterLookup.LookupTypes.ReportingTreeUnitSelect Then
 						rsAllowed = prm.Lookup.GetLookupData().ResultSet
 						If Not rsAllowed Is Nothing AndAlso rsAllowed.Rows.Count > 0 Then
 							prm.SelectValuesFromResultSet(New Integer() {0}, rsAllowed)

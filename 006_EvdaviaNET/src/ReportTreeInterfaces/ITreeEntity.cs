@@ -1,4 +1,3 @@
-using EntityReport.ReportingTrees;
 
 namespace Evdavia.NET.ReportTreeInterfaces
 {

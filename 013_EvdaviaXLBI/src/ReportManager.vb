@@ -1,0 +1,81 @@
+Imports System.Xml.Serialization
+
+''' <summary>
+''' The report layouts kept in a workbook, one custom XML part each, found by the ID
+''' BASE_ID|name on the part's root element.
+''' </summary>
+Public Class ReportManager
+    Private mobjWB As Object
+
+    Public Sub New(workbook As Object)
+        mobjWB = workbook
+    End Sub
+
+    Public Function GetReportNameList() As List(Of String)
+        Dim lst As New List(Of String)
+        For i As Integer = 1 To mobjWB.CustomXMLParts.Count
+            Dim objPart As Object = mobjWB.CustomXMLParts(i)
+            Dim strID As String = Nothing, strName As String = Nothing
+            For j As Integer = 1 To objPart.DocumentElement.Attributes.Count
+                Dim objAttribute As Object = objPart.DocumentElement.Attributes(j)
+                If objAttribute.BaseName.ToString.ToUpper = "ID" Then strID = objAttribute.Text
+                If objAttribute.BaseName.ToString.ToUpper = "NAME" Then strName = objAttribute.Text
+            Next
+            If strID IsNot Nothing AndAlso strName IsNot Nothing AndAlso strID.ToUpper.StartsWith(ReportDefinition.BASE_ID.ToUpper & "|") Then lst.Add(strName)
+        Next
+        Return lst
+    End Function
+
+    ''' <summary>
+    ''' The stored report of that name, or Nothing.
+    ''' </summary>
+    Public Function GetExistingReport(reportName As String) As ReportDefinition
+        Dim objPart As Object = GetCustomXMLPartForSerialisedXLBIObject(mobjWB, ReportDefinition.BASE_ID & "|" & reportName)
+        If objPart Is Nothing Then Return Nothing
+        Using objReader As New System.IO.StringReader(objPart.XML)
+            Return CType(New XmlSerializer(GetType(ReportDefinition)).Deserialize(objReader), ReportDefinition)
+        End Using
+    End Function
+End Class
+
+<XmlRoot("report")>
+Public Class ReportDefinition
+    Public Const BASE_ID As String = "4f0bb768-fa3f-4984-abb0-cbba8db38d0e"
+
+    <XmlAttribute("id")>
+    Public Property ID As String
+    <XmlAttribute("name")>
+    Public Property Name As String
+    <XmlArray("parameters"), XmlArrayItem("parameter")>
+    Public Property Parameters As ReportParameter()
+    <XmlArray("customgrouporder"), XmlArrayItem("item")>
+    Public Property CustomGroupOrderItems As ReportGroupOrderItem()
+    <XmlArray("verticalgroupbycolumns"), XmlArrayItem("column")>
+    Public Property VerticalGroupByColumns As ColumnBase()
+End Class
+
+Public Class ReportParameter
+    <XmlAttribute("name")>
+    Public Property Name As String
+    <XmlArray("values"), XmlArrayItem("value")>
+    Public Property Values As String()
+    <XmlArray("displayvalues"), XmlArrayItem("value")>
+    Public Property DisplayValues As String()
+End Class
+
+Public Class ReportGroupOrderItem
+    Public Enum ReportGroupType
+        normal = 1
+        spacer = 2
+    End Enum
+
+    <XmlAttribute("id")>
+    Public Property ID As String
+    <XmlAttribute("type")>
+    Public Property Type As ReportGroupType
+End Class
+
+Public Class ColumnBase
+    <XmlAttribute("name")>
+    Public Property Name As String
+End Class
