@@ -44,6 +44,36 @@ namespace Microsoft.Office.Core
         public string Id { get; }
         public string XML => doc.OuterXml;
         public string NamespaceURI => doc.DocumentElement?.NamespaceURI ?? "";
+        public CustomXMLNode DocumentElement => doc.DocumentElement == null ? null : new CustomXMLNode(doc.DocumentElement);
         public void Delete() => owner.Parts.Remove(this);
+    }
+
+    /// <summary>An element or attribute of a custom XML part.</summary>
+    public class CustomXMLNode
+    {
+        private readonly XmlNode node;
+
+        internal CustomXMLNode(XmlNode node) { this.node = node; }
+
+        public string BaseName => node.LocalName;
+        public string Text => node.InnerText;
+        public CustomXMLNodes Attributes => new CustomXMLNodes(node.Attributes);
+    }
+
+    public class CustomXMLNodes : IEnumerable
+    {
+        private readonly List<CustomXMLNode> nodes = new List<CustomXMLNode>();
+
+        internal CustomXMLNodes(IEnumerable xmlNodes)
+        {
+            if (xmlNodes != null) foreach (XmlNode n in xmlNodes) nodes.Add(new CustomXMLNode(n));
+        }
+
+        public int Count => nodes.Count;
+
+        /// <summary>1-based, as in Office.</summary>
+        public CustomXMLNode this[object Index] => nodes[Convert.ToInt32(Index) - 1];
+
+        public IEnumerator GetEnumerator() => nodes.GetEnumerator();
     }
 }

@@ -78,7 +78,24 @@ namespace Microsoft.Office.Interop.Excel
         public string Formula;
     }
 
-    public class Worksheet
+    /// <summary>Range(cell[, cell]) as a late-bound caller passes it through reflection (a parameterised property in Excel).</summary>
+    public abstract class WorksheetLateBoundRange
+    {
+        [System.Runtime.CompilerServices.IndexerName("Range")]
+        public Range this[object Cell1] => ((Worksheet)this).Range(Cell1);
+
+        [System.Runtime.CompilerServices.IndexerName("Range")]
+        public Range this[object Cell1, object Cell2] => ((Worksheet)this).Range(Cell1, Cell2);
+    }
+
+    /// <summary>Cells(row, column) as a late-bound caller passes it through reflection.</summary>
+    public abstract class WorksheetLateBound : WorksheetLateBoundRange
+    {
+        [System.Runtime.CompilerServices.IndexerName("Cells")]
+        public new Range this[object RowIndex, object ColumnIndex] => ((Worksheet)this).Cells[RowIndex, ColumnIndex];
+    }
+
+    public class Worksheet : WorksheetLateBound
     {
         public const int MaxRows = 1048576, MaxColumns = 16384;
         internal readonly Dictionary<long, Cell> Cells_ = new Dictionary<long, Cell>();
