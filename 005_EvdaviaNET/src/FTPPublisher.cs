@@ -122,7 +122,7 @@ namespace Evdavia.NET
                                 FileExtension = ".xls";
                                 break;
                             case eFileFormat.eHTML:
-                                stream = WorkbookPublisher.GetHTMLStream(excelList);
+                                stream = WorkbookPublisher.GetHTMLStream(worksheet);
                                 FileExtension = ".html";
                                 break;
                             case eFileFormat.eMHT:

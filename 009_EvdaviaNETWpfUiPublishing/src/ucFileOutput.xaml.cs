@@ -48,7 +48,7 @@ namespace Evdavia.NET.WpfUi.Publishing
 					// These formats always distribute per worksheet and have no formula choice, so
 					// both controls stay disabled; the checkbox keeps the stored value rather than
 					// being forced on.
-					if (value.Format.fileFormat == eFileFormat.Word || value.Format.fileFormat == eFileFormat.Html || value.Format.fileFormat == eFileFormat.eXPO)
+					if (value.Format.fileFormat == eFileFormat.eDOC || value.Format.fileFormat == eFileFormat.eHTML || value.Format.fileFormat == eFileFormat.eXPO)
 					{
 						chkDistribute.IsEnabled = false;
 						cboFileFormulas.IsEnabled = false;
@@ -71,13 +71,13 @@ namespace Evdavia.NET.WpfUi.Publishing
             // read plain eFileFormat values, not eFileFormatInfo objects.
             cboFileFormat.SelectedValuePath = "fileFormat";
             List<eFileFormatInfo> fileFormats = new List<eFileFormatInfo>();
-            fileFormats.Add(new eFileFormatInfo(eFileFormat.PDF));
-            fileFormats.Add(new eFileFormatInfo(eFileFormat.Excel));
-            fileFormats.Add(new eFileFormatInfo(eFileFormat.Text));
-            fileFormats.Add(new eFileFormatInfo(eFileFormat.Word));
+            fileFormats.Add(new eFileFormatInfo(eFileFormat.ePDF));
+            fileFormats.Add(new eFileFormatInfo(eFileFormat.eXLSX));
+            fileFormats.Add(new eFileFormatInfo(eFileFormat.eTXT));
+            fileFormats.Add(new eFileFormatInfo(eFileFormat.eDOC));
             cboFileFormat.ItemsSource = fileFormats;
             // Preselects PDF so the getter's cast of SelectedItem has an item to work with.
-            cboFileFormat.SelectedValue = new eFileFormatInfo(eFileFormat.PDF).fileFormat;
+            cboFileFormat.SelectedValue = new eFileFormatInfo(eFileFormat.ePDF).fileFormat;
 
             cboFileFormulas.SelectedValuePath = "fileFormulas";
             // The formulas row is hidden but still feeds Formulas in the getter; LEDGER_BIS is its
@@ -85,9 +85,9 @@ namespace Evdavia.NET.WpfUi.Publishing
             cboFileFormulas.Visibility = System.Windows.Visibility.Collapsed;
             lblFileFormulas.Visibility = System.Windows.Visibility.Collapsed;
             var fileFormulas = new List<eFileFormulasInfo>();
-            fileFormulas.Add(new eFileFormulasInfo(eFileFormulas.LEDGER_BIS));
+            fileFormulas.Add(new eFileFormulasInfo(eFileFormulas.eLEDGER_BIS));
 			cboFileFormulas.ItemsSource = fileFormulas;
-			cboFileFormulas.SelectedValue = new eFileFormulasInfo(eFileFormulas.LEDGER_BIS).fileFormulas;
+			cboFileFormulas.SelectedValue = new eFileFormulasInfo(eFileFormulas.eLEDGER_BIS).fileFormulas;
 
             this.chkDistribute.IsChecked = false;
 
@@ -112,7 +112,7 @@ namespace Evdavia.NET.WpfUi.Publishing
             {
                 // Choosing None forces distribution off before disabling, so a previously ticked
                 // box cannot stay on while locked.
-                if ((eFileFormulas)cboFileFormulas.SelectedValue == eFileFormulas.None)
+                if ((eFileFormulas)cboFileFormulas.SelectedValue == eFileFormulas.eNone)
                 {
                     this.chkDistribute.IsChecked = false;
                     this.chkDistribute.IsEnabled = false;
@@ -135,9 +135,9 @@ namespace Evdavia.NET.WpfUi.Publishing
                 // Word, Html and eXPO always produce one document per worksheet: distribution is
                 // forced on and locked, and formulas are disabled.
                 if ((eFileFormat)cboFileFormat.SelectedValue ==
-                    eFileFormat.Word || 
+                    eFileFormat.eDOC || 
                     (eFileFormat)cboFileFormat.SelectedValue ==
-                    eFileFormat.Html ||
+                    eFileFormat.eHTML ||
                     (eFileFormat)cboFileFormat.SelectedValue ==
 					eFileFormat.eXPO)
                 {
@@ -148,7 +148,7 @@ namespace Evdavia.NET.WpfUi.Publishing
                 }
 
                 // PDF needs to be turned on, if disabled
-                if ((eFileFormat)cboFileFormat.SelectedValue == eFileFormat.PDF)
+                if ((eFileFormat)cboFileFormat.SelectedValue == eFileFormat.ePDF)
                 {
                     // Only PDF offers the formulas choice; choosing PDF also resets distribution
                     // to off and unlocks it.

@@ -107,7 +107,7 @@ namespace Evdavia.NET.PublishingEngine
             {
                 // The host is released in finally, so a failed substitution does not leave the
                 // workbook reference held.
-                if (host != null)
+                if (host != null && Marshal.IsComObject(host))
                 {
                     Marshal.ReleaseComObject(host);
                     Marshal.FinalReleaseComObject(host);
@@ -308,7 +308,7 @@ namespace Evdavia.NET.PublishingEngine
             }
             finally
             {
-                if (host != null)
+                if (host != null && Marshal.IsComObject(host))
                 {
                     Marshal.ReleaseComObject(host);
                     Marshal.FinalReleaseComObject(host);

@@ -33,15 +33,15 @@ namespace Evdavia.NET.PublishingEngine {
 			// Combining is supported only for spreadsheet and MHT formats. HTML and PDF always go
 			// through the per-sheet loop below, even when separate documents are off.
 			if (this._directive.FileDetails.DistributeSeparateDocs == false) {
-				if ((this._directive.FileDetails.Format.fileFormat == Interfaces.eFileFormat.File_Format_Format_Excel)
-						|| (this._directive.FileDetails.Format.fileFormat == Interfaces.eFileFormat.File_Format_Format_Excel2007)
-						|| (this._directive.FileDetails.Format.fileFormat == Interfaces.eFileFormat.File_Format_Format_Excel97)
-						|| (this._directive.FileDetails.Format.fileFormat == Interfaces.eFileFormat.File_Format_Format_Mhtml)) {
+				if ((this._directive.FileDetails.Format.fileFormat == Evdavia.NET.Publishing.Interfaces.eFileFormat.eXLSX)
+						|| (this._directive.FileDetails.Format.fileFormat == Evdavia.NET.Publishing.Interfaces.eFileFormat.eXLSM)
+						|| (this._directive.FileDetails.Format.fileFormat == Evdavia.NET.Publishing.Interfaces.eFileFormat.eXLS)
+						|| (this._directive.FileDetails.Format.fileFormat == Evdavia.NET.Publishing.Interfaces.eFileFormat.eMHT)) {
 
 					// When no formula setting is given, the default of converting formulas to
 					// values stays in place.
 					if (this._directive.FileDetails.Formulas != null) {
-						if (this._directive.FileDetails.Formulas.fileFormulas == Interfaces.eFileFormulas.File_Formulas_Filter_Formulas_Format_PublishAsFormulas) {
+						if (this._directive.FileDetails.Formulas.fileFormulas == Evdavia.NET.Publishing.Interfaces.eFileFormulas.eIncludeFormulas) {
 							WorkbookPublisher.ChangeFormulaeToValues = false;
 						} else {
 							WorkbookPublisher.ChangeFormulaeToValues = true;
@@ -56,19 +56,19 @@ namespace Evdavia.NET.PublishingEngine {
 					}
 
 					switch (this._directive.FileDetails.Format.fileFormat) {
-						case Evdavia.NET.Publishing.Interfaces.eFileFormat.File_Format_Format_Excel:
+						case Evdavia.NET.Publishing.Interfaces.eFileFormat.eXLSX:
 							stream = WorkbookPublisher.GetXLSXStream(worksheets);
 							ext = ".xlsx";
 							break;
-						case Evdavia.NET.Publishing.Interfaces.eFileFormat.File_Format_Format_Excel2007:
+						case Evdavia.NET.Publishing.Interfaces.eFileFormat.eXLSM:
 							stream = WorkbookPublisher.GetXLSXStream(worksheets);
 							ext = ".xlsx";
 							break;
-						case Evdavia.NET.Publishing.Interfaces.eFileFormat.File_Format_Format_Excel97:
+						case Evdavia.NET.Publishing.Interfaces.eFileFormat.eXLS:
 							stream = WorkbookPublisher.GetXLSStream(worksheets);
 							ext = ".xls";
 							break;
-						case Evdavia.NET.Publishing.Interfaces.eFileFormat.File_Format_Format_Mhtml:
+						case Evdavia.NET.Publishing.Interfaces.eFileFormat.eMHT:
 							stream = WorkbookPublisher.GetMHTStream(worksheets);
 							ext = ".mht";
 							break;
@@ -90,27 +90,27 @@ namespace Evdavia.NET.PublishingEngine {
 
 				if (worksheet.Visible == Microsoft.Office.Interop.Excel.XlSheetVisibility.xlSheetVisible) {
 					switch (this._directive.FileDetails.Format.fileFormat) {
-						case Evdavia.NET.Publishing.Interfaces.eFileFormat.File_Format_Format_Excel:
+						case Evdavia.NET.Publishing.Interfaces.eFileFormat.eXLSX:
 							stream = WorkbookPublisher.GetXLSXStream(workSheets);
 							ext = ".xlsx";
 							break;
-						case Evdavia.NET.Publishing.Interfaces.eFileFormat.File_Format_Format_Excel2007:
+						case Evdavia.NET.Publishing.Interfaces.eFileFormat.eXLSM:
 							stream = WorkbookPublisher.GetXLSXStream(workSheets);
 							ext = ".xlsx";
 							break;
-						case Evdavia.NET.Publishing.Interfaces.eFileFormat.File_Format_Format_Excel97:
+						case Evdavia.NET.Publishing.Interfaces.eFileFormat.eXLS:
 							stream = WorkbookPublisher.GetXLSStream(workSheets);
 							ext = ".xls";
 							break;
-						case Evdavia.NET.Publishing.Interfaces.eFileFormat.File_Format_Format_Html:
+						case Evdavia.NET.Publishing.Interfaces.eFileFormat.eHTML:
 							stream = WorkbookPublisher.GetHTMLStream(worksheet);
 							ext = ".html";
 							break;
-						case Evdavia.NET.Publishing.Interfaces.eFileFormat.File_Format_Format_Mhtml:
+						case Evdavia.NET.Publishing.Interfaces.eFileFormat.eMHT:
 							stream = WorkbookPublisher.GetMHTStream(workSheets);
 							ext = ".mht";
 							break;
-						case Evdavia.NET.Publishing.Interfaces.eFileFormat.File_Format_Format_Pdf:
+						case Evdavia.NET.Publishing.Interfaces.eFileFormat.ePDF:
 							stream = WorkbookPublisher.GetPDFStream(worksheet);
 							ext = ".pdf";
 							break;

@@ -369,7 +369,7 @@ namespace Evdavia.NET.PublishingEngine {
 					// Badly formed addresses are reported only with the SMTP server option; other
 					// mail options accept other recipient forms.
 					EmailSettings serverSetting = new EmailSettings("");
-					if (emailDirectiveAddress.Count > 0 && serverSetting._MailServerOption == EmailSettings.MailServerOption.SMTP) {
+					if (emailDirectiveAddress.Count > 0 && serverSetting._MailServerOption == EmailSettings.MailServerOption.eSMPT) {
 						// The count test repeats the outer condition; the separator depends only
 						// on whether earlier text exists.
 						if (emailDirectiveAddress.Count > 0 && ErrorMessage != "") {
