@@ -21,7 +21,9 @@ namespace ADODB
 
         public int RecordCount => Rows.Count;
 
-        public CursorLocationEnum CursorLocation { get; set; } = CursorLocationEnum.adUseServer;
+        // CursorLocation and Open's cursor and lock types are objects: the code also sets them
+        // late-bound with plain numbers, which COM would have coerced to the enums.
+        public object CursorLocation { get; set; } = CursorLocationEnum.adUseServer;
 
         public int CacheSize { get; set; } = 1;
 
@@ -29,7 +31,7 @@ namespace ADODB
         /// With a Connection and SQL text, runs the query there and holds its fields and rows;
         /// with neither, opens the fields appended so far as an empty recordset to add rows to.
         /// </summary>
-        public void Open(object Source, object ActiveConnection, CursorTypeEnum CursorType, LockTypeEnum LockType, int Options)
+        public void Open(object Source, object ActiveConnection, object CursorType, object LockType, int Options)
         {
             Rows.Clear();
             Position = 0;

@@ -1,12 +1,11 @@
 using System;
 using System.Collections.Generic;
-using SQL_Planner.SQL_Tokens;
 using SQL_Planner.Interfaces;
 using SQL_Planner.SQL_Patterns;
 using SQL_Planner.SQL_Token_Types.Keywords;
 using SQL_Planner.SQL_Token_Types.Unknown;
 using SQL_Planner.SQL_Token_Types.Literals;
-using Utilities;
+using static SQL_Planner.Utilities;
 using SQL_Planner.SQL_Patterns.DatabasePatterns;
 
 namespace SQL_Planner

@@ -1150,13 +1150,13 @@ namespace SQL_Planner.SQL_Execution
                     ExecuteNonQuery("DELETE from [" + table + "]");
             }
 
-            Type t = System.Type.GetTypeFromProgID("ADODB.Connection");
+            Type t = typeof(ADODB.Connection);
             object conn = Activator.CreateInstance(t);
             object[] args1 = new object[] {_workerADODBConnStr};
             t.InvokeMember("ConnectionString", BindingFlags.SetProperty, null, conn, args1);
             t.InvokeMember("Open", BindingFlags.InvokeMethod, null, conn, null);
 
-            Type t2 = System.Type.GetTypeFromProgID("ADODB.Recordset");
+            Type t2 = typeof(ADODB.Recordset);
             object rs = Activator.CreateInstance(t2);
             // The value 2 is set by number here. OpenAndFillRS sets the client cursor location
             // explicitly on the destination recordset.

@@ -2,9 +2,7 @@ using System;
 using System.Collections.Generic;
 using SQL_Planner.Interfaces;
 using SQL_Planner.SQL_Token_Types.Unknown;
-using Evdavia.UNISQL.SQL_Token_Types.Symbols;
 using SQL_Planner.SQL_Token_Types.Literals;
-using Evdavia.UNISQL.SQL_Token_Types.Punctuation;
 
 namespace SQL_Planner.SQL_Patterns.DatabasePatterns
 {

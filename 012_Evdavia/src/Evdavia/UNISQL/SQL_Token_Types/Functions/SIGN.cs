@@ -1,0 +1,46 @@
+using SQL_Planner;
+using SQL_Planner.Interfaces;
+
+namespace Evdavia.UNISQL.SQL_Token_Types.Functions
+{
+    /// <summary>
+    /// The function name SIGN, eaten only when "(" follows it; the bracket stays for its own eater.
+    /// </summary>
+    public class SIGN : ISQLEater, IFunction1Arg, IFunction
+    {
+        public EatResult TryEat(string SQLDinner)
+        {
+            EatResult res = new EatResult();
+            res.Eater = this;
+            res.AteSomething = false;
+            res.AtePortion = "";
+            if (SQLDinner.Length >= 5 && string.Compare(SQLDinner.Substring(0, 5), "SIGN(", true) == 0)
+            {
+                res.AteSomething = true;
+                res.AtePortion = SQLDinner.Substring(0, 4);
+            }
+            AtePortion = res.AtePortion;
+            AteResult = res;
+            return res;
+        }
+
+        private EatResult _eResult;
+        public EatResult AteResult
+        {
+            get { return _eResult; }
+            set { _eResult = value; }
+        }
+
+        private string _atePortion;
+        public string AtePortion
+        {
+            get { return _atePortion; }
+            set { _atePortion = value; }
+        }
+
+        public override string ToString()
+        {
+            return "SIGN";
+        }
+    }
+}

@@ -1,0 +1,46 @@
+using SQL_Planner;
+using SQL_Planner.Interfaces;
+
+namespace SQL_Planner.SQL_Token_Types.Keywords
+{
+    /// <summary>
+    /// The keyword JOIN, eaten only when whitespace follows it.
+    /// </summary>
+    public class JOIN : ISQLEater, IKeyword
+    {
+        public EatResult TryEat(string SQLDinner)
+        {
+            EatResult res = new EatResult();
+            res.Eater = this;
+            res.AteSomething = false;
+            res.AtePortion = "";
+            if (Utilities.IsBeginMatchAndFollowedByWhiteSpace("JOIN", SQLDinner))
+            {
+                res.AteSomething = true;
+                res.AtePortion = SQLDinner.Substring(0, 4);
+            }
+            AtePortion = res.AtePortion;
+            AteResult = res;
+            return res;
+        }
+
+        private EatResult _eResult;
+        public EatResult AteResult
+        {
+            get { return _eResult; }
+            set { _eResult = value; }
+        }
+
+        private string _atePortion;
+        public string AtePortion
+        {
+            get { return _atePortion; }
+            set { _atePortion = value; }
+        }
+
+        public override string ToString()
+        {
+            return "JOIN";
+        }
+    }
+}

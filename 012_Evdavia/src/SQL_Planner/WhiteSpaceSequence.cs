@@ -1,0 +1,55 @@
+using SQL_Planner;
+using SQL_Planner.Interfaces;
+
+namespace SQL_Planner
+{
+    /// <summary>
+    /// A run of white space; the scanners merge WhiteSpace tokens into one of these.
+    /// </summary>
+    public class WhiteSpaceSequence : ISQLEater
+    {
+        private static int LeadingWhiteSpace(string s)
+        {
+            int i = 0;
+            while (i < s.Length && char.IsWhiteSpace(s[i]))
+                i++;
+            return i;
+        }
+
+        public EatResult TryEat(string SQLDinner)
+        {
+            EatResult res = new EatResult();
+            res.Eater = this;
+            res.AteSomething = false;
+            res.AtePortion = "";
+            int length = LeadingWhiteSpace(SQLDinner);
+            if (length > 0)
+            {
+                res.AteSomething = true;
+                res.AtePortion = SQLDinner.Substring(0, length);
+            }
+            AtePortion = res.AtePortion;
+            AteResult = res;
+            return res;
+        }
+
+        private EatResult _eResult;
+        public EatResult AteResult
+        {
+            get { return _eResult; }
+            set { _eResult = value; }
+        }
+
+        private string _atePortion;
+        public string AtePortion
+        {
+            get { return _atePortion; }
+            set { _atePortion = value; }
+        }
+
+        public override string ToString()
+        {
+            return AtePortion;
+        }
+    }
+}
