@@ -117,7 +117,7 @@ Public Class frmRangeSelector
         oContainer.Left = oExtender.Width
     End Sub
 
-    Private Sub moBook_SheetSelectionChange1(ByVal Sh As Object, ByVal Target As Microsoft.Office.Interop.Excel.Range)
+    Private Sub moBook_SheetSelectionChange1(ByVal Sh As Object, ByVal Target As Microsoft.Office.Interop.Excel.Range) Handles moBook.SheetSelectionChange
         Dim mblnContainsSpaces As Boolean
         Dim mstrRangeAddress As String
         Dim mstrRangeAddressFriendly As String
