@@ -50,16 +50,20 @@ public class PlannerTests
         Assert.Equal(new[] { "cu.Name", "od.Amount", "cu.Code", "od.CustCode" }, q.FieldsInvolved.Select(f => f.TableName + "." + f.FieldName));
         Assert.Equal("SELECT \"cu\".\"Name\", \"od\".\"Amount\" FROM \"Customers\" AS \"cu\" INNER JOIN \"Orders\" AS \"od\" ON \"cu\".\"Code\" = \"od\".\"CustCode\""
             + " WHERE (\"od\".\"Amount\" > 10 OR \"od\".\"Amount\" < 2) AND \"cu\".\"Name\" LIKE 'A%' ORDER BY \"cu\".\"Name\", \"od\".\"Amount\" DESC", SQLExecuter.Render(q, null, false));
+        // For databases that take joins only as ODBC escapes.
+        Assert.Contains(" FROM {oj \"Customers\" AS \"cu\" INNER JOIN \"Orders\" AS \"od\" ON \"cu\".\"Code\" = \"od\".\"CustCode\"} WHERE ", SQLExecuter.Render(q, null, true));
     }
 
     [Fact]
     public void RewritesCaseAccessFunctionsGroupByAndHaving()
     {
-        SELECTQuery q = SQLExecuter.Parse("SELECT DISTINCT CASE WHEN od.Amount > 100 THEN 'big' ELSE 'small' END AS Size, UCASE(od.Kind), MID(od.Kind, 1, 2), CDATE(od.Placed), COUNT(*) "
+        SELECTQuery q = SQLExecuter.Parse("SELECT DISTINCT TOP 3 CASE WHEN od.Amount > 100 THEN 'big' ELSE 'small' END AS Size, od.Amount + 1 AS Plus, UCASE(od.Kind), MID(od.Kind, 1, 2), CDATE(od.Placed), COUNT(*) "
             + "FROM Orders od GROUP BY od.Kind HAVING COUNT(*) > 1");
-        Assert.IsType<CASEStatement>(q.SELECT.Items[1]);
+        Assert.Equal(3, q.SELECT.TOP.N);
         Assert.NotNull(q.SELECT.DISTINCT);
-        Assert.Equal("SELECT DISTINCT CASE WHEN \"od\".\"Amount\" > 100 THEN 'big' ELSE 'small' END AS \"Size\", UPPER(\"od\".\"Kind\"), SUBSTRING(\"od\".\"Kind\", 1, 2), "
+        Assert.IsType<CASEStatement>(q.SELECT.Items[2]);
+        Assert.Equal("Plus", Assert.IsType<MathExpression>(q.SELECT.Items[3]).Alias);
+        Assert.Equal("SELECT DISTINCT TOP 3 CASE WHEN \"od\".\"Amount\" > 100 THEN 'big' ELSE 'small' END AS \"Size\", \"od\".\"Amount\" + 1 AS \"Plus\", UPPER(\"od\".\"Kind\"), SUBSTRING(\"od\".\"Kind\", 1, 2), "
             + "CONVERT(DATETIME, \"od\".\"Placed\"), COUNT(*) FROM \"Orders\" AS \"od\" GROUP BY \"od\".\"Kind\" HAVING COUNT(*) > 1", SQLExecuter.Render(q, null, false));
 
         // Access date literals stay as they are for the database, and become ODBC escapes for the worker.
@@ -127,10 +131,10 @@ public class PlannerTests
         Assert.Equal("Cog", rs.Fields["Name"].Value);
         Assert.Null(rs.Fields["OrderNo"].Value);
 
-        // The same through the worker as a DataTable, every row in order.
+        // Through the worker as a DataTable; TOP and ORDER BY run there.
         exec.ReturnADODBRecordset = false;
-        var dt = (DataTable)exec.Execute("SELECT cu.Name, od.OrderNo, od.Amount FROM Customers cu LEFT JOIN Orders AS od ON cu.Code = od.CustCode ORDER BY cu.Name, od.OrderNo DESC");
-        Assert.Equal(new[] { "Acme 2 20", "Acme 1 10.5", "Bolt 3 7", "Cog  " }, dt.Rows.Cast<DataRow>().Select(r => r[0] + " " + r[1] + " " + r[2]));
+        var dt = (DataTable)exec.Execute("SELECT TOP 3 cu.Name, od.OrderNo, od.Amount FROM Customers cu LEFT JOIN Orders AS od ON cu.Code = od.CustCode ORDER BY od.OrderNo, cu.Name");
+        Assert.Equal(new[] { "Cog  ", "Acme 1 10.5", "Acme 2 20" }, dt.Rows.Cast<DataRow>().Select(r => r[0] + " " + r[1] + " " + r[2]));
     }
 
     [Fact]
