@@ -367,12 +367,12 @@ namespace Evdavia.NET.ReportTreeInterfaces
             if (String.IsNullOrEmpty(path))
                 return path;
 
-            // A trailing backslash is added so names can be appended directly, e.g. "c:\trees"
-            // becomes "c:\trees\".
+            // A trailing folder separator is added so names can be appended directly, e.g.
+            // "c:\trees" becomes "c:\trees\" (on Unix "/trees" becomes "/trees/").
             string sRetVal = path;
-            if (sRetVal.EndsWith("\\") == false)
+            if (sRetVal.EndsWith(Path.DirectorySeparatorChar.ToString()) == false)
             {
-                sRetVal += "\\";
+                sRetVal += Path.DirectorySeparatorChar;
             }
             return sRetVal;
         }

@@ -8,7 +8,7 @@ namespace Evdavia.NET.ReportingTrees
     public abstract class SupportingFunctions
        {
            /// <summary>
-           /// Checks a path for characters from Path.GetInvalidFileNameChars, treating backslash as
+           /// Checks a path for characters from Path.GetInvalidFileNameChars, treating backslash (and the folder separator) as
            /// a separator; Uri throws if Value is not an absolute path or URI.
            /// </summary>
            public static bool ContainsIllegalFileNameChars(string Value)
@@ -19,6 +19,10 @@ namespace Evdavia.NET.ReportingTrees
                    foreach (char FileNameChar in System.IO.Path.GetInvalidFileNameChars())
                       {
                       InvalidFileNameChar = FileNameChar;
+                          if (InvalidFileNameChar == System.IO.Path.DirectorySeparatorChar)
+                          {
+                              continue;
+                          }
                           switch (InvalidFileNameChar)
                           {
                               case '\\':
@@ -47,8 +51,8 @@ namespace Evdavia.NET.ReportingTrees
                           }
                       }
                    // A non-UNC path passes only if it starts with a drive letter and colon, e.g.
-                   // "C:\Reports\a.xls" gives false.
-                   if (Char.IsLetter(Value[0]) && Value[1] == ':')
+                   // "C:\Reports\a.xls" gives false, or (where '/' separates folders) with '/'.
+                   if ((Char.IsLetter(Value[0]) && Value[1] == ':') || (System.IO.Path.DirectorySeparatorChar == '/' && Value[0] == '/'))
                    {
                        return false;
                    }
