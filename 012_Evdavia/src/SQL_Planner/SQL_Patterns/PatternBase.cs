@@ -137,7 +137,7 @@ namespace SQL_Planner.SQL_Patterns
         /// <summary>
         /// A value that may stand as an operand or function argument.
         /// </summary>
-        public static bool IsOperand(object o)
+        protected static bool IsOperand(object o)
         {
             return o is IArgument || o is IValue || o is IOperand || o is UNKOWNWord
                 || o is Evdavia.UNISQL.SQL_Token_Types.Database.STAR

@@ -9,7 +9,7 @@ namespace SQL_Planner.SQL_Patterns.AGGREGATEPatterns
     {
         public IArgument Argument
         {
-            get { return (IArgument)Arguments[0]; }
+            get { return Arguments[0] as IArgument; }
         }
 
         protected override bool IsFunction(object token)
