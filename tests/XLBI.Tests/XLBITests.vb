@@ -57,6 +57,25 @@ Public Class XLBITests
     End Sub
 
     <Fact>
+    Public Sub RowsUsedByTheReportLayoutsOfTheirRowSetAreFound()
+        Dim book = NewBook()
+        Dim rs = New RowSetManager(book).GetNewRowSet("Income")
+        Dim sales As New RowSetDataRow("Sales", "4???", RowSetDataRow.DataLinkTypes.rule, "")
+        Dim costs As New RowSetDataRow("Costs", "5???", RowSetDataRow.DataLinkTypes.rule, "")
+        rs.AddRow(sales)
+        rs.AddRow(costs)
+        rs.SaveToWorkbook(book)
+        Dim report = "<report id=""" & ReportDefinition.BASE_ID & "|{0}"" name=""{0}""><customgrouporder><item id=""" & costs.ID & """ type=""spacer"" />" &
+                     "<item id=""" & sales.ID & """ type=""normal"" /></customgrouporder><verticalgroupbycolumns><column name=""{1}"" /></verticalgroupbycolumns></report>"
+        book.CustomXMLParts.Add(String.Format(report, "P&amp;L", "Income"))
+        book.CustomXMLParts.Add(String.Format(report, "Other", "Expenses"))
+
+        Dim loaded = New RowSetManager(book).GetExistingRowset("Income")
+        Assert.Equal({"P&L"}, loaded.GetReportLayoutsUsingRow(loaded.Rows(0)))
+        Assert.False(loaded.IsRowUsedInAnyReport(loaded.Rows(1)))
+    End Sub
+
+    <Fact>
     Public Sub CalculationRowsAreParsedAndBadCalculationsRefused()
         Dim rs = New RowSetManager(NewBook()).GetNewRowSet("Income")
         rs.AddRow(New RowSetTextRow("Heading") With {.RowCode = "H"})
