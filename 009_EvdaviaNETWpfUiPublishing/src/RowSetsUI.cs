@@ -8,7 +8,6 @@ using System.Windows.Media;
 
 using System.Windows.Data;
 
-using ALXLBISDK;
 
 
 
@@ -257,6 +256,7 @@ namespace Evdavia.NET.WpfUi.Publishing
             btnRemove.Click += new System.Windows.RoutedEventHandler(btnRemove_Click);
             lstDirectives.MouseDoubleClick += new MouseButtonEventHandler(lstDirectives_MouseDoubleClick);
             lstDirectivesInUse.SelectionChanged += new SelectionChangedEventHandler(lstDirectivesInUse_SelectionChanged);
+            Loaded += new System.Windows.RoutedEventHandler(setupDistRptUnit_Loaded);
 
             DataSource.LoadDirectives(_workbook, _distPath);
             DataSource.LoadWorksheets(_workbook);

@@ -4,9 +4,7 @@ using System.Windows.Controls;
 using Microsoft.Office.Interop.Excel;
 using Evdavia.NET.Publishing;
 using System.Windows.Controls.Primitives;
-using Evdavia.NET.Publishing.Events;
 using Evdavia.NET.Publishing.Interfaces;
-using Evdavia.NET.Publishing.Processing;
 
 namespace Evdavia.NET.WpfUi.Publishing
 {
