@@ -90,5 +90,7 @@ namespace ADODB
 
     public enum CursorTypeEnum { adOpenStatic = 3 }
 
-    public enum LockTypeEnum { adLockOptimistic = 3 }
+    public enum LockTypeEnum { adLockReadOnly = 1, adLockOptimistic = 3 }
+
+    public enum CommandTypeEnum { adCmdText = 1 }
 }

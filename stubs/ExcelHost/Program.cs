@@ -13,12 +13,14 @@ namespace ExcelHost
     {
         private const string Usage =
             "ExcelHost [--addin <assembly> [--start <Namespace.Type.Method>]] [--set <Sheet!A1>=<value or =formula>] [--get <Sheet!A1>]\n" +
-            "          [--run <macro>] [--saveas <file>] [--nosave] <workbook.xlsx>...\n" +
-            "  Actions (--set, --get, --run) run in the order given, on the active workbook; a workbook that does not exist is made new.";
+            "          [--run <macro>] [--eval <formula>] [--saveas <file>] [--nosave] <workbook.xlsx>...\n" +
+            "  Actions (--set, --get, --run, --eval) run in the order given, on the active workbook; a workbook that does not exist is made new.\n" +
+            "  --eval works out a formula as a cell would (a worksheet function that the add-in registered, with its arguments).";
 
         public static int Main(string[] args)
         {
             var app = new Application();
+            AppDomain.CurrentDomain.SetData("Excel.Application", app); // the running Excel, as add-ins find it
             var actions = new List<KeyValuePair<string, string>>();
             var books = new List<string>();
             string addin = null, start = null, saveAs = null;
@@ -32,7 +34,7 @@ namespace ExcelHost
                     case "--start": start = value(); break;
                     case "--saveas": saveAs = value(); break;
                     case "--nosave": save = false; break;
-                    case "--set": case "--get": case "--run": actions.Add(new KeyValuePair<string, string>(args[i], value())); break;
+                    case "--set": case "--get": case "--run": case "--eval": actions.Add(new KeyValuePair<string, string>(args[i], value())); break;
                     default:
                         if (args[i].StartsWith("--")) { Console.Error.WriteLine(Usage); return 2; }
                         books.Add(Path.GetFullPath(args[i]));
@@ -77,6 +79,9 @@ namespace ExcelHost
         {
             var assembly = Assembly.LoadFrom(Path.GetFullPath(path));
             Console.WriteLine("loaded " + assembly.FullName);
+            // An Excel-DNA add-in: its loader registers the add-in's commands and functions first.
+            if (assembly.GetReferencedAssemblies().Any(a => a.Name == "ExcelDna.Integration"))
+                Assembly.LoadFrom(Path.Combine(Path.GetDirectoryName(assembly.Location), "ExcelDna.Integration.dll")).GetType("ExcelDna.Integration.ExcelIntegration").GetMethod("RegisterAddIn").Invoke(null, new object[] { assembly });
             if (start == null) return;
             int dot = start.LastIndexOf('.');
             var type = assembly.GetType(start.Substring(0, dot), true, true);
@@ -93,6 +98,7 @@ namespace ExcelHost
         {
             var wb = app.ActiveWorkbook ?? throw new InvalidOperationException("no workbook is open");
             if (kind == "--run") { Console.WriteLine("ran " + what + ": " + app.Run(what)); return; }
+            if (kind == "--eval") { Console.WriteLine(what + " -> " + Show(app.Evaluate(what))); return; }
             int eq = kind == "--set" ? what.IndexOf('=') : what.Length;
             var address = what.Substring(0, eq);
             int bang = address.LastIndexOf('!');
@@ -115,6 +121,8 @@ namespace ExcelHost
                     }
             return cells;
         }
+
+        private static string Show(object value) => value is Array a ? "{" + string.Join(";", a.Cast<object>()) + "}" : Convert.ToString(value);
 
         private static string Show(Dictionary<string, string> cells, string key) => cells.TryGetValue(key, out var v) ? "'" + v + "'" : "(empty)";
     }

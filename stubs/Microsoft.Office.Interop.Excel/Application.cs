@@ -6,7 +6,7 @@ using System.Runtime.InteropServices;
 namespace Microsoft.Office.Interop.Excel
 {
     [ProgId("Excel.Application")]
-    public class Application
+    public partial class Application
     {
         internal int BookCounter;
 

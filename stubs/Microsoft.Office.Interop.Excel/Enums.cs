@@ -8,6 +8,10 @@ namespace Microsoft.Office.Interop.Excel
         xlWebArchive = 45,
         xlOpenXMLWorkbook = 51,
         xlOpenXMLWorkbookMacroEnabled = 52,
+        xlExcel12 = 50,
+        xlOpenXMLTemplateMacroEnabled = 53,
+        xlOpenXMLTemplate = 54,
+        xlOpenXMLAddIn = 55,
         xlExcel8 = 56,
         xlWorkbookDefault = 51
     }
@@ -28,4 +32,14 @@ namespace Microsoft.Office.Interop.Excel
     public enum XlHtmlType { xlHtmlStatic = 0 }
 
     public enum XlSheetVisibility { xlSheetVisible = -1, xlSheetHidden = 0, xlSheetVeryHidden = 2 }
+
+    public enum XlApplicationInternational { xlDecimalSeparator = 3, xlListSeparator = 5 }
+
+    public enum XlListObjectSourceType { xlSrcRange = 1 }
+
+    public enum XlYesNoGuess { xlGuess = 0, xlYes = 1, xlNo = 2 }
+
+    public enum XlLineStyle { xlContinuous = 1 }
+
+    public enum XlBorderWeight { xlThin = 2 }
 }

@@ -6,7 +6,7 @@ using System.Text.RegularExpressions;
 
 namespace Microsoft.Office.Interop.Excel
 {
-    public class Range : IEnumerable
+    public partial class Range : IEnumerable
     {
         private readonly Worksheet sheet;
         private char by; // 'c' for Columns, 'r' for Rows: what Item(n) and Count count
@@ -38,6 +38,7 @@ namespace Microsoft.Office.Interop.Excel
         public void Select()
         {
             sheet.Activate();
+            sheet.Selection = this;
             sheet.Parent.OnSheetSelectionChange(sheet, this);
         }
 

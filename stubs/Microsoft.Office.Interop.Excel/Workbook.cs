@@ -45,7 +45,9 @@ namespace Microsoft.Office.Interop.Excel
             var wb = new Workbook(app, System.IO.Path.GetFileName(full)) { FilePath = full };
             XlsxFile.Load(wb, full);
             wb.FileFormat = full.EndsWith(".xlsm", StringComparison.OrdinalIgnoreCase) ? XlFileFormat.xlOpenXMLWorkbookMacroEnabled : XlFileFormat.xlOpenXMLWorkbook;
-            return Adopt(wb);
+            Adopt(wb);
+            app.OnWorkbookOpen(wb);
+            return wb;
         }
 
         internal Workbook Adopt(Workbook wb)
@@ -71,7 +73,7 @@ namespace Microsoft.Office.Interop.Excel
         public object this[object Index] => ((Workbook)this).Worksheets[Index];
     }
 
-    public class Workbook : WorkbookLateBound
+    public partial class Workbook : WorkbookLateBound
     {
         internal readonly List<Worksheet> SheetList = new List<Worksheet>();
         internal string FilePath;
@@ -114,7 +116,12 @@ namespace Microsoft.Office.Interop.Excel
             internal set => active = value;
         }
 
-        public void Activate() => Application.ActiveWorkbook = this;
+        public void Activate()
+        {
+            bool changed = Application.ActiveWorkbook != this;
+            Application.ActiveWorkbook = this;
+            if (changed) Application.OnWorkbookActivate(this);
+        }
 
         public void Save() => SaveAs(FilePath ?? System.IO.Path.GetFullPath(Name + ".xlsx"), FileFormat);
 
@@ -133,6 +140,7 @@ namespace Microsoft.Office.Interop.Excel
 
         public void Close(object SaveChanges = null, object Filename = null, object RouteWorkbook = null)
         {
+            if (Application.OnWorkbookBeforeClose(this)) return;
             if (Arg.Given(SaveChanges) && Convert.ToBoolean(SaveChanges))
             {
                 if (Arg.Given(Filename)) SaveAs(Filename); else Save();

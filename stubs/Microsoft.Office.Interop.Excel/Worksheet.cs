@@ -95,7 +95,7 @@ namespace Microsoft.Office.Interop.Excel
         public new Range this[object RowIndex, object ColumnIndex] => ((Worksheet)this).Cells[RowIndex, ColumnIndex];
     }
 
-    public class Worksheet : WorksheetLateBound
+    public partial class Worksheet : WorksheetLateBound
     {
         public const int MaxRows = 1048576, MaxColumns = 16384;
         internal readonly Dictionary<long, Cell> Cells_ = new Dictionary<long, Cell>();
@@ -139,8 +139,10 @@ namespace Microsoft.Office.Interop.Excel
 
         public void Activate()
         {
+            bool changed = Parent.ActiveSheet != this;
             Parent.ActiveSheet = this;
             Parent.Activate();
+            if (changed) Application.OnSheetActivate(this);
         }
 
         /// <summary>With no place given, copies this sheet into a new workbook that becomes the active one.</summary>
