@@ -80,7 +80,7 @@ Friend Class AccountSetManager
 	''' </summary>
 	Public Function GetAccountSet(ByVal accountSetName As String) As GLAccountSet
 		Dim accset As GLAccountSet = Nothing
-		For Each lset In Me.AccountSets
+		For Each lset As GLAccountSet In Me.AccountSets
 			If String.Compare(lset.AccountSetName, accountSetName, True) = 0 Then
 				accset = lset
 				Exit For
@@ -94,7 +94,7 @@ Friend Class AccountSetManager
 	End Function
 
 	Private Function DoesAccountSetExistOnFile(ByVal accountSetName As String) As Boolean
-		For Each lset In Me.AccountSets
+		For Each lset As GLAccountSet In Me.AccountSets
 			If String.Compare(lset.AccountSetName, accountSetName, True) = 0 Then
 				Return System.IO.File.Exists(GetAccountSetFullFilePath(lset))
 			End If
@@ -107,7 +107,7 @@ Friend Class AccountSetManager
 	''' </summary>
 	Public Function DoesAccountSetExist(ByVal accountSetName As String) As Boolean
 		Dim accsetExists As Boolean = False
-		For Each lset In Me.AccountSets
+		For Each lset As GLAccountSet In Me.AccountSets
 			If String.Compare(lset.AccountSetName, accountSetName, True) = 0 Then
 				accsetExists = DoesAccountSetExistOnFile(accountSetName)
 			End If

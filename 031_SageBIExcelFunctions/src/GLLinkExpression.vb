@@ -66,7 +66,7 @@ Public Class GLLinkExpression
                 Throw New Exception(StringResourceTable.GetStringByResourceID("ERR_PARSE_GLLINK_INVALIDCHARACTER"))
             Else
                 Throw New Exception(StringResourceTable.GetStringByResourceID("ERR_PARSE_GLLINK_INVALIDGENERAL", _
-                    {LinkText, ParseResult.ToString.ToLower, ParseErrorPosition}))
+                    {LinkText, ParseResult.ToString.ToLower, ParseErrorPosition.ToString}))
             End If
         End If
     End Sub

@@ -26,7 +26,7 @@ Partial Class IntelligenceReportingTreeView
         Me.cmdBack = New System.Windows.Forms.Button()
         Me.lblTreeName = New System.Windows.Forms.Label()
         Me.lblFinancialsHeading = New System.Windows.Forms.Label()
-        Me.mettvwReportingTree = New Sage.BI.ExcelFunctions.MetroStyleTreeView()
+        Me.mettvwReportingTree = New Global.Sage.BI.ExcelFunctions.MetroStyleTreeView()
         Me.SuspendLayout()
         '
         'cmdBack

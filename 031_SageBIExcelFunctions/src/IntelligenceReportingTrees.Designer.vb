@@ -23,7 +23,7 @@ Partial Class IntelligenceReportingTrees
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.lblNoTrees = New System.Windows.Forms.Label()
-        Me.metlstReportingTrees = New Sage.BI.ExcelFunctions.MetroStyleList()
+        Me.metlstReportingTrees = New Global.Sage.BI.ExcelFunctions.MetroStyleList()
         Me.SuspendLayout()
         '
         'lblNoTrees

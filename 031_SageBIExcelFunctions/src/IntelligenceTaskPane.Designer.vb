@@ -27,12 +27,12 @@ Imports System.ComponentModel
         Me.lblFunctionsHeading = New System.Windows.Forms.Label()
         Me.lblAccountSetsHeading = New System.Windows.Forms.Label()
         Me.cmdManageAccountSets = New System.Windows.Forms.Button()
-        Me.metpgbProgress = New Sage.BI.ExcelFunctions.MetroStyleProgressPanel()
-        Me.metcboCompanies = New Sage.BI.ExcelFunctions.MetroStyleDropDownPicker()
-        Me.metlstFunctions = New Sage.BI.ExcelFunctions.MetroStyleList()
-        Me.metlstLists = New Sage.BI.ExcelFunctions.MetroStyleList()
-        Me.metlstLayouts = New Sage.BI.ExcelFunctions.MetroStyleList()
-        Me.meterrError = New Sage.BI.ExcelFunctions.MetroStyleErrorPanel()
+        Me.metpgbProgress = New Global.Sage.BI.ExcelFunctions.MetroStyleProgressPanel()
+        Me.metcboCompanies = New Global.Sage.BI.ExcelFunctions.MetroStyleDropDownPicker()
+        Me.metlstFunctions = New Global.Sage.BI.ExcelFunctions.MetroStyleList()
+        Me.metlstLists = New Global.Sage.BI.ExcelFunctions.MetroStyleList()
+        Me.metlstLayouts = New Global.Sage.BI.ExcelFunctions.MetroStyleList()
+        Me.meterrError = New Global.Sage.BI.ExcelFunctions.MetroStyleErrorPanel()
         Me.SuspendLayout()
         '
         'lblIntelligenceHeading
@@ -227,10 +227,10 @@ Imports System.ComponentModel
     Friend WithEvents lblFunctionsHeading As System.Windows.Forms.Label
     Friend WithEvents lblAccountSetsHeading As System.Windows.Forms.Label
     Friend WithEvents cmdManageAccountSets As System.Windows.Forms.Button
-    Friend WithEvents metlstLists As Sage.BI.ExcelFunctions.MetroStyleList
-    Friend WithEvents metlstLayouts As Sage.BI.ExcelFunctions.MetroStyleList
-    Friend WithEvents metlstFunctions As Sage.BI.ExcelFunctions.MetroStyleList
-    Friend WithEvents metcboCompanies As Sage.BI.ExcelFunctions.MetroStyleDropDownPicker
-    Friend WithEvents metpgbProgress As Sage.BI.ExcelFunctions.MetroStyleProgressPanel
-    Friend WithEvents meterrError As Sage.BI.ExcelFunctions.MetroStyleErrorPanel
+    Friend WithEvents metlstLists As Global.Sage.BI.ExcelFunctions.MetroStyleList
+    Friend WithEvents metlstLayouts As Global.Sage.BI.ExcelFunctions.MetroStyleList
+    Friend WithEvents metlstFunctions As Global.Sage.BI.ExcelFunctions.MetroStyleList
+    Friend WithEvents metcboCompanies As Global.Sage.BI.ExcelFunctions.MetroStyleDropDownPicker
+    Friend WithEvents metpgbProgress As Global.Sage.BI.ExcelFunctions.MetroStyleProgressPanel
+    Friend WithEvents meterrError As Global.Sage.BI.ExcelFunctions.MetroStyleErrorPanel
 End Class

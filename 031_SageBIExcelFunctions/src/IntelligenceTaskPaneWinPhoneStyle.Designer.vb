@@ -32,15 +32,15 @@ Partial Class IntelligenceTaskPaneWinPhoneStyle
         Me.cmdManageTrees = New System.Windows.Forms.Button()
         Me.cmdManageLayouts = New System.Windows.Forms.Button()
         Me.lblFinancialsHeading = New System.Windows.Forms.Label()
-        Me.metcboCompanies = New Sage.BI.ExcelFunctions.MetroStyleDropDownPicker()
-        Me.meterrError = New Sage.BI.ExcelFunctions.MetroStyleErrorPanel()
-        Me.metnotMissingAccounts = New Sage.BI.ExcelFunctions.MetroStyleNotificationPanel()
-        Me.ReportingTrees = New Sage.BI.ExcelFunctions.IntelligenceReportingTrees()
-        Me.Functions = New Sage.BI.ExcelFunctions.IntelligenceFunctions()
-        Me.Lists = New Sage.BI.ExcelFunctions.IntelligenceLists()
-        Me.Layouts = New Sage.BI.ExcelFunctions.IntelligenceLayouts()
-        Me.metpgbProgress = New Sage.BI.ExcelFunctions.MetroStyleProgressPanel()
-        Me.metddlMissingAccountsQueryType = New Sage.BI.ExcelFunctions.MetroStyleDropDownPicker()
+        Me.metcboCompanies = New Global.Sage.BI.ExcelFunctions.MetroStyleDropDownPicker()
+        Me.meterrError = New Global.Sage.BI.ExcelFunctions.MetroStyleErrorPanel()
+        Me.metnotMissingAccounts = New Global.Sage.BI.ExcelFunctions.MetroStyleNotificationPanel()
+        Me.ReportingTrees = New Global.Sage.BI.ExcelFunctions.IntelligenceReportingTrees()
+        Me.Functions = New Global.Sage.BI.ExcelFunctions.IntelligenceFunctions()
+        Me.Lists = New Global.Sage.BI.ExcelFunctions.IntelligenceLists()
+        Me.Layouts = New Global.Sage.BI.ExcelFunctions.IntelligenceLayouts()
+        Me.metpgbProgress = New Global.Sage.BI.ExcelFunctions.MetroStyleProgressPanel()
+        Me.metddlMissingAccountsQueryType = New Global.Sage.BI.ExcelFunctions.MetroStyleDropDownPicker()
         Me.lblMissingAccountsHeading = New System.Windows.Forms.Label()
         Me.cmdCurrentSheet = New System.Windows.Forms.Button()
         Me.cmdAllSheets = New System.Windows.Forms.Button()
@@ -336,7 +336,7 @@ Partial Class IntelligenceTaskPaneWinPhoneStyle
         Me.PerformLayout()
 
     End Sub
-    Friend WithEvents metcboCompanies As Sage.BI.ExcelFunctions.MetroStyleDropDownPicker
+    Friend WithEvents metcboCompanies As Global.Sage.BI.ExcelFunctions.MetroStyleDropDownPicker
     Friend WithEvents lblLayoutsTab As System.Windows.Forms.Label
     Friend WithEvents lblListsTab As System.Windows.Forms.Label
     Friend WithEvents lblFunctionsTab As System.Windows.Forms.Label
@@ -344,18 +344,18 @@ Partial Class IntelligenceTaskPaneWinPhoneStyle
     Friend WithEvents lblToolsTab As System.Windows.Forms.Label
     Friend WithEvents lblEllipsisTab As System.Windows.Forms.Label
     Friend WithEvents lbEllipsisListBox As System.Windows.Forms.ListBox
-    Friend WithEvents Layouts As Sage.BI.ExcelFunctions.IntelligenceLayouts
-    Friend WithEvents Lists As Sage.BI.ExcelFunctions.IntelligenceLists
-    Friend WithEvents Functions As Sage.BI.ExcelFunctions.IntelligenceFunctions
-    Friend WithEvents ReportingTrees As Sage.BI.ExcelFunctions.IntelligenceReportingTrees
-    Friend WithEvents meterrError As Sage.BI.ExcelFunctions.MetroStyleErrorPanel
-    Friend WithEvents metpgbProgress As Sage.BI.ExcelFunctions.MetroStyleProgressPanel
-    Friend WithEvents metnotMissingAccounts As Sage.BI.ExcelFunctions.MetroStyleNotificationPanel
+    Friend WithEvents Layouts As Global.Sage.BI.ExcelFunctions.IntelligenceLayouts
+    Friend WithEvents Lists As Global.Sage.BI.ExcelFunctions.IntelligenceLists
+    Friend WithEvents Functions As Global.Sage.BI.ExcelFunctions.IntelligenceFunctions
+    Friend WithEvents ReportingTrees As Global.Sage.BI.ExcelFunctions.IntelligenceReportingTrees
+    Friend WithEvents meterrError As Global.Sage.BI.ExcelFunctions.MetroStyleErrorPanel
+    Friend WithEvents metpgbProgress As Global.Sage.BI.ExcelFunctions.MetroStyleProgressPanel
+    Friend WithEvents metnotMissingAccounts As Global.Sage.BI.ExcelFunctions.MetroStyleNotificationPanel
     Friend WithEvents cmdManageTrees As System.Windows.Forms.Button
     Friend WithEvents cmdManageLayouts As System.Windows.Forms.Button
     Friend WithEvents lblFinancialsHeading As System.Windows.Forms.Label
     Friend WithEvents lblMissingAccountsHeading As System.Windows.Forms.Label
-    Friend WithEvents metddlMissingAccountsQueryType As Sage.BI.ExcelFunctions.MetroStyleDropDownPicker
+    Friend WithEvents metddlMissingAccountsQueryType As Global.Sage.BI.ExcelFunctions.MetroStyleDropDownPicker
     Friend WithEvents cmdCurrentSheet As System.Windows.Forms.Button
     Friend WithEvents cmdAllSheets As System.Windows.Forms.Button
 End Class

@@ -26,7 +26,7 @@ Friend Class IntelligenceTaskPaneWinPhoneStyle
     ''' </summary>
     Private _llRemoved As New LinkedList(Of Label)
 
-    Private _reporttreecontrollers As New List(Of UI.ReportingTreeUIController)
+    Private _reporttreecontrollers As New List(Of Object)
     Private _treetabcvisiblewidth As Integer
 
     ''' <summary>
@@ -1133,18 +1133,21 @@ Friend Class IntelligenceTaskPaneWinPhoneStyle
         Try
 
             'REFACTORED: 06/22/2015
-            Dim reporttreectrl As UI.ReportingTreeUIController = Nothing
-            reporttreectrl = New UI.ReportingTreeUIController(
-                  excelApplication:=mobjXL,
-                  treesFolder:=mstrReportingTreeFilesPath, publishingDirectivesFolder:=mstrPublishingDirectiveFilesPath,
-                  companies:=ThisAddIn.CurrentWBMemStore.Companies, groupsTree:=(ThisAddIn.CurrentWBMemStore.Config.ReportingTrees.Type = Evdavia.NET.ReportingTrees.ReportingTreeConfig.ReportingTreeType.dimensional),
-                  treeConfigInstance:=ThisAddIn.CurrentWorkbookRDAReportingTreeConfigType,
-                  rptDB:=ThisAddIn.CurrentWBMemStore.ReportDB)
+            ' The UI assembly (Sage.BI.ExcelFunctions.UI) builds on this one, so its controller is made by name from beside it:
+            ' (excelApplication, treesFolder, publishingDirectivesFolder, companies, groupsTree, treeConfigInstance, rptDB).
+            Dim reporttreectrl As Object = Nothing
+            reporttreectrl = Activator.CreateInstance(Reflection.Assembly.LoadFrom(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(ThisAddIn).Assembly.Location), "SageBIExcelFunctionsUI.dll")).GetType("Sage.BI.ExcelFunctions.UI.ReportingTreeUIController", True),
+                  mobjXL,
+                  mstrReportingTreeFilesPath, mstrPublishingDirectiveFilesPath,
+                  ThisAddIn.CurrentWBMemStore.Companies, (ThisAddIn.CurrentWBMemStore.Config.ReportingTrees.Type = ReportingTreeConfig.ReportingTreeType.dimensional),
+                  ThisAddIn.CurrentWorkbookRDAReportingTreeConfigType,
+                  ThisAddIn.CurrentWBMemStore.ReportDB)
 
             reporttreectrl.SetAccounts(ThisAddIn.CurrentWBMemStore.Accounts)
             reporttreectrl.ShowManagerUI()
 
-            AddHandler reporttreectrl.TreesChanged, AddressOf ReportTreesChangedHandler
+            Dim evtTreesChanged As Reflection.EventInfo = reporttreectrl.GetType().GetEvent("TreesChanged")
+            evtTreesChanged.AddEventHandler(reporttreectrl, [Delegate].CreateDelegate(evtTreesChanged.EventHandlerType, Me, "ReportTreesChangedHandler"))
             _reporttreecontrollers.Add(reporttreectrl)
 
         Catch ex As Exception
@@ -1271,7 +1274,7 @@ Friend Class IntelligenceTaskPaneWinPhoneStyle
 
     End Sub
 
-    Private Sub IntelligenceTaskPaneWinPhoneStyle_MouseUp(sender As Object, e As MouseEventArgs)
+    Private Sub IntelligenceTaskPaneWinPhoneStyle_MouseUp(sender As Object, e As MouseEventArgs) Handles Me.MouseUp
 
     End Sub
 

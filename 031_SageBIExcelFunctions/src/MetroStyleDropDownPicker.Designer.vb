@@ -22,7 +22,7 @@ Partial Class MetroStyleDropDownPicker
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.pnlSelected = New Sage.BI.ExcelFunctions.MetroStylePanel()
+        Me.pnlSelected = New Global.Sage.BI.ExcelFunctions.MetroStylePanel()
         Me.lblSelectedText = New System.Windows.Forms.Label()
         Me.pnlSelected.SuspendLayout()
         Me.SuspendLayout()
@@ -66,7 +66,7 @@ Partial Class MetroStyleDropDownPicker
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents pnlSelected As Sage.BI.ExcelFunctions.MetroStylePanel
+    Friend WithEvents pnlSelected As Global.Sage.BI.ExcelFunctions.MetroStylePanel
     Friend WithEvents lblSelectedText As System.Windows.Forms.Label
 
 End Class

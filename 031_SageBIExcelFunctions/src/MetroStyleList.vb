@@ -180,7 +180,7 @@ Friend Class MetroStyleList
     ''' <summary>
     ''' The thumb moves to the clicked Y, clamped so the whole thumb stays inside pnlScrollBar.
     ''' </summary>
-    Private Sub pnlScrollBar_MouseDown(sender As Object, e As MouseEventArgs)
+    Private Sub pnlScrollBar_MouseDown(sender As Object, e As MouseEventArgs) Handles pnlScrollBar.MouseDown
         Dim clickLocation As Point = e.Location
         If clickLocation.Y >= 0 And clickLocation.Y + VerticalScrollBar1.Height <= Me.pnlScrollBar.Height Then
             VerticalScrollBar1.Top = clickLocation.Y

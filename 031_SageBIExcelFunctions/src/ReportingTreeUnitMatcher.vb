@@ -145,7 +145,7 @@ Friend Class ReportingTreeUnitMatcher
         GetAccountsMatchingReportingUnit = New List(Of Account)
         Dim units As List(Of Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity) = GetAllReportingTreeEntities(unit)
         Dim isAccountMatch As Boolean = False
-        Dim db As Sage.BI.Data.MemoryDB.Database = FinancialReportingBase.ReportDB
+        Dim db As Global.Sage.BI.Data.MemoryDB.Database = FinancialReportingBase.ReportDB
         If unit.MatchRule Is Nothing Then
             Return GetAccountsMatchingReportingUnit
         End If
@@ -221,7 +221,7 @@ Friend Class ReportingTreeUnitMatcher
                                                                                              ByVal companyColumn As String, _
                                                                                              ByVal keyColumn As String, _
                                                                                              ByVal valueColumn As String) As Integer()
-        Dim db As Sage.BI.Data.MemoryDB.Database = FinancialReportingBase.ReportDB
+        Dim db As Global.Sage.BI.Data.MemoryDB.Database = FinancialReportingBase.ReportDB
         Dim units As List(Of Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity) = GetAllReportingTreeEntities(unit)
         Dim rowNums As New System.Collections.Generic.List(Of Integer)
         Dim whereCriteria As New List(Of String)

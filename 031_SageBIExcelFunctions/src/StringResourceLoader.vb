@@ -4,6 +4,7 @@ Imports Microsoft.VisualBasic.FileIO
 ''' Reads key,value pairs from a CSV resource file, one pair per line.
 ''' </summary>
 Friend Class StringResourceLoader
+    Implements IStringResourceLoader
 
     ''' <summary>
     ''' Splits one line on commas outside double quotes. Inside quotes, a doubled quote yields
@@ -66,7 +67,7 @@ Friend Class StringResourceLoader
         Return csvLineParts
     End Function
 
-    Public Function GetStringsFromCSVResourceFile(ByVal resourceCSVFile As String) As List(Of KeyValuePair(Of String, String))
+    Public Function GetStringsFromCSVResourceFile(ByVal resourceCSVFile As String) As List(Of KeyValuePair(Of String, String)) Implements IStringResourceLoader.GetStringsFromCSVResourceFile
         Dim listKeyValuePairs As New List(Of KeyValuePair(Of String, String))
         ' A missing or empty file gives an empty list, which Load turns into an empty table.
         If IO.File.Exists(resourceCSVFile) Then

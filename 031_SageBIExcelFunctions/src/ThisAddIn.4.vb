@@ -86,6 +86,7 @@ Partial Public Class ThisAddIn
 
 
             SetCurrentWBMemStore(workbook)
+            SetCurrentWBAccSetManager(workbook)
 
             If Not IsSageExcelFunctionsWorkbook(workbook) Then
                 If _currwbrdaconfigfilepath IsNot Nothing Then

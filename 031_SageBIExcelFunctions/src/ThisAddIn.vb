@@ -55,6 +55,42 @@ Partial Public Class ThisAddIn
     Private Shared _MemoryReclaimed As Boolean
 
     ''' <summary>
+    ''' Excel-DNA calls this when Excel loads the add-in: the language map, the plug-ins' functions (X.dll beside
+    ''' X.rdaconfig), the memory monitor, the server the other add-in calls, Excel's events and, where Excel shows
+    ''' all workbooks in one window (before Excel 2013), the one task pane.
+    ''' </summary>
+    Public Sub AutoOpen() _
+               Implements IExcelAddIn.AutoOpen
+        _app = CType(ExcelDnaUtil.Application, EXCEL.Application)
+        mblnExcelUsingSDI = GetExcelVersion(_app) >= 15
+        SetupLanguageMap()
+        SetDefaultLanguage()
+        LoadReportingAssembliesAndTheirConfigurations()
+        MemoryMonitor.Initialise()
+        Try
+            IPCServer.EnsureServerStarted()
+        Catch ex As PlatformNotSupportedException
+            ' Message-mode pipes are Windows only: the other add-in can't reach this one, the rest runs.
+            Trace(ex.Message)
+        End Try
+        AddHandler _app.WorkbookOpen, AddressOf WorkbookOpened
+        AddHandler _app.WorkbookActivate, Sub(wb As EXCEL.Workbook) WorkbookActivated(wb)
+        AddHandler _app.SheetActivate, Sub(sh As Object) SheetActivated(TryCast(sh, EXCEL.Worksheet))
+        AddHandler _app.WorkbookBeforeClose, AddressOf WorkbookBeforeClose
+        AddHandler _app.SheetCalculate, Sub(sh As Object) SheetCalculated(TryCast(sh, EXCEL.Worksheet))
+        AddHandler _app.WindowResize, AddressOf ExcelWindowResize
+        AddHandler _app.SheetBeforeRightClick, Sub(sh As Object, target As EXCEL.Range, ByRef cancel As Boolean) Sheet_BeforeRightClick(target, cancel)
+        AddHandler _scrollBarTimer.Tick, AddressOf scrollBarTimer_Tick
+        If Not mblnExcelUsingSDI Then
+            SetupTaskPaneForExcelMDIMode()
+        End If
+    End Sub
+
+    Private Shared Sub SheetActivated(ByVal sheet As EXCEL.Worksheet)
+        _currsheet = sheet
+    End Sub
+
+    ''' <summary>
     ''' IExcelAddIn requires this; Excel-DNA calls it when the add-in is removed.
     ''' </summary>
     Public Sub AutoClose() _

@@ -605,7 +605,7 @@ Public NotInheritable Class PastelFunctions
          OpeningBalance += ReportDB.SELECT.SUM(balancecolumn). _
                       FROM("Actuals_Fin").WHERE.COLUMN("GLAccountNumber").IN(FinancialReportingBase.GetMatchingAccountKeysArray(gllinkoperand, currentcompany, ReportTreeUnitPath, GetAttributesArray(FinancialCategory, ReportingCategory))).AND. _
                       COLUMN("FiscalYear").IN(years).AND. _
-                      COLUMN("FiscalPeriod").In(1).AND. _
+                      COLUMN("FiscalPeriod").In({1}).AND. _
                       COLUMN("CompanyName").EqualsTo(currentcompany).Execute.Rows(0).Values(0)
       Next
 
