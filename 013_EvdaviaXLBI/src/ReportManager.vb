@@ -52,6 +52,65 @@ Public Class ReportDefinition
     Public Property CustomGroupOrderItems As ReportGroupOrderItem()
     <XmlArray("verticalgroupbycolumns"), XmlArrayItem("column")>
     Public Property VerticalGroupByColumns As ColumnBase()
+    <XmlArray("leftcolumns"), XmlArrayItem("column")>
+    Public Property LeftColumns As ReportColumn() = {}
+    <XmlArray("measurecolumns"), XmlArrayItem("column")>
+    Public Property MeasureColumns As ReportColumn() = {}
+    <XmlElement("horizontalgroupbycolumn")>
+    Public Property HorizontalGroupByColumn As ReportColumn
+    <XmlArray("horizontalgroupbyvalues"), XmlArrayItem("value")>
+    Public Property HorizontalGroupByValues As String()
+    <XmlArray("horizontalgroupbydisplayvalues"), XmlArrayItem("value")>
+    Public Property HorizontalGroupByDisplayValues As String()
+    <XmlElement("pagefield")>
+    Public Property PageField As ReportColumn
+    <XmlAttribute("reportheading")>
+    Public Property ReportHeading As String
+    <XmlAttribute("subtotalsatbottom")>
+    Public Property SubtotalsAtBottom As Boolean
+    <XmlAttribute("showdetailrows")>
+    Public Property ShowDetailRows As Boolean
+    <XmlAttribute("defaultmeasurecolsnumberformat")>
+    Public Property DefaultMeasureColsNumberFormat As String
+    <XmlElement("groupdatablockstyle")>
+    Public Property GroupDataBlockStyle As New StyleInfo
+
+    ''' <summary>
+    ''' Takes on the stored report of that name (see ReportManager.GetExistingReport).
+    ''' </summary>
+    Public Sub LoadFromWorkbook(workbook As Object, reportName As String)
+        Dim objStored As ReportDefinition = New ReportManager(workbook).GetExistingReport(reportName)
+        If objStored Is Nothing Then Throw New Exception(String.Format(LangResource.GetResValue("ERR_REPORT_NOT_IN_WORKBOOK", "The report layout '{0}' is not in this workbook."), reportName))
+        For Each objProperty In GetType(ReportDefinition).GetProperties()
+            If objProperty.CanWrite Then objProperty.SetValue(Me, objProperty.GetValue(objStored))
+        Next
+    End Sub
+
+    Public Sub AddCustomGroupOrderItem(item As ReportGroupOrderItem)
+        Dim lst As New List(Of ReportGroupOrderItem)
+        If CustomGroupOrderItems IsNot Nothing Then lst.AddRange(CustomGroupOrderItems)
+        lst.Add(item)
+        CustomGroupOrderItems = lst.ToArray
+    End Sub
+End Class
+
+''' <summary>
+''' A column of a report layout: Name is the column set column it shows; Width "0" hides it.
+''' </summary>
+Public Class ReportColumn
+    Public Enum ReportColumnType
+        Dimension = 1
+        Spacer = 2
+    End Enum
+
+    <XmlAttribute("name")>
+    Public Property Name As String
+    <XmlAttribute("width")>
+    Public Property Width As String = ""
+    <XmlAttribute("type")>
+    Public Property Type As ReportColumnType = ReportColumnType.Dimension
+    <XmlAttribute("customnumberformat")>
+    Public Property CustomNumberFormat As String
 End Class
 
 Public Class ReportParameter
@@ -72,10 +131,20 @@ Public Class ReportGroupOrderItem
     <XmlAttribute("id")>
     Public Property ID As String
     <XmlAttribute("type")>
-    Public Property Type As ReportGroupType
+    Public Property Type As ReportGroupType = ReportGroupType.normal
+    <XmlAttribute("name")>
+    Public Property Name As String
+    <XmlAttribute("customnumberformat")>
+    Public Property CustomNumberFormat As String
 End Class
 
 Public Class ColumnBase
     <XmlAttribute("name")>
     Public Property Name As String
+    <XmlAttribute("aliasname")>
+    Public Property AliasName As String
+    <XmlAttribute("designdisplayname")>
+    Public Property DesignDisplayName As String
+    <XmlAttribute("designdisplaynamecalc")>
+    Public Property DesignDisplayNameCalc As String
 End Class

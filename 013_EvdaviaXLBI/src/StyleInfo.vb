@@ -2,11 +2,13 @@ Imports System.Xml.Serialization
 
 ''' <summary>
 ''' A cell style as text: Font and Border hold "key:value;" entries (e.g. "Name:Arial;Size:10",
-''' "TOPWEIGHT:THICK"), BackColor is "#RRGGBB".
+''' "TOPWEIGHT:THICK"), Color (of the text) and BackColor are "#RRGGBB".
 ''' </summary>
 Public Class StyleInfo
     <XmlAttribute("font")>
     Public Property Font As String
+    <XmlAttribute("color")>
+    Public Property Color As String
     <XmlAttribute("backcolor")>
     Public Property BackColor As String
     <XmlAttribute("border")>
