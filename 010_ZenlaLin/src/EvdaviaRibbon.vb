@@ -696,7 +696,7 @@ Partial Public Class EvdaviaRibbon
                         ' Only a direct subclass of Integration.Excel.Base qualifies. A class that
                         ' derives from another subclass of Base has a different BaseType and is
                         ' passed over.
-                        If ty.BaseType IsNot GetType(Evdavia.NET.Integration.Excel.Base) Then
+                        If ty.BaseType IsNot GetType(Global.Evdavia.NET.Integration.Excel.Base) Then
                             Continue For
                         Else
                             If Not hasExcelConfig Then
@@ -721,7 +721,7 @@ Partial Public Class EvdaviaRibbon
     Public Sub LoadExcelIntegrationLibrary(ByVal AssemblyName As String,
                                            ByVal IntegrationClassName As String)
         Dim myAssembly As System.Reflection.Assembly = System.Reflection.Assembly.LoadFile(AssemblyName)
-        Dim bridge As Evdavia.NET.Integration.Interfaces.IExcelIntegrator
+        Dim bridge As Global.Evdavia.NET.Integration.Interfaces.IExcelIntegrator
         bridge = myAssembly.CreateInstance(IntegrationClassName)
         If bridge Is Nothing Then Throw New Exception("Could not load " &
                                                       IntegrationClassName &
@@ -761,7 +761,7 @@ Partial Public Class EvdaviaRibbon
         If Globals.ThisAddIn.ExcelBridges.Count = 0 Then
             Return True
         Else
-            For Each bridge As Evdavia.NET.Integration.Interfaces.IExcelIntegrator In Globals.ThisAddIn.ExcelBridges
+            For Each bridge As Global.Evdavia.NET.Integration.Interfaces.IExcelIntegrator In Globals.ThisAddIn.ExcelBridges
                 If bridge.RibbonUI.ShowBITools Then
                     blnBIToolsVisibility = True
                     Exit For
@@ -926,7 +926,7 @@ Partial Public Class EvdaviaRibbon
     ''' 1-based while the row and column indexes here are 0-based, so item (0, 2) lands in row 1,
     ''' column 3, which is C1. Row 1 is bolded only when FirstRowHeadings is True.
     ''' </summary>
-    Private Sub loadDataIntoExcel(ByRef sheetData As Evdavia.NET.Integration.Interfaces.IExcelSheet)
+    Private Sub loadDataIntoExcel(ByRef sheetData As Global.Evdavia.NET.Integration.Interfaces.IExcelSheet)
         If Not sheetData Is Nothing Then
             Dim normWS As Microsoft.Office.Interop.Excel.Worksheet
             normWS = CType(Globals.ThisAddIn.Application.ActiveWorkbook.Worksheets.Add(), Microsoft.Office.Interop.Excel.Worksheet)
@@ -957,7 +957,7 @@ Partial Public Class EvdaviaRibbon
 
     End Sub
 
-    Private Sub bridge_GetDataComplete(ByVal SheetData As Evdavia.NET.Integration.Interfaces.IExcelSheet)
+    Private Sub bridge_GetDataComplete(ByVal SheetData As Global.Evdavia.NET.Integration.Interfaces.IExcelSheet)
         Try
 
         Catch ex As Exception

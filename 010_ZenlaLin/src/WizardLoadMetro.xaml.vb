@@ -42,7 +42,7 @@ Partial Public Class WizardLoadMetro
     Private Sub ShowLayoutManager()
         ' The list reads layouts from the workbook that is active at this moment. It does not
         ' follow later workbook switches.
-        manageL = New Evdavia.NET.WpfUi.Publishing.ucManageLayouts(Globals.ThisAddIn.Application.ActiveWorkbook)
+        manageL = New Global.Evdavia.NET.WpfUi.Publishing.ucManageLayouts(Globals.ThisAddIn.Application.ActiveWorkbook)
         manageL.HorizontalAlignment = System.Windows.HorizontalAlignment.Stretch
         manageL.VerticalAlignment = System.Windows.VerticalAlignment.Stretch
         gridLayouts.Children.Add(manageL)

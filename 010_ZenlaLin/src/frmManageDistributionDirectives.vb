@@ -61,7 +61,7 @@ Public Class frmManageDistributionDirectives
         End Try
     End Sub
 
-    Private ucManageDistDirectives As Evdavia.NET.WpfUi.Publishing.ucManageDistDirectives
+    Private ucManageDistDirectives As Global.Evdavia.NET.WpfUi.Publishing.ucManageDistDirectives
     ''' <summary>
     ''' This is called on load and again after every delete or rename. Each call discards the
     ''' previous control and builds a new one from the directive folder, so handlers attach only to
@@ -69,7 +69,7 @@ Public Class frmManageDistributionDirectives
     ''' </summary>
     Private Sub SetUpucManageDistDirectives()
         PublishingDirectives1.gridMain.Children.Clear()
-        ucManageDistDirectives = New Evdavia.NET.WpfUi.Publishing.ucManageDistDirectives(Globals.ThisAddIn.Application.ActiveWorkbook, GetPublishingDirectivePath())
+        ucManageDistDirectives = New Global.Evdavia.NET.WpfUi.Publishing.ucManageDistDirectives(Globals.ThisAddIn.Application.ActiveWorkbook, GetPublishingDirectivePath())
         ucManageDistDirectives.SetButtonTemplates(PublishingDirectives1.btnOK.Template, PublishingDirectives1.btnOK.Foreground)
         PublishingDirectives1.gridMain.Children.Add(ucManageDistDirectives)
         ucManageDistDirectives.HorizontalAlignment = Windows.HorizontalAlignment.Stretch
@@ -103,7 +103,7 @@ Public Class frmManageDistributionDirectives
                 Dim newInstruction As String = frmGetName.InputValue
 
                 'SIR 27 & 25 do not allow to make file names with illegal chars.
-                If Evdavia.NET.ReportingTrees.SupportingFunctions.ContainsIllegalFileNameChars2(newInstruction) = True Then
+                If Global.Evdavia.NET.ReportingTrees.SupportingFunctions.ContainsIllegalFileNameChars2(newInstruction) = True Then
                     AppErrorHandler(String.Format(GetResValue("FILE_ILLGL_CHR_FRMMANAGEDISTRIBUTIONDIRECTIVES_UCADD_CLICK", "The filename {0} contains illegal characters"), newInstruction))
                     Exit Sub
                 End If
@@ -126,7 +126,7 @@ Public Class frmManageDistributionDirectives
 
     Private Sub ucEdit_Click(ByVal sender As Object, ByVal e As EventArgs)
         Try
-            Dim selectedItem As Evdavia.NET.WpfUi.Publishing.DistMeta = ucManageDistDirectives.SelectedDirective
+            Dim selectedItem As Global.Evdavia.NET.WpfUi.Publishing.DistMeta = ucManageDistDirectives.SelectedDirective
             If Not selectedItem Is Nothing Then
                 Me.Hide()
                 ' Excel is made visible before the directive opens for editing. This form closes
@@ -143,10 +143,10 @@ Public Class frmManageDistributionDirectives
 
     Private Sub ucDelete_Click(ByVal sender As Object, ByVal e As EventArgs)
         Try
-            Dim selectedItem As Evdavia.NET.WpfUi.Publishing.DistMeta = ucManageDistDirectives.SelectedDirective
+            Dim selectedItem As Global.Evdavia.NET.WpfUi.Publishing.DistMeta = ucManageDistDirectives.SelectedDirective
             If Not selectedItem Is Nothing Then
                 If MsgBox(GetResValue("SURE_DLT_DIST_INSTR_FRMMANAGEDISTRIBUTIONDIRECTIVES_UCDELETE_CLICK", "Are you sure you want to delete this Distribution Instruction?"), MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, GetResValue("DLT_DIST_INSTR_FRMMANAGEDISTRIBUTIONDIRECTIVES_UCDELETE_CLICK", "Delete Distribution Instruction")) = MsgBoxResult.Yes Then
-                    Dim pubDirManager As Evdavia.NET.Publishing.PublishingDirectivesManager = New Evdavia.NET.Publishing.PublishingDirectivesManager(GetPublishingDirectivePath())
+                    Dim pubDirManager As Global.Evdavia.NET.Publishing.PublishingDirectivesManager = New Global.Evdavia.NET.Publishing.PublishingDirectivesManager(GetPublishingDirectivePath())
                     ' The file is deleted first, then references to its name are removed from
                     ' reporting trees and from the workbook, and then the list is rebuilt.
                     pubDirManager.DeleteDirective(selectedItem.Name)
@@ -163,7 +163,7 @@ Public Class frmManageDistributionDirectives
     Private Sub ucRename_Click(ByVal sender As Object, ByVal e As EventArgs)
         Try
 
-            Dim selectedItem As Evdavia.NET.WpfUi.Publishing.DistMeta = ucManageDistDirectives.SelectedDirective
+            Dim selectedItem As Global.Evdavia.NET.WpfUi.Publishing.DistMeta = ucManageDistDirectives.SelectedDirective
             If selectedItem Is Nothing Then Exit Sub
             Dim frmGetName As New frmInputString(GetResValue("NEW_INTR_NAME_FRMMANAGEDISTRIBUTIONDIRECTIVES_UCRENAME_CLICK", "Enter new instruction name"), selectedItem.Name)
             frmGetName.ShowDialog()
@@ -173,13 +173,13 @@ Public Class frmManageDistributionDirectives
                 If Not selectedItem Is Nothing Then
                     Dim oldName = selectedItem.Name
 
-                    Dim pubDirManager As Evdavia.NET.Publishing.PublishingDirectivesManager = New Evdavia.NET.Publishing.PublishingDirectivesManager(GetPublishingDirectivePath())
+                    Dim pubDirManager As Global.Evdavia.NET.Publishing.PublishingDirectivesManager = New Global.Evdavia.NET.Publishing.PublishingDirectivesManager(GetPublishingDirectivePath())
 
                     ' The new name is checked before RenameDirective, so a rejected name leaves
                     ' the file untouched.
                     Dim newInstructionName As String = frmGetName.InputValue
                     'SIR 27 & 25 do not allow to make file names with illegal chars.
-                    If Evdavia.NET.ReportingTrees.SupportingFunctions.ContainsIllegalFileNameChars2(newInstructionName) = True Then
+                    If Global.Evdavia.NET.ReportingTrees.SupportingFunctions.ContainsIllegalFileNameChars2(newInstructionName) = True Then
                         AppErrorHandler(String.Format(GetResValue("FILE_ILLGL_CHR_FRMMANAGEDISTRIBUTIONDIRECTIVES_UCRENAME_CLICK", "The filename {0} contains illegal characters"), newInstructionName))
                         Exit Sub
                     End If

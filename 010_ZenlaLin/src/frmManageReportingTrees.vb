@@ -75,10 +75,10 @@ Public Class frmManageReportingTrees
         Return retVal
     End Function
 
-    Private ucManageTrees As Evdavia.NET.WpfUi.Publishing.ucManageTrees
+    Private ucManageTrees As Global.Evdavia.NET.WpfUi.Publishing.ucManageTrees
     Private Sub SetUpucManageTrees()
         PublishingDirectives1.gridMain.Children.Clear()
-        ucManageTrees = New Evdavia.NET.WpfUi.Publishing.ucManageTrees(Globals.ThisAddIn.Application.ActiveWorkbook, GetReportingTreesPath())
+        ucManageTrees = New Global.Evdavia.NET.WpfUi.Publishing.ucManageTrees(Globals.ThisAddIn.Application.ActiveWorkbook, GetReportingTreesPath())
         ucManageTrees.SetButtonTemplates(PublishingDirectives1.btnOK.Template, PublishingDirectives1.btnOK.Foreground)
         PublishingDirectives1.gridMain.Children.Add(ucManageTrees)
         ucManageTrees.HorizontalAlignment = Windows.HorizontalAlignment.Stretch
@@ -125,7 +125,7 @@ Public Class frmManageReportingTrees
 
     Private Sub ucEdit_Click(ByVal sender As Object, ByVal e As EventArgs)
         Try
-            Dim selectedItem As Evdavia.NET.WpfUi.Publishing.TreeMeta = ucManageTrees.SelectedReportingTree
+            Dim selectedItem As Global.Evdavia.NET.WpfUi.Publishing.TreeMeta = ucManageTrees.SelectedReportingTree
             If Not selectedItem Is Nothing Then
                 Me.Hide()
                 Globals.ThisAddIn.Application.Visible = True
@@ -140,7 +140,7 @@ Public Class frmManageReportingTrees
 
     Private Sub ucDelete_Click(ByVal sender As Object, ByVal e As EventArgs)
         Try
-            Dim selectedItem As Evdavia.NET.WpfUi.Publishing.TreeMeta = ucManageTrees.SelectedReportingTree
+            Dim selectedItem As Global.Evdavia.NET.WpfUi.Publishing.TreeMeta = ucManageTrees.SelectedReportingTree
             If Not selectedItem Is Nothing Then
                 If MsgBox(GetResValue("SURE_DEL_REP_TREE_FRMMANAGEREPORTINGTREES_UCDELETE_CLICK", "Are you sure you want to delete this Reporting Tree?"), MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, GetResValue("DEL_REP_TREE1_FRMMANAGEREPORTINGTREES_UCDELETE_CLICK", "Delete Reporting Tree")) = MsgBoxResult.Yes Then
 
@@ -188,7 +188,7 @@ Public Class frmManageReportingTrees
                     AssertNoInvalidFileNameChars(newName)
 
                     If Not newName = String.Empty Then
-                        Dim originalTree As Evdavia.NET.WpfUi.Publishing.TreeMeta = ucManageTrees.SelectedReportingTree
+                        Dim originalTree As Global.Evdavia.NET.WpfUi.Publishing.TreeMeta = ucManageTrees.SelectedReportingTree
                         Dim newReportingTreePath As String = GetReportingTreesPath() & newName & ".tre"
                         If System.IO.File.Exists(newReportingTreePath) = False Then
 
@@ -198,11 +198,11 @@ Public Class frmManageReportingTrees
                             System.IO.File.Copy(originalTree.TreePath, newReportingTreePath)
                             System.IO.File.Delete(originalTree.TreePath)
 
-                            Dim oRptTree As New Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity(newReportingTreePath)
+                            Dim oRptTree As New Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity(newReportingTreePath)
                             oRptTree.Name = newName
 
                             If Not oRptTree.Children Is Nothing Then
-                                For Each rptChild As Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity In oRptTree.Children
+                                For Each rptChild As Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity In oRptTree.Children
                                     ' The comparison uses the old ID, so it has to run before
                                     ' oRptTree.ID is changed below. Only the immediate Children
                                     ' are checked.
@@ -238,12 +238,12 @@ Public Class frmManageReportingTrees
 
                     AssertNoInvalidFileNameChars(newName)
 
-                    Dim originalTree As Evdavia.NET.WpfUi.Publishing.TreeMeta = ucManageTrees.SelectedReportingTree
+                    Dim originalTree As Global.Evdavia.NET.WpfUi.Publishing.TreeMeta = ucManageTrees.SelectedReportingTree
                     Dim newReportingTreePath As String = GetReportingTreesPath() & newName & ".tre"
                     If System.IO.File.Exists(newReportingTreePath) = False Then
                         System.IO.File.Copy(originalTree.TreePath, newReportingTreePath)
 
-                        Dim oRptTree As New Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity(newReportingTreePath)
+                        Dim oRptTree As New Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity(newReportingTreePath)
                         oRptTree.Name = newName
                         ' A duplicate gets only a new Name. Its ID and the children's ParentID
                         ' values stay as in the source tree.

@@ -1,11 +1,11 @@
 Public Class frmProgress
 
-    Dim WithEvents _publisher As Evdavia.NET.PublishingEngine.Publisher
+    Dim WithEvents _publisher As Global.Evdavia.NET.PublishingEngine.Publisher
 
     Dim WithEvents _statustracker As ProgressStatus
 
-    Public WriteOnly Property PublisherObject As Evdavia.NET.PublishingEngine.Publisher
-        Set(ByVal value As Evdavia.NET.PublishingEngine.Publisher)
+    Public WriteOnly Property PublisherObject As Global.Evdavia.NET.PublishingEngine.Publisher
+        Set(ByVal value As Global.Evdavia.NET.PublishingEngine.Publisher)
             _publisher = value
             prgMarque.Enabled = True
         End Set

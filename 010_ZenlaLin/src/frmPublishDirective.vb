@@ -9,7 +9,7 @@ Public Class frmPublishDirective
 
     Dim WithEvents rangeSel As RangeSelector
 
-    Private ucPublishDirective As Evdavia.NET.WpfUi.Publishing.ucPublishingDirective
+    Private ucPublishDirective As Global.Evdavia.NET.WpfUi.Publishing.ucPublishingDirective
 
     Private mblnCreateNew As Boolean
     Private mstrPublishFileName As String 'What publish file should we open?

@@ -103,7 +103,7 @@ Public Class frmReportTreeCreateOrModify
 			strFilePath = modReportingTrees.GetPublishingDirectivePath
 		End If
 
-		Dim objReportTreeMgr As New Evdavia.NET.ReportTreeInterfaces.ReportTreeManager(strFilePath)
+		Dim objReportTreeMgr As New Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeManager(strFilePath)
 
 		' The folder path is stripped from each entry, so the list and SelectedTree show only the
 		' remainder. With path P and entry P & "Sales", the item is "Sales".

@@ -109,7 +109,7 @@ Public Module modPublishing
         Try
             ' Args must be {Publisher, List(Of Object) of worksheets}, the array
             ' DistributeReports(workbook) passes to Start.
-            Dim Publisher As Evdavia.NET.PublishingEngine.Publisher = Args(0)
+            Dim Publisher As Global.Evdavia.NET.PublishingEngine.Publisher = Args(0)
             Dim publishingList As List(Of Object) = Args(1)
             Publisher.Publish(publishingList)
 

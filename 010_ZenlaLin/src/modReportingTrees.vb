@@ -4,7 +4,7 @@
 ''' </summary>
 Module modReportingTrees
 
-    Private ucReportTreeSelections As Evdavia.NET.WinUI.ReportingTrees.ucReportingTree
+    Private ucReportTreeSelections As Global.Evdavia.NET.WinUI.ReportingTrees.ucReportingTree
     Private Enum eDesignerObjectType
         eReportTree = 1
         ePublishingDirect
@@ -133,9 +133,9 @@ Module modReportingTrees
     ''' The tree comes from GetReportingTreeManager, so this also works when the workbook has no
     ''' metadata folder. Returns Nothing on cancel.
     ''' </summary>
-    Public Function GetUserSelectedReportTreeUnit(ByVal TreenameOnly As String) As Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity
+    Public Function GetUserSelectedReportTreeUnit(ByVal TreenameOnly As String) As Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity
 
-        Dim Unit2Return As Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity = GetReportingTreeManager().GetExistingReportingTree(TreenameOnly)
+        Dim Unit2Return As Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity = GetReportingTreeManager().GetExistingReportingTree(TreenameOnly)
         With New frmSelectReportingTreeUnit(Unit2Return)
             .ShowDialog()
             If .DialogResult = DialogResult.OK Then
@@ -244,11 +244,11 @@ Module modReportingTrees
         Dim ReturnValue As String = ""
         If ObjectType = eDesignerObjectType.eReportTree Then
             Path = GetReportingTreesPath()
-            Dim rtm As Evdavia.NET.ReportTreeInterfaces.ReportTreeManager = New Evdavia.NET.ReportTreeInterfaces.ReportTreeManager(Path)
+            Dim rtm As Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeManager = New Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeManager(Path)
             AvailableTrees = rtm.TreeList
         ElseIf ObjectType = eDesignerObjectType.ePublishingDirect Then
             Path = GetPublishingDirectivePath()
-            Dim pdm As Evdavia.NET.Publishing.PublishingDirectivesManager = New Evdavia.NET.Publishing.PublishingDirectivesManager(Path)
+            Dim pdm As Global.Evdavia.NET.Publishing.PublishingDirectivesManager = New Global.Evdavia.NET.Publishing.PublishingDirectivesManager(Path)
             AvailableTrees = pdm.FileList
         End If
 
@@ -281,17 +281,17 @@ Module modReportingTrees
     ''' the info from the add-in defaults and saves it. Exceptions other than
     ''' NoXMLReportInfoException propagate.
     ''' </summary>
-    Public Function GetReportTreeInfo(ByRef ExcelApp As Object) As Evdavia.XLBI.ReportTreeInfo
+    Public Function GetReportTreeInfo(ByRef ExcelApp As Object) As Global.Evdavia.XLBI.ReportTreeInfo
 
         Dim XMLError As Boolean = False
-        Dim ReportTreeInfo As Evdavia.XLBI.ReportTreeInfo
+        Dim ReportTreeInfo As Global.Evdavia.XLBI.ReportTreeInfo
         Dim oWb As Microsoft.Office.Interop.Excel.Workbook = DirectCast(ExcelApp.ActiveWorkbook, Microsoft.Office.Interop.Excel.Workbook)
 
 
         Try
             'First try to load ReportTreeInfo from Workbook
 
-            ReportTreeInfo = New Evdavia.XLBI.ReportTreeInfo(oWb)
+            ReportTreeInfo = New Global.Evdavia.XLBI.ReportTreeInfo(oWb)
             If ReportTreeInfo Is Nothing Then
                 XMLError = True
             Else
@@ -305,13 +305,13 @@ Module modReportingTrees
                     XMLError = False
                 End If
             End If
-        Catch ex As Evdavia.XLBI.NoXMLReportInfoException
+        Catch ex As Global.Evdavia.XLBI.NoXMLReportInfoException
             XMLError = True
         End Try
 
         'Create the ReportTree XML Info based on (optional) defaults         
         If XMLError = True Then
-            ReportTreeInfo = New Evdavia.XLBI.ReportTreeInfo(oWb, Globals.ThisAddIn.ColumnToApplyMatchRuleTo, _
+            ReportTreeInfo = New Global.Evdavia.XLBI.ReportTreeInfo(oWb, Globals.ThisAddIn.ColumnToApplyMatchRuleTo, _
                                                                      Globals.ThisAddIn.ColumnToSimpleFilterForValue, _
                                                                      Globals.ThisAddIn.OtherDisplayColumnsInDesignMode, _
                                                                      Globals.ThisAddIn.ColumnToDescribeAccount)
@@ -335,19 +335,19 @@ Module modReportingTrees
     ''' Uses the folder-based manager when the metadata path resolves, and otherwise the manager
     ''' bound to the active workbook. A missing named range never throws here.
     ''' </summary>
-    Public Function GetReportingTreeManager() As Evdavia.NET.ReportTreeInterfaces.ReportTreeManager
+    Public Function GetReportingTreeManager() As Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeManager
 
         Dim Path As String = GetReportingTreesPath2()
         If Not String.IsNullOrEmpty(Path) Then
-            Return New Evdavia.NET.ReportTreeInterfaces.ReportTreeManager(Path)
+            Return New Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeManager(Path)
         End If
-        Return New Evdavia.NET.ReportTreeInterfaces.ReportTreeManager(Globals.ThisAddIn.Application.ActiveWorkbook)
+        Return New Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeManager(Globals.ThisAddIn.Application.ActiveWorkbook)
 
     End Function
 
     Public Function GetTreeNamesList() As String()
 
-        Dim rtm As Evdavia.NET.ReportTreeInterfaces.ReportTreeManager = GetReportingTreeManager()
+        Dim rtm As Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeManager = GetReportingTreeManager()
         Return rtm.GetTreeList()
 
     End Function
@@ -357,17 +357,17 @@ Module modReportingTrees
     ''' child "Sales", unit "East" gives "COMPANY&gt;SALES&gt;EAST". An empty unit name leaves a
     ''' trailing "&gt;": "COMPANY&gt;SALES&gt;".
     ''' </summary>
-    Public Function GetReportingTreeUnitPathText(ByVal unit As Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity) As String
+    Public Function GetReportingTreeUnitPathText(ByVal unit As Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity) As String
 
         Dim Text As String = ""
-        Dim parent As Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity = CType(unit.Parent, Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity)
+        Dim parent As Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity = CType(unit.Parent, Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity)
         If Not (String.IsNullOrEmpty(unit.Name)) Then
             Text = unit.Name
         End If
 
         Do While parent IsNot Nothing
             Text = parent.Name & ">" & Text
-            parent = CType(parent.Parent, Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity)
+            parent = CType(parent.Parent, Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity)
         Loop
 
         Text = Text.ToUpper()

@@ -108,7 +108,7 @@ Module modResource
     Public Function Strings(ByVal FileName As String) As String(,)
 
         Try
-            Dim csv As New Evdavia.NET.IO.CSV()
+            Dim csv As New Global.Evdavia.NET.IO.CSV()
             Dim arr = csv.ToArray(FileName)
             csv = Nothing
             Return arr

@@ -42,4 +42,10 @@ namespace Microsoft.Office.Interop.Excel
     public enum XlLineStyle { xlContinuous = 1 }
 
     public enum XlBorderWeight { xlThin = 2 }
+
+    public enum XlPivotTableSourceType { xlDatabase = 1 }
+
+    public enum XlPivotFieldOrientation { xlPageField = 3 }
+
+    public enum XlDirection { xlDown = -4121 }
 }
