@@ -41,7 +41,7 @@ Partial Public Class RDAExcelReportRenderer
         objF.Color = "#4D4F53"
         objF.Font = "name:Segoe UI;size:10"
 
-        Dim objRV As Service.ReportVariable
+        Dim objRV As ReportVariable
         ' Global variables are listed before common ones, and matching follows this order.
         For Each objRV In mobjCS.GlobalReportVariables
             Dim objV As New Variable

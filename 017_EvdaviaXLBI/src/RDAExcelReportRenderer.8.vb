@@ -52,12 +52,12 @@ Partial Public Class RDAExcelReportRenderer
 
         For Each varitem In mobjRST.Rows
             If TypeOf varitem Is RowSetCalcRow Then
-                strFormula = CType(varitem, Sage.BI.Data.RowSetCalcRow).Calculation
+                strFormula = CType(varitem, RowSetCalcRow).Calculation
                 'strNumberFormat is incorrect for this purpose ... and should be retired
                 'this is why we are having problems with using this method for render expressions
                 'but we should not go down this track since we are already in the legacy section of the code
-                If Not CType(varitem, Sage.BI.Data.RowSetCalcRow).CustomDefaultNumberFormat Is Nothing Then
-                    blnDefaultPercent = CType(varitem, Sage.BI.Data.RowSetCalcRow).CustomDefaultNumberFormat Like "*%*"
+                If Not CType(varitem, RowSetCalcRow).CustomDefaultNumberFormat Is Nothing Then
+                    blnDefaultPercent = CType(varitem, RowSetCalcRow).CustomDefaultNumberFormat Like "*%*"
                 End If
 
 

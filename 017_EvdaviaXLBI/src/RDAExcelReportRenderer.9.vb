@@ -147,14 +147,14 @@ Partial Public Class RDAExcelReportRenderer
             mobjRST.Name = mobjRSMaster.Name
             mobjRST.ID = mobjRSMaster.ID
             For Each reportGroupOrderItem As ReportGroupOrderItem In mobjReportDef.CustomGroupOrderItems
-                If (reportGroupOrderItem.Type = ReportGroupOrderItem.ReportGroupType.RowGroupException) Then
+                If (reportGroupOrderItem.Type = ReportGroupOrderItem.ReportGroupType.spacer) Then
                     ' An exception group becomes a blank text row, added to both the row set and
                     ' the row tree so the two stay aligned.
                     mobjRST.AddRow(New RowSetTextRow(""))
                     Dim treeNode As New KeyValuePair(Of RowSetRowBase, Dictionary(Of String, String))(New RowSetTextRow(""), Nothing)
                     mobjRowTree.Nodes.Add(New TreeNode(Of KeyValuePair(Of RowSetRowBase, Dictionary(Of String, String)))(treeNode, Nothing, mobjRowTree))
 
-                ElseIf (reportGroupOrderItem.Type = ReportGroupOrderItem.ReportGroupType.SingleRow) Then
+                ElseIf (reportGroupOrderItem.Type = ReportGroupOrderItem.ReportGroupType.normal) Then
 
                     Dim isNewRow As Boolean = False
                     For Each lstObj As RowSetRowBase In afterCustomGroupRows
