@@ -293,6 +293,7 @@ namespace Microsoft.Office.Interop.Excel
     {
         public void ClearContents()
         {
+            if (areas != null) { foreach (var area in areas) area.ClearContents(); return; }
             for (int r = Row; r <= LastRow; r++)
                 for (int c = Column; c <= LastColumn; c++)
                     if (sheet.Get(r, c) != null) sheet.Put(r, c, null);
@@ -335,6 +336,7 @@ namespace Microsoft.Office.Interop.Excel
         public object Size { get; set; } = 11.0;
         public object Color { get; set; } = 0;
         public object Bold { get; set; } = false;
+        public object Italic { get; set; } = false;
     }
 
     public class Interior

@@ -2,6 +2,7 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
+using System.Linq;
 using System.Text.RegularExpressions;
 
 namespace Microsoft.Office.Interop.Excel
@@ -48,6 +49,7 @@ namespace Microsoft.Office.Interop.Excel
             get
             {
                 int r, c;
+                if (by != 0 && !Arg.Given(ColumnIndex) && RowIndex is string rows) return RangeAddress.Parse(sheet, rows);
                 if (by != 0 && !Arg.Given(ColumnIndex))
                 {
                     int n = Convert.ToInt32(RowIndex) - 1;
@@ -103,26 +105,30 @@ namespace Microsoft.Office.Interop.Excel
             return a;
         }
 
-        private void Write(object value)
+        /// <summary>map (row, column, value) gives what goes into the cell (FormulaR1C1 turns its formulas into A1 ones).</summary>
+        private void Write(object value, Func<int, int, object, object> map = null)
         {
+            if (areas != null) { foreach (var area in areas) area.Write(value, map); return; }
             var a = value as Array;
-            if (a != null && a.Rank == 1 && Count == 1) { sheet.Put(Row, Column, a.GetValue(a.GetLowerBound(0))); return; }
+            if (a != null && a.Rank == 1 && Count == 1) { Put(Row, Column, a.GetValue(a.GetLowerBound(0)), map); return; }
             for (int r = Row; r <= LastRow; r++)
                 for (int c = Column; c <= LastColumn; c++)
                 {
-                    if (a == null) sheet.Put(r, c, value);
+                    if (a == null) Put(r, c, value, map);
                     else if (a.Rank == 2)
                     {
                         int i = a.GetLowerBound(0) + r - Row, j = a.GetLowerBound(1) + c - Column;
-                        sheet.Put(r, c, i <= a.GetUpperBound(0) && j <= a.GetUpperBound(1) ? a.GetValue(i, j) : null);
+                        Put(r, c, i <= a.GetUpperBound(0) && j <= a.GetUpperBound(1) ? a.GetValue(i, j) : null, map);
                     }
                     else
                     {
                         int j = a.GetLowerBound(0) + c - Column;
-                        sheet.Put(r, c, j <= a.GetUpperBound(0) ? a.GetValue(j) : null);
+                        Put(r, c, j <= a.GetUpperBound(0) ? a.GetValue(j) : null, map);
                     }
                 }
         }
+
+        private void Put(int r, int c, object v, Func<int, int, object, object> map) => sheet.Put(r, c, map == null ? v : map(r, c, v));
 
         public IEnumerator GetEnumerator()
         {
@@ -141,6 +147,7 @@ namespace Microsoft.Office.Interop.Excel
         {
             var text = (address ?? "").Trim();
             if (text.StartsWith("=")) text = text.Substring(1);
+            if (text.IndexOf(',') > 0 && text.IndexOf('\'') < 0) return Range.Union(text.Split(',').Select(a => Parse(sheet, a)).ToList());
             int bang = text.LastIndexOf('!');
             if (bang > 0)
             {

@@ -1,7 +1,7 @@
 // Stand-in for Excel: a workbook's window. There is no screen here; a window carries its caption and a handle number.
 namespace Microsoft.Office.Interop.Excel
 {
-    public class Window
+    public partial class Window
     {
         private static int lastHwnd = 0x10000;
 

@@ -165,6 +165,7 @@ namespace Microsoft.Office.Interop.Excel
             var key = Key(row, column);
             if (value == null || value is DBNull || (value is string e && e.Length == 0)) Cells_.Remove(key);
             else if (value is string s && s.StartsWith("=")) Cells_[key] = new Cell { Formula = s };
+            else if (value is string t && t.StartsWith("'")) Cells_[key] = new Cell { Value = t.Substring(1) }; // the apostrophe only marks text
             else Cells_[key] = new Cell { Value = Normalise(value) };
             Parent.Saved = false;
         }
