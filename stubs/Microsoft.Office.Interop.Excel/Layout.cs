@@ -19,15 +19,16 @@ namespace Microsoft.Office.Interop.Excel
         public Range Rows => new Range(this, 1, 1, MaxRows, MaxColumns).Rows;
         public Outline Outline => outline ?? (outline = new Outline());
 
-        /// <summary>Moves the rows from row on by count rows (up when negative; the rows moved over are gone).</summary>
+        /// <summary>Moves the rows from row on by count rows; when count is negative the rows moved over are gone.</summary>
         internal void ShiftRows(int row, int count)
         {
-            var cells = Cells_.Where(kv => (int)(kv.Key >> 14) >= row).ToList();
+            int first = Math.Min(row, row + count);
+            var cells = Cells_.Where(kv => (int)(kv.Key >> 14) >= first).ToList();
             foreach (var kv in cells) Cells_.Remove(kv.Key);
             foreach (var kv in cells)
             {
-                int r = (int)(kv.Key >> 14) + count;
-                if (r >= row && r <= MaxRows) Cells_[Key(r, (int)(kv.Key & 0x3FFF) + 1)] = kv.Value;
+                int r = (int)(kv.Key >> 14);
+                if (r >= row && r + count <= MaxRows) Cells_[Key(r + count, (int)(kv.Key & 0x3FFF) + 1)] = kv.Value;
             }
             Shift(RowHeights, row, count);
             Shift(RowLevels, row, count);
@@ -36,9 +37,9 @@ namespace Microsoft.Office.Interop.Excel
 
         private static void Shift<T>(Dictionary<int, T> byRow, int row, int count)
         {
-            var moved = byRow.Where(kv => kv.Key >= row).ToList();
+            var moved = byRow.Where(kv => kv.Key >= Math.Min(row, row + count)).ToList();
             foreach (var kv in moved) byRow.Remove(kv.Key);
-            foreach (var kv in moved) if (kv.Key + count >= row) byRow[kv.Key + count] = kv.Value;
+            foreach (var kv in moved) if (kv.Key >= row) byRow[kv.Key + count] = kv.Value;
         }
     }
 
