@@ -1,0 +1,146 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Xml.Serialization
+Imports Evdavia.XLBI
+Imports Xunit
+Imports Excel = Microsoft.Office.Interop.Excel
+
+Public Class RendererTests
+    Private Const COLUMN_SET As String =
+        "<ColumnSet accountnumbercolumnname=""AccNo"" accountdesccolumnname=""AccDesc"" accountattributecolumnname=""Region"">" &
+        "<datacolumns><column name=""AccNo"" /><column name=""AccDesc"" /><column name=""Region"" />" &
+        "<column name=""Actual"" dwtype=""measure"" dwfunction=""=BAL(@@DIMENSION::AccNo@@)"" />" &
+        "<column name=""Budget"" dwtype=""measure"" dwfunction=""=BUD(@@DIMENSION::Region@@,@@PARAM::Year@@)"" /></datacolumns>" &
+        "<calccolumns><column name=""Double"" calculation=""Actual*2"" /><column name=""Var"" calculation=""Budget-Actual"" isvariance=""true"" />" &
+        "<column name=""VarPct"" calculation=""Var/Budget"" customdefaultnumberformat=""0%"" /></calccolumns>" &
+        "<globalreportvariables><variable name=""Year"" calculation=""YEAR(TODAY())"" /></globalreportvariables></ColumnSet>"
+
+    ''' <summary>A workbook file (saved and opened again) with the row set Income, the column set and the report Profit.</summary>
+    Private Shared Function NewBook(report As ReportDefinition) As Excel.Workbook
+        Dim book = New Excel.Application().Workbooks.Add()
+        Dim rs As RowSet = New RowSetManager(book).GetNewRowSet("Income")
+        rs.AddRow(New RowSetDataRow("Sales", "4000", RowSetDataRow.DataLinkTypes.rule, "") With {.RowCode = "S"})
+        rs.AddRow(New RowSetDataRow("Costs", "5000", RowSetDataRow.DataLinkTypes.rule, "") With {.RowCode = "C", .SwitchSign = True})
+        rs.AddRow(New RowSetTextRow(""))
+        rs.AddRow(New RowSetCalcRow("Profit", "@S@-@C@") With {.RowCode = "P"})
+        rs.SaveToWorkbook(book)
+        book.CustomXMLParts.Add(COLUMN_SET)
+        report.ID = ReportDefinition.BASE_ID & "|" & report.Name
+        report.VerticalGroupByColumns = {New ColumnBase With {.Name = "Income"}}
+        Using w As New StringWriter
+            Call New XmlSerializer(GetType(ReportDefinition)).Serialize(w, report)
+            book.CustomXMLParts.Add(w.ToString)
+        End Using
+        Dim strFile As String = Path.Combine(Path.GetTempPath(), "report-" & Guid.NewGuid.ToString & ".xlsx")
+        book.SaveAs(strFile)
+        book.Close()
+        Try
+            Return New Excel.Application().Workbooks.Open(strFile)
+        Finally
+            File.Delete(strFile)
+        End Try
+    End Function
+
+    Private Shared Function ProfitReport() As ReportDefinition
+        Return New ReportDefinition With {.Name = "Profit", .ReportHeading = "Profit {Year}",
+            .LeftColumns = {New ReportColumn With {.Name = "AccNo"}, New ReportColumn With {.Name = "AccDesc"}},
+            .MeasureColumns = {New ReportColumn With {.Name = "Actual"}, New ReportColumn With {.Name = "Double"}}}
+    End Function
+
+    Private Shared Sub SetField(renderer As RDAExcelReportRenderer, name As String, value As Object)
+        GetType(RDAExcelReportRenderer).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(renderer, value)
+    End Sub
+
+    ''' <summary>
+    ''' The render steps of RenderReport after its licence check and Initiliase (whose parameter set
+    ''' needs the RDA add-in's pipe): the state Initiliase leaves for a report without detail rows is
+    ''' set here, rows in the row set's order.
+    ''' </summary>
+    Private Shared Function RenderBehindLicenceCheck(book As Excel.Workbook, reportName As String) As RDAExcelReportRenderer
+        Dim renderer As New RDAExcelReportRenderer
+        Dim def As New ReportDefinition
+        def.LoadFromWorkbook(book, reportName)
+        Dim rows As New RowSet
+        Dim tree As New Tree(Of KeyValuePair(Of RowSetRowBase, Dictionary(Of String, String)))
+        Dim master As New RowSet
+        master.LoadFromWorkbook(book, def.VerticalGroupByColumns(0).Name)
+        For Each row In master.Rows
+            rows.AddRow(row)
+            def.AddCustomGroupOrderItem(New ReportGroupOrderItem With {.ID = row.ID, .Name = row.ID})
+            tree.Nodes.Add(New TreeNode(Of KeyValuePair(Of RowSetRowBase, Dictionary(Of String, String)))(New KeyValuePair(Of RowSetRowBase, Dictionary(Of String, String))(row, Nothing), Nothing, tree))
+        Next
+        SetField(renderer, "mobjWB", book)
+        SetField(renderer, "mobjReportDef", def)
+        SetField(renderer, "mobjCS", CType(New XmlSerializer(GetType(ColumnSet)).Deserialize(New StringReader(COLUMN_SET)), ColumnSet))
+        SetField(renderer, "mobjParamSet", Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ParameterSet)))
+        SetField(renderer, "mobjRST", rows)
+        SetField(renderer, "mobjRowTree", tree)
+        For Each strStep In {"SetUpRenderColumns", "SwitchOffAutoCalculation", "SetUpReportSheet", "DetermineLanguageSpecifics", "RenderColumns",
+                             "HideHiddenRows", "RenderDetailBands", "SetRowGroupCoordinates", "MapDataGroups", "StyleReport", "StyleDataColumns",
+                             "StyleGroupRows", "RenderPageFieldRowIfHasPageField", "RenderColumnHeadings", "RenderColumnGroupHeadingsIfHaveHorizontalGroupBy",
+                             "FancifyHeadings", "PrepareReportHeadingIfDefined", "RenderReportParameters", "RenderColumnRDAMetaData", "HideColumnRDAMetaData",
+                             "FreezePanesIfNecessary", "CollapseGroupings", "SwitchOnAutoCalculation", "RenderColumnsFormulae", "RenderSubTotalRows",
+                             "RenderCalculatedRowFormulae", "ClearMeasureSpacerCols", "SetReportHeadingTextHeadingIfDefined", "RemoveParameterNamedRanges",
+                             "AutoFitVisibleLeftCols", "SetActiveCell", "SwitchOffGridLines", "RunCustomScriptsIfAvailable"}
+            Try
+                GetType(RDAExcelReportRenderer).GetMethod(strStep, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(renderer, Nothing)
+            Catch ex As TargetInvocationException
+                Throw New Exception(strStep & ": " & ex.InnerException.Message, ex.InnerException)
+            End Try
+        Next
+        Return renderer
+    End Function
+
+    <Fact>
+    Public Sub RenderReportRefusesAnUnlicensedWorkbookAndLeavesItAsItWas()
+        Dim book = NewBook(ProfitReport())
+        Dim renderer As New RDAExcelReportRenderer
+        Assert.Throws(Of GenieWorkbookNotLicensedException)(Sub() renderer.RenderReport(book, "Profit", False))
+        Assert.Equal(1, book.Worksheets.Count)
+        Assert.True(book.Application.Interactive AndAlso book.Application.ScreenUpdating)
+        Assert.Contains("ERROR", renderer.RunInfo)
+    End Sub
+
+    <Fact>
+    Public Sub RenderReportRefusesWhileACellIsBeingEdited()
+        Dim book = NewBook(ProfitReport())
+        book.Application.CellEditMode = True
+        Dim ex = Assert.Throws(Of Exception)(Sub() Call New RDAExcelReportRenderer().RenderReport(book, "Profit", False))
+        Assert.StartsWith("A cell is currently being edited", ex.Message)
+    End Sub
+
+    <Fact>
+    Public Sub ReportIsRenderedIntoANewSheetWithItsRowsColumnsAndFormulas()
+        Dim book = NewBook(ProfitReport())
+        Dim ran As Boolean = False
+        book.Application.Macros("Genie1") = New Action(Sub() ran = True)
+        RenderBehindLicenceCheck(book, "Profit")
+        Dim sheet As Excel.Worksheet = book.Worksheets(2)
+        Assert.Equal("Profit", sheet.Name)
+        ' row 1: the heading with its variable, row 2 the column headings, data from row 3
+        Assert.Equal("=CONCATENATE(""Profit "",YEAR(TODAY()))", sheet.Range("A1").Formula)
+        Assert.Equal({"Actual", "Double"}, {sheet.Range("C2").Value, sheet.Range("D2").Value})
+        ' the measure's function finds the account number in its row (RC1); the calc column refers to the measure
+        Assert.Equal({"4000", "Sales", "=BAL($A3)", "=IFERROR($C3*2, 0)"}, {sheet.Range("A3").Value, sheet.Range("B3").Value, sheet.Range("C3").Formula, sheet.Range("D3").Formula})
+        ' a switched sign row negates its measure; the calc column does not switch again
+        Assert.Equal({"=BAL($A4) * -1", "=IFERROR($C4*2, 0)"}, {sheet.Range("C4").Formula, sheet.Range("D4").Formula})
+        Assert.Equal({"", 0.0}, {sheet.Range("B5").Value, sheet.Range("C5").Value})
+        ' the calc row refers to the rows of its row codes (R3C), in every measure column
+        Assert.Equal({"Profit", "=IFERROR(C$3-C$4, 0)", "=IFERROR(D$3-D$4, 0)"}, {sheet.Range("B6").Value, sheet.Range("C6").Formula, sheet.Range("D6").Formula})
+        Assert.True(book.Window.FreezePanes)
+        Assert.False(book.Window.DisplayGridlines)
+        Assert.Equal(Excel.XlCalculation.xlCalculationAutomatic, book.Application.Calculation)
+        Assert.True(ran)
+    End Sub
+
+    <Fact>
+    Public Sub ReportSheetNamesAreMadeUniqueWithinExcelsLimit()
+        Dim report = ProfitReport()
+        report.Name = "A report name that is far too long"
+        report.ReportHeading = Nothing
+        Dim book = NewBook(report)
+        RenderBehindLicenceCheck(book, report.Name)
+        RenderBehindLicenceCheck(book, report.Name)
+        Assert.Equal({"A report name that is far too l", "A report name that is far to(2)"}, {book.Worksheets(2).Name, book.Worksheets(3).Name})
+    End Sub
+End Class
