@@ -77,6 +77,13 @@ namespace ExcelHost
         /// <summary>Loads the add-in and calls its start; an instance method gets a new instance, and each parameter the Application (or empty EventArgs).</summary>
         private static void StartAddIn(Application app, string path, string start)
         {
+            var folder = Path.GetDirectoryName(Path.GetFullPath(path));
+            // As Excel's add-in loaders do, the add-in's own folder is where its dependencies are found (also by name, any version).
+            AppDomain.CurrentDomain.AssemblyResolve += (s, e) =>
+            {
+                var file = Path.Combine(folder, new AssemblyName(e.Name).Name + ".dll");
+                return File.Exists(file) ? Assembly.LoadFrom(file) : null;
+            };
             var assembly = Assembly.LoadFrom(Path.GetFullPath(path));
             Console.WriteLine("loaded " + assembly.FullName);
             // An Excel-DNA add-in: its loader registers the add-in's commands and functions first.
