@@ -129,7 +129,7 @@ namespace Microsoft.Office.Interop.Excel
     /// <summary>R1C1 references (R2C3, R[-1]C, RC[2], R5C[0]) in a formula as A1 ones seen from the cell at row, column.</summary>
     internal static class R1C1
     {
-        private static readonly Regex Reference = new Regex(@"(?<![A-Za-z0-9_.$])R(\[-?\d+\]|\d+)?C(\[-?\d+\]|\d+)?(?![A-Za-z0-9_(\[])");
+        private static readonly Regex Reference = new Regex(@"(?<![A-Za-z0-9_.$])R(\[[-+]?\d+\]|\d+)?C(\[[-+]?\d+\]|\d+)?(?![A-Za-z0-9_(\[])");
 
         public static string ToA1(string formula, int row, int column)
         {
