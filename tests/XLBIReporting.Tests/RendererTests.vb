@@ -56,7 +56,7 @@ Public Class RendererTests
     ''' needs the RDA add-in's pipe): the state Initiliase leaves for a report without detail rows is
     ''' set here, rows in the row set's order.
     ''' </summary>
-    Private Shared Function RenderBehindLicenceCheck(book As Excel.Workbook, reportName As String) As RDAExcelReportRenderer
+    Private Shared Function RenderBehindLicenceCheck(book As Excel.Workbook, reportName As String, Optional detailAccounts As Dictionary(Of String, String()) = Nothing) As RDAExcelReportRenderer
         Dim renderer As New RDAExcelReportRenderer
         Dim def As New ReportDefinition
         def.LoadFromWorkbook(book, reportName)
@@ -65,10 +65,22 @@ Public Class RendererTests
         Dim master As New RowSet
         master.LoadFromWorkbook(book, def.VerticalGroupByColumns(0).Name)
         For Each row In master.Rows
-            rows.AddRow(row)
+            If Not def.SubtotalsAtBottom Then rows.AddRow(row)
             def.AddCustomGroupOrderItem(New ReportGroupOrderItem With {.ID = row.ID, .Name = row.ID})
-            tree.Nodes.Add(New TreeNode(Of KeyValuePair(Of RowSetRowBase, Dictionary(Of String, String)))(New KeyValuePair(Of RowSetRowBase, Dictionary(Of String, String))(row, Nothing), Nothing, tree))
+            Dim node As New TreeNode(Of KeyValuePair(Of RowSetRowBase, Dictionary(Of String, String)))(New KeyValuePair(Of RowSetRowBase, Dictionary(Of String, String))(row, Nothing), Nothing, tree)
+            tree.Nodes.Add(node)
+            ' the detail rows that the RDA add-in gives for a data row's link (its accounts)
+            If detailAccounts IsNot Nothing AndAlso row.RowCode IsNot Nothing AndAlso detailAccounts.ContainsKey(row.RowCode) Then
+                For Each strAccount In detailAccounts(row.RowCode)
+                    Dim detail As New RowSetDataRow("Account " & strAccount, strAccount, RowSetDataRow.DataLinkTypes.rule, "")
+                    node.Nodes.Add(New TreeNode(Of KeyValuePair(Of RowSetRowBase, Dictionary(Of String, String)))(New KeyValuePair(Of RowSetRowBase, Dictionary(Of String, String))(detail, New Dictionary(Of String, String)), node, tree))
+                    rows.AddRow(detail)
+                Next
+            End If
+            If def.SubtotalsAtBottom Then rows.AddRow(row)
         Next
+        GetType(RDAExcelReportRenderer).GetProperty("SubtotalsAtBottom", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(renderer, def.SubtotalsAtBottom)
+        GetType(RDAExcelReportRenderer).GetProperty("ShowDetail", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(renderer, def.ShowDetailRows)
         SetField(renderer, "mobjWB", book)
         SetField(renderer, "mobjReportDef", def)
         SetField(renderer, "mobjCS", CType(New XmlSerializer(GetType(ColumnSet)).Deserialize(New StringReader(COLUMN_SET)), ColumnSet))
@@ -142,5 +154,46 @@ Public Class RendererTests
         RenderBehindLicenceCheck(book, report.Name)
         RenderBehindLicenceCheck(book, report.Name)
         Assert.Equal({"A report name that is far too l", "A report name that is far to(2)"}, {book.Worksheets(2).Name, book.Worksheets(3).Name})
+    End Sub
+
+    <Fact>
+    Public Sub HorizontalGroupsRepeatTheMeasuresWithTheColumnsTheirFormulasNeed()
+        Dim report As New ReportDefinition With {.Name = "Budget",
+            .LeftColumns = {New ReportColumn With {.Name = "AccNo"}, New ReportColumn With {.Name = "AccDesc"}},
+            .MeasureColumns = {New ReportColumn With {.Name = "Budget"}, New ReportColumn With {.Name = "Var"}},
+            .HorizontalGroupByColumn = New ReportColumn With {.Name = "Year"},
+            .HorizontalGroupByValues = {"2025", "2026"}, .HorizontalGroupByDisplayValues = {"FY25", "FY26"}}
+        Dim book = NewBook(report)
+        RenderBehindLicenceCheck(book, "Budget")
+        Dim sheet As Excel.Worksheet = book.Worksheets(2)
+        ' hidden: Region (Budget's function names it) before the left columns, Actual (Var uses it) before each group
+        Assert.Equal({0.0, 0.0, 0.0}, {sheet.Columns(1).ColumnWidth, sheet.Columns(4).ColumnWidth, sheet.Columns(7).ColumnWidth})
+        ' rows 1 and 2: each group's value and display value over its columns; headings in row 3
+        Assert.Equal({"2025", "FY25", "2026", "FY26"}, {sheet.Range("D1").Value, sheet.Range("D2").Value, sheet.Range("G1").Value, sheet.Range("G2").Value})
+        Assert.Equal({"Budget", "Var", "Budget"}, {sheet.Range("E3").Value, sheet.Range("F3").Value, sheet.Range("H3").Value})
+        ' the group's value stands in for the Year parameter; a variance turns sign where the row's sign is not switched
+        Assert.Equal({"=BUD($A4,D$1)", "=BUD($A4,G$1)"}, {sheet.Range("E4").Formula, sheet.Range("H4").Formula})
+        Assert.Equal({"=IFERROR(($E4-$D4) * -1, 0)", "=IFERROR($E5-$D5, 0)", "=IFERROR(($H4-$G4) * -1, 0)"}, {sheet.Range("F4").Formula, sheet.Range("F5").Formula, sheet.Range("I4").Formula})
+        ' the calc row: its variance cells add the rows (minus turned to plus)
+        Assert.Equal({"=IFERROR(E$4-E$5, 0)", "=IFERROR(F$4+F$5,0)"}, {sheet.Range("E7").Formula, sheet.Range("F7").Formula})
+    End Sub
+
+    <Theory>
+    <InlineData(False, 2, "=SUBTOTAL(9, C3:C4)")>
+    <InlineData(True, 4, "=SUBTOTAL(9, C3:C2)")>
+    Public Sub DetailRowsAreGroupedUnderTheirRowWhichSumsThem(subtotalsAtBottom As Boolean, salesRow As Integer, subtotal As String)
+        Dim report = ProfitReport()
+        report.ReportHeading = Nothing
+        report.ShowDetailRows = True
+        report.SubtotalsAtBottom = subtotalsAtBottom
+        Dim book = NewBook(report)
+        RenderBehindLicenceCheck(book, "Profit", New Dictionary(Of String, String()) From {{"S", {"4010", "4020"}}})
+        Dim sheet As Excel.Worksheet = book.Worksheets(2)
+        Dim firstDetail As Integer = If(subtotalsAtBottom, 2, 3)
+        Assert.Equal({"Sales", "4010", "4020"}, {sheet.Range("B" & salesRow).Value, sheet.Range("A" & firstDetail).Value, sheet.Range("A" & firstDetail + 1).Value})
+        Assert.Equal({1, 2, 2}, {sheet.Rows(salesRow).OutlineLevel, sheet.Rows(firstDetail).OutlineLevel, sheet.Rows(firstDetail + 1).OutlineLevel})
+        Assert.Equal({subtotal, "=BAL($A" & firstDetail & ")"}, {sheet.Range("C" & salesRow).Formula, sheet.Range("C" & firstDetail).Formula})
+        ' Costs has no detail rows: its own function stays
+        Assert.Equal("=BAL($A5) * -1", sheet.Range("C5").Formula)
     End Sub
 End Class
