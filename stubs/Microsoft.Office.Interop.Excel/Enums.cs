@@ -48,4 +48,6 @@ namespace Microsoft.Office.Interop.Excel
     public enum XlPivotFieldOrientation { xlPageField = 3 }
 
     public enum XlDirection { xlDown = -4121 }
+
+    public enum XlInsertShiftDirection { xlShiftToRight = -4161, xlShiftDown = -4121 }
 }

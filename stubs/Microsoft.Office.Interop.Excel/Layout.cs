@@ -85,11 +85,15 @@ namespace Microsoft.Office.Interop.Excel
 
         private int OutlineLevelOf(int r) => sheet.RowLevels.TryGetValue(r, out var l) ? l : 1;
 
-        /// <summary>Whole rows only: empty rows go in above these, which move down (formats are not kept).</summary>
+        /// <summary>Whole rows only: rows go in above these, which move down (formats are not kept); they are empty, or
+        /// hold the cells copied to the clipboard, which is then emptied.</summary>
         public object Insert(object Shift = null, object CopyOrigin = null)
         {
             if (!WholeRows) throw new NotSupportedException("The Excel stand-in inserts whole rows only.");
+            var copied = Application.CutCopyRange?.Taken();
             sheet.ShiftRows(Row, LastRow - Row + 1);
+            if (copied != null) Paste(copied, this);
+            Application.CutCopyRange = null;
             return true;
         }
 
