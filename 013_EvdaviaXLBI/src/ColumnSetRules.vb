@@ -36,6 +36,11 @@ Partial Public Class ColumnSet
             CommonReportVariables = stored.CommonReportVariables
             VirtualRows = stored.VirtualRows
             ModifyCells = stored.ModifyCells
+            CalcColumns = stored.CalcColumns
+            GlobalReportVariables = stored.GlobalReportVariables
+            AccountNumberColumnName = stored.AccountNumberColumnName
+            AccountDescColumnName = stored.AccountDescColumnName
+            AccountAttributeColumnName = stored.AccountAttributeColumnName
             Exit For
         Next
     End Sub

@@ -83,7 +83,7 @@ Public Class RendererTests
         GetType(RDAExcelReportRenderer).GetProperty("ShowDetail", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(renderer, def.ShowDetailRows)
         SetField(renderer, "mobjWB", book)
         SetField(renderer, "mobjReportDef", def)
-        SetField(renderer, "mobjCS", CType(New XmlSerializer(GetType(ColumnSet)).Deserialize(New StringReader(COLUMN_SET)), ColumnSet))
+        SetField(renderer, "mobjCS", New ColumnSet(book, ""))
         SetField(renderer, "mobjParamSet", Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ParameterSet)))
         SetField(renderer, "mobjRST", rows)
         SetField(renderer, "mobjRowTree", tree)
