@@ -15,3 +15,4 @@ CREATE TABLE [company] ([name] TEXT(255), [std_licenses] INTEGER);
 CREATE TABLE [connection_info] ([id] INTEGER PRIMARY KEY, [connection_type_id] INTEGER);
 CREATE TABLE [connection_type] ([id] INTEGER PRIMARY KEY, [format] TEXT(255));
 CREATE TABLE [master] ([security_on] BIT);
+CREATE TABLE [sec_user] ([id] INTEGER PRIMARY KEY, [name] TEXT(255), [role_name] TEXT(50), [password] TEXT(255), [tenant_id] INTEGER);

@@ -164,10 +164,13 @@ Public Class Launcher
 
         If Parent.Specifics.AppEvents.BeforeReportViewerLaunch(False, Me._ConnectionString, Me.IntegratedDatabaseConnectionString) = ContinuationAction.Continue Then
 
-            Dim wrkLob As New Evdavia.NET.WinUI.ReportViewer
+            ' Made by name: the viewer's library references this one, so this one can't reference it.
+            Dim wrkLob As Object = CreateObject("Evdavia.NET.WinUI.ReportViewer")
 
             ' Each report picked in the viewer is run through the engine with the -R switch.
-            AddHandler wrkLob.ReportSelected, AddressOf RunReport
+            Dim evtSelected As Reflection.EventInfo = wrkLob.GetType().GetEvent("ReportSelected")
+            Dim runReportHandler As Action(Of Long) = AddressOf RunReport
+            evtSelected.AddEventHandler(wrkLob, [Delegate].CreateDelegate(evtSelected.EventHandlerType, runReportHandler.Target, runReportHandler.Method))
             With wrkLob
                 .CultureCode = Parent.LanguageCode
                 .TenantCode = Parent.TenantCode
