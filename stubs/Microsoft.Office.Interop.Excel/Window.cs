@@ -15,5 +15,7 @@ namespace Microsoft.Office.Interop.Excel
         public string Caption => Workbook.Name;
         public int Hwnd { get; }
         public bool DisplayGridlines { get; set; } = true;
+        public double Width { get; set; } = 800;
+        public double Height { get; set; } = 600;
     }
 }

@@ -9,7 +9,6 @@ using System.Linq;
 namespace Microsoft.Office.Tools.Ribbon
 {
     public enum RibbonControlIdType { Custom, Office }
-    public enum RibbonControlSize { RibbonControlSizeRegular, RibbonControlSizeLarge }
 
     public class RibbonControlId { public RibbonControlIdType ControlIdType { get; set; } public string OfficeId { get; set; } }
 
@@ -43,7 +42,7 @@ namespace Microsoft.Office.Tools.Ribbon
         public Image Image { get; set; }
         public bool ShowImage { get; set; }
         public bool ShowLabel { get; set; } = true;
-        public RibbonControlSize ControlSize { get; set; }
+        public Microsoft.Office.Core.RibbonControlSize ControlSize { get; set; }
         public string OfficeImageId { get; set; }
     }
 
@@ -70,6 +69,7 @@ namespace Microsoft.Office.Tools.Ribbon
         public List<RibbonDropDownItem> Items { get; } = new List<RibbonDropDownItem>();
         public RibbonDropDownItem SelectedItem { get; set; }
         public bool ShowItemLabel { get; set; } = true;
+        public int SelectedItemIndex => Items.IndexOf(SelectedItem);
         public event RibbonControlEventHandler SelectionChanged;
         public void Select(RibbonDropDownItem item) { SelectedItem = item; SelectionChanged?.Invoke(this, new RibbonControlEventArgs(this)); }
     }
@@ -110,6 +110,7 @@ namespace Microsoft.Office.Tools.Ribbon
         public RibbonBase(RibbonFactory factory) { Factory = factory; }
         public RibbonFactory Factory { get; }
         public List<RibbonTab> Tabs { get; } = new List<RibbonTab>();
+        public string RibbonType { get; set; }
         public event RibbonUIEventHandler Load;
         internal void RaiseLoad() => Load?.Invoke(this, new RibbonUIEventArgs());
     }
