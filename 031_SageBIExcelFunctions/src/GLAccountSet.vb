@@ -4,7 +4,7 @@ Imports System.Xml.Serialization
 ''' A named account set whose own link expression is evaluated in place of the SET(name)
 ''' operand.
 ''' </summary>
-Friend Class GLAccountSet
+Public Class GLAccountSet
     Inherits GLLinkOperand
 
     Private mstrAccountSetName As String
