@@ -12,10 +12,10 @@ Namespace Global.Sage.BI.Diagnostics
         Private Const MB As Long = 1024 * 1024
         Private Const MAX_32BIT_PROCESS_MB As Long = 2048
 
-        Private mobjExcel As Object
-
+        ''' <summary>
+        ''' The add-in runs inside Excel, so Excel's process is this one.
+        ''' </summary>
         Public Sub New(ByVal excelApplication As Object)
-            mobjExcel = excelApplication
         End Sub
 
         ''' <summary>The machine's physical memory in MB.</summary>
