@@ -31,11 +31,12 @@ Public Class ColumnCalculationParser
     End Enum
 
     Private ReadOnly mlstColumns As List(Of ColumnBase)
-    Private ReadOnly mPropertyUsed As ColumnPropertyUsedInCalc
 
+    ''' <summary>
+    ''' The calculations name columns by Name whichever property the caller reads them from.
+    ''' </summary>
     Public Sub New(columns As List(Of ColumnBase), propertyUsed As ColumnPropertyUsedInCalc)
         mlstColumns = columns
-        mPropertyUsed = propertyUsed
     End Sub
 
     ''' <summary>
