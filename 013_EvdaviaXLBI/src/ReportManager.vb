@@ -74,6 +74,20 @@ Public Class ReportDefinition
     Public Property DefaultMeasureColsNumberFormat As String
     <XmlElement("groupdatablockstyle")>
     Public Property GroupDataBlockStyle As New StyleInfo
+    <XmlAttribute("reportingtreename")>
+    Public Property ReportingTreeName As String
+
+    ''' <summary>
+    ''' Stores the report in the workbook under BASE_ID|Name, replacing the part kept for it.
+    ''' </summary>
+    Public Sub SaveToWorkbook(workbook As Object)
+        ID = BASE_ID & "|" & Name
+        Dim objWriter As New System.IO.StringWriter
+        Call New XmlSerializer(GetType(ReportDefinition)).Serialize(objWriter, Me)
+        Dim objPart As Object = GetCustomXMLPartForSerialisedXLBIObject(workbook, ID)
+        If objPart IsNot Nothing Then objPart.Delete()
+        workbook.CustomXMLParts.Add(objWriter.ToString)
+    End Sub
 
     ''' <summary>
     ''' Takes on the stored report of that name (see ReportManager.GetExistingReport).
@@ -147,4 +161,11 @@ Public Class ColumnBase
     Public Property DesignDisplayName As String
     <XmlAttribute("designdisplaynamecalc")>
     Public Property DesignDisplayNameCalc As String
+End Class
+
+''' <summary>
+''' The workbook holds no report tree info (callers rebuild it).
+''' </summary>
+Public Class NoXMLReportInfoException
+    Inherits Exception
 End Class
