@@ -56,8 +56,9 @@ Public Class RendererTests
     ''' needs the RDA add-in's pipe): the state Initiliase leaves for a report without detail rows is
     ''' set here, rows in the row set's order.
     ''' </summary>
-    Private Shared Function RenderBehindLicenceCheck(book As Excel.Workbook, reportName As String, Optional detailAccounts As Dictionary(Of String, String()) = Nothing) As RDAExcelReportRenderer
+    Private Shared Function RenderBehindLicenceCheck(book As Excel.Workbook, reportName As String, Optional detailAccounts As Dictionary(Of String, String()) = Nothing, Optional pageFieldValues As List(Of String) = Nothing) As RDAExcelReportRenderer
         Dim renderer As New RDAExcelReportRenderer
+        If pageFieldValues IsNot Nothing Then renderer.SetPageFieldValues(pageFieldValues)
         Dim def As New ReportDefinition
         def.LoadFromWorkbook(book, reportName)
         Dim rows As New RowSet
@@ -195,5 +196,23 @@ Public Class RendererTests
         Assert.Equal({subtotal, "=BAL($A" & firstDetail & ")"}, {sheet.Range("C" & salesRow).Formula, sheet.Range("C" & firstDetail).Formula})
         ' Costs has no detail rows: its own function stays
         Assert.Equal("=BAL($A5) * -1", sheet.Range("C5").Formula)
+    End Sub
+
+    <Fact>
+    Public Sub APageFieldGoesAboveTheHeadingsAsAPivotTableFilter()
+        Dim report = ProfitReport()
+        report.ReportHeading = Nothing
+        report.PageField = New ReportColumn With {.Name = "Company"}
+        Dim book = NewBook(report)
+        RenderBehindLicenceCheck(book, "Profit", pageFieldValues:=New List(Of String) From {"North", "South"})
+        Dim sheet As Excel.Worksheet = book.Worksheets(2)
+        ' row 1: the filter (moved up from the pivot table below the report), rows 2 to 4 its hidden source; headings in row 5
+        Assert.Equal({"Company", "(All)", "Actual", "Sales"}, {sheet.Range("A1").Value, sheet.Range("B1").Value, sheet.Range("C5").Value, sheet.Range("B6").Value})
+        Assert.Equal({"Company", "North", "South"}, {sheet.Range("B2").Value, sheet.Range("B3").Value, sheet.Range("B4").Value})
+        Assert.Equal({15.0, 0.0, 0.0, 0.0, 15.0}, Enumerable.Range(1, 5).Select(Function(r) CDbl(sheet.Rows(r).RowHeight)).ToArray)
+        Assert.Equal(9, CInt(sheet.UsedRange.Rows.Count))
+        Assert.StartsWith("You are unable to use", sheet.Range("B1").Comment.Text())
+        ' the pivot table's word for all items is kept for the workbook
+        Assert.Equal("=""(All)""", book.Names("XLGENIE_GLOBAL_PIVOT_ALLWORD").RefersTo)
     End Sub
 End Class
