@@ -16,7 +16,7 @@ Public Class RendererTests
         "<globalreportvariables><variable name=""Year"" calculation=""YEAR(TODAY())"" /></globalreportvariables></ColumnSet>"
 
     ''' <summary>A workbook file (saved and opened again) with the row set Income, the column set and the report Profit.</summary>
-    Private Shared Function NewBook(report As ReportDefinition) As Excel.Workbook
+    Private Shared Function NewBook(report As ReportDefinition, Optional columnSet As String = COLUMN_SET) As Excel.Workbook
         Dim book = New Excel.Application().Workbooks.Add()
         Dim rs As RowSet = New RowSetManager(book).GetNewRowSet("Income")
         rs.AddRow(New RowSetDataRow("Sales", "4000", RowSetDataRow.DataLinkTypes.rule, "") With {.RowCode = "S"})
@@ -24,7 +24,7 @@ Public Class RendererTests
         rs.AddRow(New RowSetTextRow(""))
         rs.AddRow(New RowSetCalcRow("Profit", "@S@-@C@") With {.RowCode = "P"})
         rs.SaveToWorkbook(book)
-        book.CustomXMLParts.Add(COLUMN_SET)
+        book.CustomXMLParts.Add(columnSet)
         report.ID = ReportDefinition.BASE_ID & "|" & report.Name
         report.VerticalGroupByColumns = {New ColumnBase With {.Name = "Income"}}
         Using w As New StringWriter
@@ -214,5 +214,17 @@ Public Class RendererTests
         Assert.StartsWith("You are unable to use", sheet.Range("B1").Comment.Text())
         ' the pivot table's word for all items is kept for the workbook
         Assert.Equal("=""(All)""", book.Names("XLGENIE_GLOBAL_PIVOT_ALLWORD").RefersTo)
+    End Sub
+
+    <Fact>
+    Public Sub AColumnsValuesGoInHiddenRowsAboveTheHeadingsWhereItsFunctionFindsThem()
+        Dim report = ProfitReport()
+        report.ReportHeading = Nothing
+        Dim book = NewBook(report, COLUMN_SET.Replace("dwfunction=""=BAL(@@DIMENSION::AccNo@@)""", "columnvalues=""Seg:04,Year:2026"" dwfunction=""=BAL(@@DIMENSION::AccNo@@,@@COLUMNVALUE::Year@@)"""))
+        RenderBehindLicenceCheck(book, "Profit")
+        Dim sheet As Excel.Worksheet = book.Worksheets(2)
+        Assert.Equal({"04", "2026", "Actual"}, {sheet.Range("C1").Value, sheet.Range("C2").Value, sheet.Range("C3").Value})
+        Assert.Equal({0.0, 0.0, 15.0}, {sheet.Rows(1).RowHeight, sheet.Rows(2).RowHeight, sheet.Rows(3).RowHeight})
+        Assert.Equal("=BAL($A4,C$2)", sheet.Range("C4").Formula)
     End Sub
 End Class
