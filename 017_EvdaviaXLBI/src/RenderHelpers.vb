@@ -120,6 +120,33 @@ Public Class WorkbookInspector
             Throw New Exception(LangResource.GetResValue("ERR_WORKBOOK_FIRST_SHEET_NOT_WORKSHEET", "The first sheet of this workbook must be a worksheet."))
         End If
     End Sub
+
+    ''' <summary>
+    ''' The layout generator's master data (its column set) is in the workbook.
+    ''' </summary>
+    Public Shared Function DoesGenieMasterDataExist(workbook As Object) As Boolean
+        Return ColumnSet.ExistsInWorkbook(workbook)
+    End Function
+
+    ''' <summary>
+    ''' The sheet is a layout's report sheet (named, as the renderer names it, after the layout).
+    ''' </summary>
+    Public Shared Function WasWorksheetGeneratedByGenie(workbook As Object, sheetName As String) As Boolean
+        Return New ReportManager(workbook).GetReportNameList.Exists(Function(n) String.Equals(Left(n, 31), sheetName, StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    ''' <summary>
+    ''' Takes the workbook's licence names away, so that a copy does not carry the licence on.
+    ''' </summary>
+    Public Shared Sub UnlicenseWorkbook(workbook As Object)
+        For Each strName As String In {"ENG_BI_LBI", "ENG_BI_TLA2", "ENG_BI_TLA", "ENG_BI_TL"}
+            Try
+                workbook.Names(strName).Delete()
+            Catch ex As Exception
+                ' The workbook did not have that name.
+            End Try
+        Next
+    End Sub
 End Class
 
 Public Module modRendering
