@@ -14,12 +14,6 @@ Imports Evdavia.Toolkit.WPF.Extensions
 Partial Public Class WizardReportLayoutMetro
     Inherits System.Windows.Controls.UserControl
 
-    Private Const dblColumnPanelHeight As Double = 66
-    ''' <summary>
-    ''' Collapsed column panels are 68 high against 66 when expanded. Their width is 20 in both
-    ''' states, so collapsing mostly changes style, margin and host width.
-    ''' </summary>
-    Private Const dblCollapsedColumnPanelHeight As Double = 68
 
 #Region "Grouping Center Functions"
     Private Sub GroupingSelectAll()

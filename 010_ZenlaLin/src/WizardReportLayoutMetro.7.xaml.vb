@@ -12,7 +12,6 @@ Partial Public Class WizardReportLayoutMetro
 
     Implements iMenuChild
 
-    Private Const dblValueItemWidth As Double = 120
 
     ''' <summary>
     ''' Removing a panel from the canvas unchecks the matching list toggle and runs its click

@@ -142,7 +142,7 @@ Partial Public Class WizardReportLayoutMetro
 
 #End Region
 
-    Private Sub rbColumnGrouping_Click(sender As Object, e As RoutedEventArgs)
+    Private Sub rbColumnGrouping_Click(sender As Object, e As System.Windows.RoutedEventArgs)
         'Check if filter change event is suspended
         If spGroupItems.Tag = "NOEVENT" Then
             'Clear the tag
@@ -296,7 +296,7 @@ Partial Public Class WizardReportLayoutMetro
         ShowHelpMetro()
     End Sub
 
-    Private Sub btnTextColumnsHelp_Click(sender As Object, e As RoutedEventArgs) Handles btnTextColumnsHelp.Click
+    Private Sub btnTextColumnsHelp_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles btnTextColumnsHelp.Click
         ShowHelpMetro()
     End Sub
 
