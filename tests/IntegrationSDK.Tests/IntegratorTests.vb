@@ -176,6 +176,24 @@ Public Class IntegratorTests
     End Sub
 
     <Fact>
+    Public Sub ViewerIsMadeByNameAndRunsThePickedReportOnTheEngine()
+        NewMetabase()
+        Dim it = NewIntegrator()
+        it.SystemUser.User = "ann"
+        it.Launcher.AddRowMask("Sales.Units", ">5")
+        it.Launcher.LaunchViewer()
+        Assert.StartsWith("BICore.exe" & vbTab & "-R42" & vbTab & "-Iann" & vbTab & "-9{ROWMASK:Sales.Units}{>5}" & vbTab & "-J", EngineCalls()(0))
+    End Sub
+
+    <Fact>
+    Public Sub LicenceManagerRunsOnTheEngineWithoutAUser()
+        NewMetabase()
+        Dim it = NewIntegrator()
+        Assert.True(it.Launcher.LaunchLicenseManager() > 0)
+        Assert.StartsWith("BICore.exe" & vbTab & "LICMAN" & vbTab & "-J", EngineCalls()(0))
+    End Sub
+
+    <Fact>
     Public Sub LicensorCanStopALaunch()
         NewMetabase()
         TestLicensor.Answer = ContinuationAction.Cancel
