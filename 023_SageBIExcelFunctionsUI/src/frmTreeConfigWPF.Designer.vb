@@ -23,7 +23,7 @@ Partial Class frmTreeConfigWPF
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.eleHostRepTreeBase = New System.Windows.Forms.Integration.ElementHost()
-        Me.reportingTreeBase = New Sage.BI.ExcelFunctions.UI.ReportingTreeBase()
+        Me.reportingTreeBase = New Global.Sage.BI.ExcelFunctions.UI.ReportingTreeBase()
         Me.SuspendLayout()
         '
         'eleHostRepTreeBase
@@ -49,5 +49,5 @@ Partial Class frmTreeConfigWPF
 
     End Sub
     Friend WithEvents eleHostRepTreeBase As System.Windows.Forms.Integration.ElementHost
-    Friend reportingTreeBase As Sage.BI.ExcelFunctions.UI.ReportingTreeBase
+    Friend reportingTreeBase As Global.Sage.BI.ExcelFunctions.UI.ReportingTreeBase
 End Class

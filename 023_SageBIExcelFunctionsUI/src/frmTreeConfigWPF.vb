@@ -40,7 +40,7 @@ Friend Class frmTreeConfigWPF
         mblnAlreadyClosing = False
 
         mobjController = controller
-        Me.MinimumSize = New Drawing.Size(478, 404)
+        Me.MinimumSize = New Global.System.Drawing.Size(478, 404)
 
     End Sub
 

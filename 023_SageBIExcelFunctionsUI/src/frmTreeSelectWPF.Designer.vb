@@ -23,7 +23,7 @@ Partial Class frmTreeSelectWPF
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.eleHostRepTreeBase = New System.Windows.Forms.Integration.ElementHost()
-        Me.reportingTreeSelect = New Sage.BI.ExcelFunctions.UI.ReportingTreeSelect()
+        Me.reportingTreeSelect = New Global.Sage.BI.ExcelFunctions.UI.ReportingTreeSelect()
         Me.SuspendLayout()
         '
         'eleHostRepTreeBase
@@ -51,5 +51,5 @@ Partial Class frmTreeSelectWPF
 
     End Sub
     Friend WithEvents eleHostRepTreeBase As System.Windows.Forms.Integration.ElementHost
-    Friend reportingTreeSelect As Sage.BI.ExcelFunctions.UI.ReportingTreeSelect
+    Friend reportingTreeSelect As Global.Sage.BI.ExcelFunctions.UI.ReportingTreeSelect
 End Class
