@@ -52,7 +52,7 @@ namespace Microsoft.Office.Interop.Excel
                     var kind = v is VTInt32 ? MsoDocProperties.msoPropertyTypeNumber : v is VTDouble ? MsoDocProperties.msoPropertyTypeFloat
                              : v is VTBool ? MsoDocProperties.msoPropertyTypeBoolean : v is VTFileTime ? MsoDocProperties.msoPropertyTypeDate : MsoDocProperties.msoPropertyTypeString;
                     object value = kind == MsoDocProperties.msoPropertyTypeDate ? DateTime.Parse(v.InnerText, Inv, DateTimeStyles.RoundtripKind)
-                                 : kind == MsoDocProperties.msoPropertyTypeBoolean ? (object)(v.InnerText == "true" || v.InnerText == "1") : v?.InnerText;
+                                 : kind == MsoDocProperties.msoPropertyTypeBoolean ? (object)(v.InnerText == "true" || v.InnerText == "1") : v?.InnerText.Replace("_x000D_", "\r");
                     wb.CustomDocumentProperties.Add(p.Name, false, kind, kind == MsoDocProperties.msoPropertyTypeFloat ? double.Parse(v.InnerText, Inv) : value);
                 }
                 foreach (var x in part.CustomXmlParts)
@@ -157,7 +157,7 @@ namespace Microsoft.Office.Interop.Excel
                 case MsoDocProperties.msoPropertyTypeFloat: return new VTDouble(Convert.ToDouble(p.Value).ToString("R", Inv));
                 case MsoDocProperties.msoPropertyTypeBoolean: return new VTBool((bool)p.Value ? "true" : "false");
                 case MsoDocProperties.msoPropertyTypeDate: return new VTFileTime(((DateTime)p.Value).ToUniversalTime().ToString("yyyy-MM-ddTHH:mm:ssZ", Inv));
-                default: return new VTLPWSTR(Convert.ToString(p.Value));
+                default: return new VTLPWSTR(Convert.ToString(p.Value).Replace("\r", "_x000D_")); // a carriage return as Excel keeps it (XML drops it)
             }
         }
     }
