@@ -116,8 +116,8 @@ Partial Public Class Custom
         ' The parameter is ByRef so the caller's variable is cleared as well.
         ' FinalReleaseComObject drops the wrapper's reference count to zero whatever it was.
         If objCOM IsNot Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objCOM)
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(objCOM)
+            If System.Runtime.InteropServices.Marshal.IsComObject(objCOM) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objCOM)
+            If System.Runtime.InteropServices.Marshal.IsComObject(objCOM) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(objCOM)
             objCOM = Nothing
         End If
     End Sub
@@ -407,12 +407,12 @@ Partial Public Class Custom
             System.GC.WaitForPendingFinalizers()
 
             If SelectedRows IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(SelectedRows)
+                If System.Runtime.InteropServices.Marshal.IsComObject(SelectedRows) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(SelectedRows)
             End If
             SelectedRows = Nothing
 
             If Application IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(Application)
+                If System.Runtime.InteropServices.Marshal.IsComObject(Application) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(Application)
             End If
             Application = Nothing
 
@@ -424,22 +424,22 @@ Partial Public Class Custom
             AREA = Nothing
 
             If Not RangeObject Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(RangeObject)
-                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(RangeObject)
+                If System.Runtime.InteropServices.Marshal.IsComObject(RangeObject) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(RangeObject)
+                If System.Runtime.InteropServices.Marshal.IsComObject(RangeObject) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(RangeObject)
                 ReleaseCOMObject(RangeObject)
                 System.GC.Collect()
             End If
 
             If Not objWorkSheet Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(objWorkSheet)
-                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(objWorkSheet)
+                If System.Runtime.InteropServices.Marshal.IsComObject(objWorkSheet) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objWorkSheet)
+                If System.Runtime.InteropServices.Marshal.IsComObject(objWorkSheet) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(objWorkSheet)
                 ReleaseCOMObject(objWorkSheet)
                 System.GC.Collect()
             End If
 
             If Not FirstRowRange Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(FirstRowRange)
-                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(FirstRowRange)
+                If System.Runtime.InteropServices.Marshal.IsComObject(FirstRowRange) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(FirstRowRange)
+                If System.Runtime.InteropServices.Marshal.IsComObject(FirstRowRange) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(FirstRowRange)
                 ReleaseCOMObject(FirstRowRange)
                 System.GC.Collect()
             End If
@@ -540,8 +540,8 @@ Partial Public Class Custom
                     Dim MapTosplit() As String = Split(LoopProperty.Value.ToString, "<|>")
                     MapTOValues.Add(MapTosplit(0), MapTosplit(1))
                 End If
-                Call System.Runtime.InteropServices.Marshal.ReleaseComObject(LoopProperty)
-                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(LoopProperty)
+                If System.Runtime.InteropServices.Marshal.IsComObject(LoopProperty) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(LoopProperty)
+                If System.Runtime.InteropServices.Marshal.IsComObject(LoopProperty) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(LoopProperty)
                 LoopProperty = Nothing
             Next
             ' Categories still to map start as every distinct non-empty value in the source column
@@ -603,8 +603,8 @@ Partial Public Class Custom
                 If LoocustomProperties.Name Like "ExcelGenieAccountCategories*" Then
                     CustomPropertyToWriteValue.Append(LoocustomProperties.Value)
                 End If
-                Call System.Runtime.InteropServices.Marshal.ReleaseComObject(LoocustomProperties)
-                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(LoocustomProperties)
+                If System.Runtime.InteropServices.Marshal.IsComObject(LoocustomProperties) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(LoocustomProperties)
+                If System.Runtime.InteropServices.Marshal.IsComObject(LoocustomProperties) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(LoocustomProperties)
                 LoocustomProperties = Nothing
             Next
 
@@ -673,8 +673,8 @@ Partial Public Class Custom
                     System.GC.WaitForPendingFinalizers()
 
                     'release the excel object
-                    Call System.Runtime.InteropServices.Marshal.ReleaseComObject(ExcelGenieAccountCategoriesSheet)
-                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(ExcelGenieAccountCategoriesSheet)
+                    If System.Runtime.InteropServices.Marshal.IsComObject(ExcelGenieAccountCategoriesSheet) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(ExcelGenieAccountCategoriesSheet)
+                    If System.Runtime.InteropServices.Marshal.IsComObject(ExcelGenieAccountCategoriesSheet) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(ExcelGenieAccountCategoriesSheet)
                     ExcelGenieAccountCategoriesSheet = Nothing
                     System.GC.Collect()
                     System.GC.WaitForPendingFinalizers()
@@ -773,8 +773,8 @@ Partial Public Class Custom
                         DeletedACMapProperty = True
                         Exit For
                     Else
-                        Call System.Runtime.InteropServices.Marshal.ReleaseComObject(LoopProperty)
-                        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(LoopProperty)
+                        If System.Runtime.InteropServices.Marshal.IsComObject(LoopProperty) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(LoopProperty)
+                        If System.Runtime.InteropServices.Marshal.IsComObject(LoopProperty) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(LoopProperty)
                         LoopProperty = Nothing
                     End If
                 Next
