@@ -35,7 +35,23 @@ Public Class ReportTreeInfo
         ColumnToApplyMatchRuleTo = objStored.ColumnToApplyMatchRuleTo
         ColumnToSimpleFilterForValue = objStored.ColumnToSimpleFilterForValue
         ColumnToDescribeAccount = objStored.ColumnToDescribeAccount
+        OtherDisplayColumnsInDesignMode = objStored.OtherDisplayColumnsInDesignMode
     End Sub
+
+    ''' <summary>
+    ''' New info for the workbook from the add-in's defaults (not yet saved); the other columns
+    ''' shown while designing go with it.
+    ''' </summary>
+    Public Sub New(workbook As Object, columnToApplyMatchRuleTo As String, columnToSimpleFilterForValue As String, otherDisplayColumnsInDesignMode As String(), columnToDescribeAccount As String)
+        mobjWB = workbook
+        Me.ColumnToApplyMatchRuleTo = columnToApplyMatchRuleTo
+        Me.ColumnToSimpleFilterForValue = columnToSimpleFilterForValue
+        Me.OtherDisplayColumnsInDesignMode = otherDisplayColumnsInDesignMode
+        Me.ColumnToDescribeAccount = columnToDescribeAccount
+    End Sub
+
+    <XmlArray("otherdisplaycolumns"), XmlArrayItem("column")>
+    Public Property OtherDisplayColumnsInDesignMode As String()
 
     ''' <summary>
     ''' Writes the info to the workbook it was loaded from, replacing what was stored.
