@@ -20,15 +20,10 @@ namespace Evdavia.NET
 
             try
             {
-                comType = System.Type.GetTypeFromProgID(classID);
-                // GetTypeFromProgID returns null for an unregistered ProgID rather than throwing,
-                // so the check turns that case into a descriptive error.
-                if (comType == null)
-                {
-                    throw(new Exception("The type [" + classID + "] could not be loaded."));
-                }
-
-                createdType = Activator.CreateInstance(comType);
+                // CreateObject finds the class by its ProgID (through COM, or under Mono among the
+                // assemblies beside the caller) and throws when there is none.
+                createdType = Microsoft.VisualBasic.Interaction.CreateObject(classID);
+                comType = createdType.GetType();
 
                 // objType is assigned only after creation succeeds, so on failure the caller's
                 // variable keeps its old value.

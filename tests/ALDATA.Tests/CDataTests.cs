@@ -56,7 +56,7 @@ public class CDataTests
         new CData(conn).ExecTransaction("CREATE VIEW report_names AS SELECT name FROM report");
         string file = conn.Split(';')[1].Substring("Data Source=".Length);
         var tables = new FENVELIN.CData("Driver={Microsoft Access Driver (*.mdb)};Dbq=" + file + ";Uid=;Pwd=;").GetSchema_Tables();
-        Assert.Equal(16, tables.Length);
+        Assert.Equal(18, tables.Length);
         Assert.Contains("tenant_conn_cache", tables);
         Assert.DoesNotContain("report_names", tables);
     }
