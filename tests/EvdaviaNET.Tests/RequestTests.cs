@@ -60,6 +60,21 @@ namespace EvdaviaNET.Tests
         }
 
         [Fact]
+        public void RunLaunchesTheReportOnTheEngineForTheSession()
+        {
+            string log = System.IO.Path.Combine(RepoPath, "engine.log");
+            Environment.SetEnvironmentVariable("STUB_LOG", log);
+            Repo.Logon("ann", "");
+            Repo.TenantCode = "ACME";
+            App.AddSessionVariable("PERIOD", "2024", true);
+            ((Report)Repo.Reports.Single()).Run();
+            for (int i = 0; i < 100 && !System.IO.File.Exists(log); i++) System.Threading.Thread.Sleep(100);
+            System.Threading.Thread.Sleep(200);
+            Assert.Equal("BICore.exe\t-R1\t-Iann\t-J{TENANT_CODE=ACME}{_privatePSWDAUTOGET=1}{_privateDBSERVER=}{_privateDBCATALOG=}{_privateDBUSER=}{_privateDBPASSWORD=}{_publicPERIOD=2024}",
+                         System.IO.File.ReadAllLines(log).Single());
+        }
+
+        [Fact]
         public void ShelledRequestsAskedToStopOrWithoutProcessAreKilledAndMarked()
         {
             Process sleeper = Process.Start("sleep", "60");
