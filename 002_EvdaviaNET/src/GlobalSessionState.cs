@@ -226,7 +226,7 @@ namespace Evdavia.NET
         {
             
             string S = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase);
-            S = S.Replace("file:\\", "");
+            S = S.Replace("file:\\", "").Replace("file:", "");
             return S;
         }
 
