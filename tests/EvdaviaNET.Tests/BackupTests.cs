@@ -8,7 +8,7 @@ namespace EvdaviaNET.Tests
     public class BackupTests : SessionBase
     {
         [Fact]
-        public void RepositoryIsBackedUpAndRestoredThroughTheCabinetTool()
+        public void RepositoryIsBackedUpRestoredAndCopied()
         {
             // The routines take Windows paths (MONO_IOMAP maps them) and run UR\cabarc.exe beside the library.
             Directory.CreateDirectory(Path.Combine(BinPath, "UR"));
@@ -36,6 +36,12 @@ namespace EvdaviaNET.Tests
                 Assert.Equal(2, done);
                 Assert.Equal("template", File.ReadAllText(Path.Combine(RepoPath, "Templates", "out.xlsx")));
                 Assert.Equal(new[] { "Sales" }, Names(Repo.Folders));
+
+                string copied = null;
+                App.RepositoryCopied += (from, to) => copied = to;
+                App.CopyRepository(RepoPath, Path.Combine(backupDir, "copy"));
+                Assert.Equal(Path.Combine(backupDir, "copy"), copied);
+                Assert.True(File.Exists(Path.Combine(backupDir, "copy", "Templates", "out.xlsx")));
             }
             finally
             {

@@ -59,7 +59,14 @@ namespace EvdaviaNET.Tests
                 "INSERT INTO report_entity (report_id, report_entity_type_id, entity_id) VALUES (2, 1, 2);" +
                 "INSERT INTO report_entity (report_id, report_entity_type_id, entity_id) VALUES (3, 1, 2);" +
                 "INSERT INTO acl (id, object_type_id, object_id) VALUES (1, 6, 1); INSERT INTO ace (acl_id) VALUES (1);" +
-                "INSERT INTO simple_schedule (report_id) VALUES (1);");
+                "INSERT INTO simple_schedule (report_id) VALUES (1);" +
+                "INSERT INTO report (id, name, consolidator, system_code, report_type, revision) VALUES (4, 'U', 3, 'GL', 'R', 2);" +
+                "INSERT INTO report (id, name, consolidator, system_code, report_type, revision) VALUES (6, 'V', 3, 'GL', 'R', 1);" +
+                "INSERT INTO report (id, name) VALUES (5, 'Sub');" +
+                "INSERT INTO report_entity (report_id, report_entity_type_id, entity_id) VALUES (5, 1, 2);" +
+                "INSERT INTO report_entity (report_id, report_entity_type_id, entity_id) VALUES (4, 9, 5);" +
+                "INSERT INTO report_entity (report_id, report_entity_type_id, entity_id) VALUES (4, 9, 3);" +
+                "INSERT INTO report_entity (report_id, report_entity_type_id, entity_id) VALUES (6, 9, 3);");
             var events = new System.Collections.Generic.List<string>();
             Repository repo = Repo;
             repo.ReportDeleted += (id, name) => events.Add("report " + id + " " + name);
@@ -69,9 +76,10 @@ namespace EvdaviaNET.Tests
             repo.DeleteReport(1, true, false);
             repo.DeleteReport(2, true);
             repo.DeleteReport(42);
+            repo.DeleteReports("GL", "R", 2);
 
-            Assert.Equal(new[] { "container of 1 Own", "template out.xlsx", "report 1 A", "report 2 B" }, events);
-            Assert.Equal(new[] { "C" }, Names(repo.Reports));
+            Assert.Equal(new[] { "container of 1 Own", "template out.xlsx", "report 1 A", "report 2 B", "report 5 Sub", "report 4 U" }, events);
+            Assert.Equal(new[] { "C", "V" }, Names(repo.Reports));
             Assert.Equal(1, Count("container"));
             Assert.Equal(0, Count("expression") + Count("acl") + Count("ace") + Count("simple_schedule"));
             Assert.Equal(new[] { "shared.xlsx" }, Directory.GetFiles(templates).Select(Path.GetFileName));

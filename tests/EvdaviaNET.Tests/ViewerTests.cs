@@ -26,6 +26,7 @@ namespace EvdaviaNET.Tests
             {
                 foreach (frmReportViewer f in Application.OpenForms.OfType<frmReportViewer>().ToArray())
                 {
+                    if (tree != null) return;
                     TreeView tv = f.Controls.OfType<TreeView>().Single();
                     tree = tv.Nodes.Cast<TreeNode>().Select(n => n.Name + ":" + string.Join(",", n.Nodes.Cast<TreeNode>().Select(c => c.Name + "=" + c.Text))).ToArray();
                     f.btnRun.PerformClick();
