@@ -62,7 +62,9 @@ namespace ExcelHost
             }
             catch (Exception e)
             {
-                Console.Error.WriteLine("ExcelHost: " + (e is TargetInvocationException ? e.InnerException : e).Message);
+                while (e is TargetInvocationException && e.InnerException != null) e = e.InnerException;
+                Console.Error.WriteLine("ExcelHost: " + e.Message);
+                if (Environment.GetEnvironmentVariable("EXCELHOST_TRACE") != null) Console.Error.WriteLine(e);
                 return 1;
             }
         }
@@ -89,6 +91,12 @@ namespace ExcelHost
             // An Excel-DNA add-in: its loader registers the add-in's commands and functions first.
             if (assembly.GetReferencedAssemblies().Any(a => a.Name == "ExcelDna.Integration"))
                 Assembly.LoadFrom(Path.Combine(Path.GetDirectoryName(assembly.Location), "ExcelDna.Integration.dll")).GetType("ExcelDna.Integration.ExcelIntegration").GetMethod("RegisterAddIn").Invoke(null, new object[] { assembly });
+            // A VSTO add-in: the runtime makes its ThisAddIn and ribbons and raises their Load and Startup.
+            if (assembly.GetReferencedAssemblies().Any(a => a.Name == "Microsoft.Office.Tools"))
+            {
+                Assembly.LoadFrom(Path.Combine(folder, "Microsoft.Office.Tools.dll")).GetType("Microsoft.Office.Tools.AddInBase").GetMethod("Load").Invoke(null, new object[] { assembly, app });
+                Console.WriteLine("started " + assembly.GetName().Name + " (VSTO)");
+            }
             if (start == null) return;
             int dot = start.LastIndexOf('.');
             var type = assembly.GetType(start.Substring(0, dot), true, true);

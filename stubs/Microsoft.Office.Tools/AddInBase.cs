@@ -75,15 +75,30 @@ namespace Microsoft.Office.Tools
         public static AddInBase Load(Assembly addIn, object application)
         {
             var factory = new ApplicationFactory(application);
-            var type = addIn.GetTypes().First(t => t.IsDefined(typeof(Microsoft.VisualStudio.Tools.Applications.Runtime.StartupObjectAttribute), false));
+            Type[] types;
+            try { types = addIn.GetTypes(); }
+            catch (ReflectionTypeLoadException e) { types = e.Types.Where(t => t != null).ToArray(); } // classes on a framework the host lacks (WPF under Mono)
+            var type = types.First(t => t.IsDefined(typeof(Microsoft.VisualStudio.Tools.Applications.Runtime.StartupObjectAttribute), false));
             var instance = (AddInBase)Activator.CreateInstance(type, BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic, null, new object[] { factory, null }, null);
             instance.Initialize();
             instance.InitializeDataBindings();
-            foreach (var ribbonType in addIn.GetTypes().Where(t => typeof(RibbonBase).IsAssignableFrom(t) && !t.IsAbstract))
+            foreach (var ribbonType in types.Where(t => IsRibbon(t)))
                 factory.GetRibbonFactory().Ribbons.Add((RibbonBase)Activator.CreateInstance(ribbonType, true));
             foreach (var ribbon in factory.GetRibbonFactory().Ribbons) ribbon.RaiseLoad();
+            // The user's ribbon clicks: each button as a host macro "<Ribbon>.<button>" (what the host runner's --run fires).
+            var macros = application.GetType().GetField("Macros")?.GetValue(application) as System.Collections.Generic.IDictionary<string, Delegate>;
+            if (macros != null)
+                foreach (var ribbon in factory.GetRibbonFactory().Ribbons)
+                    foreach (var button in ribbon.Tabs.SelectMany(t => t.Groups).SelectMany(g => g.Items).SelectMany(c => c is RibbonMenu m ? m.Items.Prepend(c) : new[] { c }).OfType<RibbonButton>())
+                        macros[ribbon.GetType().Name + "." + button.Name] = new Action(button.PerformClick);
             instance.FinishInitialization();
             return instance;
+        }
+
+        private static bool IsRibbon(Type type)
+        {
+            try { return typeof(RibbonBase).IsAssignableFrom(type) && !type.IsAbstract; }
+            catch (TypeLoadException) { return false; } // a class on a framework the host lacks
         }
 
         /// <summary>What Office does on unloading the add-in.</summary>
