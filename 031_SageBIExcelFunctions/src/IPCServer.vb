@@ -40,7 +40,7 @@ Class IPCServer
     ''' </summary>
     Friend Shared Sub EnsureServerStarted()
         If Not _serverstarted Then
-            _npserver = New NamedPipeServerStream("RDASERVER_0bf6a1a8-6a88-4653-ab43-01fc8f248c93_" & System.Diagnostics.Process.GetCurrentProcess().Id, PipeDirection.InOut, 1, PipeTransmissionMode.Message, PipeOptions.Asynchronous, 10, 10)
+            _npserver = New NamedPipeServerStream("RDASERVER_0bf6a1a8-6a88-4653-ab43-01fc8f248c93_" & System.Diagnostics.Process.GetCurrentProcess().Id, PipeDirection.InOut, 1, Protocol.TransmissionMode, PipeOptions.Asynchronous, 10, 10)
 
             _serverstarted = True
 
@@ -102,7 +102,7 @@ Class IPCServer
 
         'Wait for the RDA to establish a connection
         _npserver.WaitForConnection()
-        _npserver.WaitForPipeDrain() 'For good measure
+        Protocol.WaitForPipeDrain(_npserver) 'For good measure
 
 
         ' Set to byte or message transmission mode according to pipe connection.
@@ -181,7 +181,7 @@ Class IPCServer
         'Send the response
         _npserver.Write(rc, 0, rc.Length)
 
-        _npserver.WaitForPipeDrain() 'Ensures the data is flushed and read by the other party
+        Protocol.WaitForPipeDrain(_npserver) 'Ensures the data is flushed and read by the other party
 
 
         _npserver.Disconnect() 'Disconnects it not the connection, this implies that when the GUI trie to reestablish the connection it will be ready to wait on this availability  

@@ -67,12 +67,7 @@ Partial Public Class ThisAddIn
         SetDefaultLanguage()
         LoadReportingAssembliesAndTheirConfigurations()
         MemoryMonitor.Initialise()
-        Try
-            IPCServer.EnsureServerStarted()
-        Catch ex As PlatformNotSupportedException
-            ' Message-mode pipes are Windows only: the other add-in can't reach this one, the rest runs.
-            Trace(ex.Message)
-        End Try
+        IPCServer.EnsureServerStarted()
         AddHandler _app.WorkbookOpen, AddressOf WorkbookOpened
         AddHandler _app.WorkbookActivate, Sub(wb As EXCEL.Workbook) WorkbookActivated(wb)
         AddHandler _app.SheetActivate, Sub(sh As Object) SheetActivated(TryCast(sh, EXCEL.Worksheet))

@@ -13,6 +13,34 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
     /// </summary>
     public class Protocol
     {
+        /// <summary>
+        /// Message-mode pipes exist on Windows only; elsewhere (Mono on Unix) both ends stay in byte
+        /// mode and each frame is read by its length header.
+        /// </summary>
+        public static readonly PipeTransmissionMode TransmissionMode =
+            Environment.OSVersion.Platform == PlatformID.Win32NT ? PipeTransmissionMode.Message : PipeTransmissionMode.Byte;
+
+        /// <summary>
+        /// Waits until the other end has read everything written; byte-mode pipes can't tell.
+        /// </summary>
+        public static void WaitForPipeDrain(PipeStream pipe)
+        {
+            if (TransmissionMode == PipeTransmissionMode.Message)
+                pipe.WaitForPipeDrain();
+        }
+
+        /// <summary>
+        /// After a request is written: waits for the server to read it, then busy-waits on
+        /// IsMessageComplete (spinning the CPU until the flag is set). In byte mode GetResponse
+        /// blocks on the header instead.
+        /// </summary>
+        internal static void WaitForResponse(NamedPipeClientStream pipe)
+        {
+            WaitForPipeDrain(pipe);
+            if (TransmissionMode == PipeTransmissionMode.Message)
+                do { }
+                while (!pipe.IsMessageComplete);
+        }
  
         internal static byte[] MakeRequestMessage(Request.RequestTypes requestType, String messageText)
         {

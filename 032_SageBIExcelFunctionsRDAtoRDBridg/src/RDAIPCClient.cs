@@ -91,23 +91,18 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
 
             IResultSet rs = null;                     
 
-            // Message mode must be set after connecting, because the pipe handle does not exist
+            // The read mode must be set after connecting, because the pipe handle does not exist
             // before Connect.
-            _pipeClient.ReadMode = PipeTransmissionMode.Message;
+            _pipeClient.ReadMode = Protocol.TransmissionMode;
 
             // The message is length prefix, type, then UTF-8 text, as built by
             // Protocol.MakeRequestMessage.
             byte[] requestMessageBytes = Protocol.MakeRequestMessage(Request.RequestTypes.ExecuteXMLQuery, xmlQuery);
             _pipeClient.Write(requestMessageBytes, 0, requestMessageBytes.Length);
 
-            // Blocks until the server has read everything written, so the reply is only read after
-            // the request is consumed.
-            _pipeClient.WaitForPipeDrain();
-
-            // Busy-waits on IsMessageComplete before reading; this spins the CPU until the flag is
-            // set.
-            do { }
-            while (!_pipeClient.IsMessageComplete);
+            // Where message mode exists, waits for the server to read the request and busy-waits on
+            // IsMessageComplete before reading.
+            Protocol.WaitForResponse(_pipeClient);
 
             Response response = Protocol.GetResponse(_pipeClient);
             string xResultSet = response.Data;
@@ -136,16 +131,13 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
             if (!ConnectPipe(ref _error))
                 return;
 
-            _pipeClient.ReadMode = PipeTransmissionMode.Message;
+            _pipeClient.ReadMode = Protocol.TransmissionMode;
 
             // Requests with no payload send a single space.
             byte[] requestMessageBytes = Protocol.MakeRequestMessage(Request.RequestTypes.ShowTaskPane, " ");
             _pipeClient.Write(requestMessageBytes, 0, requestMessageBytes.Length);
 
-            _pipeClient.WaitForPipeDrain();
-
-            do { }
-            while (!_pipeClient.IsMessageComplete);
+            Protocol.WaitForResponse(_pipeClient);
 
             Response response = Protocol.GetResponse(_pipeClient);
             _pipeClient.Close();
@@ -166,15 +158,12 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
             if (!ConnectPipe(ref _error))
                 return;
 
-            _pipeClient.ReadMode = PipeTransmissionMode.Message;
+            _pipeClient.ReadMode = Protocol.TransmissionMode;
 
             byte[] requestMessageBytes = Protocol.MakeRequestMessage(Request.RequestTypes.StartRDAddInDataLoad, " ");
             _pipeClient.Write(requestMessageBytes, 0, requestMessageBytes.Length);
 
-            _pipeClient.WaitForPipeDrain();
-
-            do { }
-            while (!_pipeClient.IsMessageComplete);
+            Protocol.WaitForResponse(_pipeClient);
 
             Response response = Protocol.GetResponse(_pipeClient);
             _pipeClient.Close();
@@ -193,15 +182,12 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
             if (!ConnectPipe(ref _error))
                 return;
 
-            _pipeClient.ReadMode = PipeTransmissionMode.Message;
+            _pipeClient.ReadMode = Protocol.TransmissionMode;
 
             byte[] requestMessageBytes = Protocol.MakeRequestMessage(Request.RequestTypes.TurnOnAutoDataLoad, " ");
             _pipeClient.Write(requestMessageBytes, 0, requestMessageBytes.Length);
 
-            _pipeClient.WaitForPipeDrain();
-
-            do { }
-            while (!_pipeClient.IsMessageComplete);
+            Protocol.WaitForResponse(_pipeClient);
 
             Response response = Protocol.GetResponse(_pipeClient);
             _pipeClient.Close();
@@ -220,15 +206,12 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
             if (!ConnectPipe(ref _error))
                 return;
 
-            _pipeClient.ReadMode = PipeTransmissionMode.Message;
+            _pipeClient.ReadMode = Protocol.TransmissionMode;
 
             byte[] requestMessageBytes = Protocol.MakeRequestMessage(Request.RequestTypes.TurnOffAutoDataLoad, " ");
             _pipeClient.Write(requestMessageBytes, 0, requestMessageBytes.Length);
 
-            _pipeClient.WaitForPipeDrain();
-
-            do { }
-            while (!_pipeClient.IsMessageComplete);
+            Protocol.WaitForResponse(_pipeClient);
 
             Response response = Protocol.GetResponse(_pipeClient);
             _pipeClient.Close();
@@ -250,15 +233,12 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
             if (!ConnectPipe(ref _error))
                 return "";
 
-            _pipeClient.ReadMode = PipeTransmissionMode.Message;
+            _pipeClient.ReadMode = Protocol.TransmissionMode;
 
             byte[] requestMessageBytes = Protocol.MakeRequestMessage(Request.RequestTypes.GetConfigFileText, "GETCONFIGFILETEXT");
             _pipeClient.Write(requestMessageBytes, 0, requestMessageBytes.Length);
 
-            _pipeClient.WaitForPipeDrain();
-
-            do { }
-            while (!_pipeClient.IsMessageComplete);
+            Protocol.WaitForResponse(_pipeClient);
 
             Response response = Protocol.GetResponse(_pipeClient);
             string configText = response.Data;
@@ -290,7 +270,7 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
 
             List<string[]> accounts = new List<string[]>();
          
-            _pipeClient.ReadMode = PipeTransmissionMode.Message;
+            _pipeClient.ReadMode = Protocol.TransmissionMode;
 
             // Parameters are joined with the shared delimiter; the server splits them back by
             // position.
@@ -298,10 +278,7 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
             byte[] requestMessageBytes = Protocol.MakeRequestMessage(Request.RequestTypes.GetAccountsForLink, requestText);
             _pipeClient.Write(requestMessageBytes, 0, requestMessageBytes.Length);
 
-            _pipeClient.WaitForPipeDrain();
-
-            do { }
-            while (!_pipeClient.IsMessageComplete);
+            Protocol.WaitForResponse(_pipeClient);
 
             Response response = Protocol.GetResponse(_pipeClient);
             string xAccounts = response.Data;
@@ -342,7 +319,7 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
 
             List<string[]> accounts = new List<string[]>();
 
-            _pipeClient.ReadMode = PipeTransmissionMode.Message;
+            _pipeClient.ReadMode = Protocol.TransmissionMode;
 
             // Three positional parameters: name, value, limit. An empty or null name is dropped by
             // MakeParamsString and shifts the rest.
@@ -350,10 +327,7 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
             byte[] requestMessageBytes = Protocol.MakeRequestMessage(Request.RequestTypes.GetAccountsForAttribute, requestText);
             _pipeClient.Write(requestMessageBytes, 0, requestMessageBytes.Length);
 
-            _pipeClient.WaitForPipeDrain();
-
-            do { }
-            while (!_pipeClient.IsMessageComplete);
+            Protocol.WaitForResponse(_pipeClient);
 
             Response response = Protocol.GetResponse(_pipeClient);
             string xAccounts = response.Data;
@@ -390,15 +364,12 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
             if (!ConnectPipe(ref _error))
                 return 0;
 
-            _pipeClient.ReadMode = PipeTransmissionMode.Message;
+            _pipeClient.ReadMode = Protocol.TransmissionMode;
 
             byte[] requestMessageBytes = Protocol.MakeRequestMessage(Request.RequestTypes.GetMaxSizeInBytesForAllAccountsLink, " ");
             _pipeClient.Write(requestMessageBytes, 0, requestMessageBytes.Length);
 
-            _pipeClient.WaitForPipeDrain();
-
-            do { }
-            while (!_pipeClient.IsMessageComplete);
+            Protocol.WaitForResponse(_pipeClient);
 
             Response response = Protocol.GetResponse(_pipeClient);
             string maxSize = response.Data;
@@ -422,15 +393,12 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
             if (!ConnectPipe(ref _error))
                 return;
 
-            _pipeClient.ReadMode = PipeTransmissionMode.Message;
+            _pipeClient.ReadMode = Protocol.TransmissionMode;
 
             byte[] requestMessageBytes = Protocol.MakeRequestMessage(Request.RequestTypes.UpdateLayoutsList, " ");
             _pipeClient.Write(requestMessageBytes, 0, requestMessageBytes.Length);
 
-            _pipeClient.WaitForPipeDrain();
-
-            do { }
-            while (!_pipeClient.IsMessageComplete);
+            Protocol.WaitForResponse(_pipeClient);
 
             Response response = Protocol.GetResponse(_pipeClient);
             _pipeClient.Close();

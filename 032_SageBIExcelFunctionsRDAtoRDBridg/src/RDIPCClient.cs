@@ -81,15 +81,12 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
             if (!ConnectPipe(ref _error))
                 return;
 
-            _pipeClient.ReadMode = PipeTransmissionMode.Message;
+            _pipeClient.ReadMode = Protocol.TransmissionMode;
 
             byte[] requestMessageBytes = Protocol.MakeRequestMessage(RDAToRDRequest.RequestTypes.ReloadRDAAddIn, multiversionConfigNameToActivate);
             _pipeClient.Write(requestMessageBytes, 0, requestMessageBytes.Length);
 
-            _pipeClient.WaitForPipeDrain();
-
-            do { }
-            while (!_pipeClient.IsMessageComplete);
+            Protocol.WaitForResponse(_pipeClient);
 
             Response response = Protocol.GetResponse(_pipeClient);
             _pipeClient.Close();
@@ -114,15 +111,12 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
             if (!ConnectPipe(ref _error))
                 return "";
 
-            _pipeClient.ReadMode = PipeTransmissionMode.Message;
+            _pipeClient.ReadMode = Protocol.TransmissionMode;
 
             byte[] requestMessageBytes = Protocol.MakeRequestMessage(RDAToRDRequest.RequestTypes.ReloadRDAAddIn_GetMultiVerConfigNameToActivate, " ");
             _pipeClient.Write(requestMessageBytes, 0, requestMessageBytes.Length);
 
-            _pipeClient.WaitForPipeDrain();
-
-            do { }
-            while (!_pipeClient.IsMessageComplete);
+            Protocol.WaitForResponse(_pipeClient);
 
             Response response = Protocol.GetResponse(_pipeClient);
             _pipeClient.Close();
@@ -154,15 +148,12 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
             if (!ConnectPipe(ref _error))
                 return null;
 
-            _pipeClient.ReadMode = PipeTransmissionMode.Message;
+            _pipeClient.ReadMode = Protocol.TransmissionMode;
 
             byte[] requestMessageBytes = Protocol.MakeRequestMessage(RDAToRDRequest.RequestTypes.GetListOfLayouts, " ");
             _pipeClient.Write(requestMessageBytes, 0, requestMessageBytes.Length);
 
-            _pipeClient.WaitForPipeDrain();
-
-            do { }
-            while (!_pipeClient.IsMessageComplete);
+            Protocol.WaitForResponse(_pipeClient);
 
             Response response = Protocol.GetResponse(_pipeClient);
             _pipeClient.Close();
@@ -190,15 +181,12 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
             if (!ConnectPipe(ref _error))
                 return;
 
-            _pipeClient.ReadMode = PipeTransmissionMode.Message;
+            _pipeClient.ReadMode = Protocol.TransmissionMode;
 
             byte[] requestMessageBytes = Protocol.MakeRequestMessage(RDAToRDRequest.RequestTypes.GenerateThisLayout, layoutName);
             _pipeClient.Write(requestMessageBytes, 0, requestMessageBytes.Length);
 
-            _pipeClient.WaitForPipeDrain();
-
-            do { }
-            while (!_pipeClient.IsMessageComplete);
+            Protocol.WaitForResponse(_pipeClient);
 
             Response response = Protocol.GetResponse(_pipeClient);
             _pipeClient.Close();
@@ -218,15 +206,12 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
             if (!ConnectPipe(ref _error))
                 return;
 
-            _pipeClient.ReadMode = PipeTransmissionMode.Message;
+            _pipeClient.ReadMode = Protocol.TransmissionMode;
 
             byte[] requestMessageBytes = Protocol.MakeRequestMessage(RDAToRDRequest.RequestTypes.OpenManageLayouts, " ");
             _pipeClient.Write(requestMessageBytes, 0, requestMessageBytes.Length);
 
-            _pipeClient.WaitForPipeDrain();
-
-            do { }
-            while (!_pipeClient.IsMessageComplete);
+            Protocol.WaitForResponse(_pipeClient);
 
             Response response = Protocol.GetResponse(_pipeClient);
             _pipeClient.Close();
