@@ -21,7 +21,7 @@ Namespace ZenlaLintoSyracuseBridge
                 client.Connect(CONNECT_TIMEOUT_MS)
                 Dim data() As Byte = Encoding.UTF8.GetBytes(If(Argument Is Nothing, Command, Command & "|" & Convert.ToString(Argument)))
                 client.Write(data, 0, data.Length)
-                client.WaitForPipeDrain()
+                client.Flush()
             End Using
         End Sub
 
