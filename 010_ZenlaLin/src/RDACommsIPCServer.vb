@@ -28,7 +28,7 @@ Class RDACommsIPCServer
             ' At most one instance may exist for this name, and creating a second would throw. The
             ' started flag keeps that from happening.
             _npserver = New NamedPipeServerStream(pipename, PipeDirection.InOut, 1, _
-                                                  PipeTransmissionMode.Message, PipeOptions.Asynchronous, 10, 10)
+                                                  Protocol.TransmissionMode, PipeOptions.Asynchronous, 10, 10)
             _serverstarted = True
             Dim _listenthread As New Thread(AddressOf ListenForRequest)
             _listenthread.Name = "RDSERVERTHREAD"
@@ -45,7 +45,7 @@ Class RDACommsIPCServer
         'success, or failure are both okay, just so long as the awaiter doesn't time out
         '(and we don't throw an exception because the server is already running)
         _npserver.WaitForConnection()
-        _npserver.WaitForPipeDrain()
+        Protocol.WaitForPipeDrain(_npserver)
         'Why the call above instead of asynchronous":
         'BeginWaitForConnection used BeginWaitForPipeDrain, which ALWAYS throws a timeout exception
         '(so even if the client connects and sends data, we fall to this next statement)
@@ -119,7 +119,7 @@ Class RDACommsIPCServer
         End Try
         _npserver.Write(data, 0, data.Length)
         ' Waits until the client has read the reply, so disconnecting does not cut it off.
-        _npserver.WaitForPipeDrain()
+        Protocol.WaitForPipeDrain(_npserver)
         _npserver.Disconnect()
         ' Listens for the next client, so requests are served one after another.
         ListenForRequest()

@@ -17,11 +17,7 @@ Partial Public Class ThisAddIn
         AddHandler Application.WorkbookBeforeClose, AddressOf App_Workbook_BeforeClose
         AddHandler Application.SheetActivate, AddressOf App_Sheet_Activate
 
-        Try
-            RDACommsIPCServer.EnsureServerStarted()
-        Catch ex As PlatformNotSupportedException
-            ' A system without message-mode pipes: the link with the spreadsheet-functions add-in is not offered.
-        End Try
+        RDACommsIPCServer.EnsureServerStarted()
 
         If Application.ActiveWorkbook IsNot Nothing Then App_Workbook_Open(Application.ActiveWorkbook)
     End Sub
