@@ -205,12 +205,18 @@ Public Class fmMain
     Private Function IsSystemProcess(ByRef Process As Process) As Boolean
         Dim lResult As Boolean = False
 
-        Select Case Process.ProcessName.ToUpper
-            Case "SYSTEM"
-                lResult = True
-            Case "IDLE"
-                lResult = True
-        End Select
+        Try
+            Select Case Process.ProcessName.ToUpper
+                Case "SYSTEM"
+                    lResult = True
+                Case "IDLE"
+                    lResult = True
+            End Select
+        Catch ex As Exception
+            ' Under Mono the name of a process that ended during the listing can no longer be read;
+            ' such a process is passed over like a system one.
+            lResult = True
+        End Try
         Return lResult
     End Function
     Private Sub HandleError(ByVal Message As String)

@@ -23,7 +23,7 @@ Partial Class frmSetupDistReportingUnit
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.ElementHost2 = New System.Windows.Forms.Integration.ElementHost()
-        Me.PublishingDirectives1 = New PublishingDirectives()
+        Me.PublishingDirectives1 = New Global.ZenlaLin.PublishingDirectives()
         Me.SuspendLayout()
         '
         'ElementHost2
@@ -49,5 +49,5 @@ Partial Class frmSetupDistReportingUnit
 
     End Sub
     Friend WithEvents ElementHost2 As System.Windows.Forms.Integration.ElementHost
-    Friend PublishingDirectives1 As PublishingDirectives
+    Friend PublishingDirectives1 As Global.ZenlaLin.PublishingDirectives
 End Class
