@@ -1,48 +1,15 @@
 using System.Collections.Generic;
 using SQL_Planner.Interfaces;
-using SQL_Planner.SQL_Patterns.DatabasePatterns;
 
 namespace SQL_Planner.SELECTStatement
 {
     /// <summary>
     /// The GROUP BY clause: its items in order.
     /// </summary>
-    public class GROUPBYClause
+    public class GROUPBYClause : ItemListClause
     {
-        List<ISQLPatternEater> _parts;
-
-        public GROUPBYClause(List<ISQLPatternEater> parts)
+        public GROUPBYClause(List<ISQLPatternEater> parts) : base("GROUP BY", parts)
         {
-            _parts = parts;
-        }
-
-        public List<ISQLPatternEater> Items
-        {
-            get { return _parts; }
-        }
-
-        public List<TABLEFIELDSPECIFIER> FieldsInvolved
-        {
-            get
-            {
-                List<TABLEFIELDSPECIFIER> fields = new List<TABLEFIELDSPECIFIER>();
-                foreach (ISQLPatternEater part in _parts)
-                    fields.AddRange(part.FieldsInvolved);
-                return fields;
-            }
-        }
-
-        public override string ToString()
-        {
-            return ToString(null);
-        }
-
-        public string ToString(Utilities.Renamer renamer)
-        {
-            List<string> items = new List<string>();
-            foreach (object o in _parts)
-                items.Add(Utilities.GetCorrectToString(o, renamer));
-            return items.Count == 0 ? "" : " GROUP BY " + string.Join(", ", items);
         }
     }
 }
