@@ -23,6 +23,7 @@ Partial Class WhatIfPane
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.ElementHost1 = New System.Windows.Forms.Integration.ElementHost()
+        Me.WhatIf1 = New ZenlaLin.WhatIf()
         Me.SuspendLayout()
         '
         'ElementHost1
@@ -33,7 +34,7 @@ Partial Class WhatIfPane
         Me.ElementHost1.Size = New System.Drawing.Size(340, 160)
         Me.ElementHost1.TabIndex = 0
         Me.ElementHost1.Text = "ElementHost1"
-        Me.ElementHost1.Child = Nothing
+        Me.ElementHost1.Child = Me.WhatIf1
         '
         'WhatIfPane
         '
@@ -46,5 +47,6 @@ Partial Class WhatIfPane
 
     End Sub
     Friend WithEvents ElementHost1 As System.Windows.Forms.Integration.ElementHost
+    Friend WithEvents WhatIf1 As ZenlaLin.WhatIf
 
 End Class

@@ -192,13 +192,13 @@ Public Module modWizard
         Return File.Exists(WrapPath(GetPublishingDirectivePath()) & DirName.Replace(".rul", "") & ".rul")
     End Function
 
-    ''' <summary>Takes the instruction off every unit of every reporting tree, and saves each tree.</summary>
+    ''' <summary>Takes the instruction off every unit of every reporting tree, and saves each tree to its own file.</summary>
     Public Sub DeleteDirectiveFromAllFoundReportingTrees(ByVal DirName As String)
         Dim treeMgr = GetReportingTreeManager()
         For Each strTree As String In treeMgr.TreeList
             Dim treeEntity As New Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity(strTree)
             RemoveDirective(treeEntity, DirName.Replace(".rul", ""))
-            treeEntity.Save(WrapPath(GetReportingTreesPath()) & treeEntity.Name & ".tre")
+            treeEntity.Save(strTree)
         Next
     End Sub
 

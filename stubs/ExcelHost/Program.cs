@@ -19,6 +19,11 @@ namespace ExcelHost
 
         public static int Main(string[] args)
         {
+            // As Office does, the add-in runs in a domain of its own whose base folder is the add-in's (its plug-ins and files).
+            int at = Array.IndexOf(args, "--addin");
+            if (at >= 0 && at + 1 < args.Length && AppDomain.CurrentDomain.IsDefaultAppDomain())
+                return AppDomain.CreateDomain("add-in", null, new AppDomainSetup { ApplicationBase = Path.GetDirectoryName(Path.GetFullPath(args[at + 1])) })
+                                .ExecuteAssembly(typeof(Program).Assembly.Location, args);
             var app = new Application();
             AppDomain.CurrentDomain.SetData("Excel.Application", app); // the running Excel, as add-ins find it
             var actions = new List<KeyValuePair<string, string>>();

@@ -104,7 +104,10 @@ namespace Microsoft.Office.Interop.Excel
     {
         [System.Runtime.CompilerServices.IndexerName("LanguageID")]
         public MsoLanguageID this[MsoAppLanguageID Id] =>
-            (MsoLanguageID)(Id == MsoAppLanguageID.msoLanguageIDUI ? CultureInfo.CurrentUICulture : CultureInfo.InstalledUICulture).LCID;
+            Language(Id == MsoAppLanguageID.msoLanguageIDUI ? CultureInfo.CurrentUICulture : CultureInfo.InstalledUICulture);
+
+        // Excel always has a language: where the running culture is the invariant one (a C locale), en-US.
+        private static MsoLanguageID Language(CultureInfo culture) => (MsoLanguageID)(culture.LCID == CultureInfo.InvariantCulture.LCID ? 1033 : culture.LCID);
     }
 
     internal static class Formula

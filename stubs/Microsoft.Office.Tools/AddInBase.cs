@@ -85,12 +85,15 @@ namespace Microsoft.Office.Tools
             foreach (var ribbonType in types.Where(t => IsRibbon(t)))
                 factory.GetRibbonFactory().Ribbons.Add((RibbonBase)Activator.CreateInstance(ribbonType, true));
             foreach (var ribbon in factory.GetRibbonFactory().Ribbons) ribbon.RaiseLoad();
-            // The user's ribbon clicks: each button as a host macro "<Ribbon>.<button>" (what the host runner's --run fires).
+            // The user's ribbon clicks: each button as a host macro "<Ribbon>.<button>" (what the host runner's --run fires),
+            // also those added to the ribbon later.
             var macros = application.GetType().GetField("Macros")?.GetValue(application) as System.Collections.Generic.IDictionary<string, Delegate>;
             if (macros != null)
                 foreach (var ribbon in factory.GetRibbonFactory().Ribbons)
-                    foreach (var button in ribbon.Tabs.SelectMany(t => t.Groups).SelectMany(g => g.Items).SelectMany(c => c is RibbonMenu m ? m.Items.Prepend(c) : new[] { c }).OfType<RibbonButton>())
-                        macros[ribbon.GetType().Name + "." + button.Name] = new Action(button.PerformClick);
+                {
+                    ribbon.Macros = macros;
+                    ribbon.Register(ribbon, true);
+                }
             instance.FinishInitialization();
             return instance;
         }
