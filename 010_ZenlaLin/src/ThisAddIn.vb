@@ -1281,6 +1281,21 @@ Partial Public Class ThisAddIn
 
     End Sub
 
+    ''' <summary>
+    ''' The Drill Down item of the Cell context menu (shown for a workbook with a repository path), its
+    ''' click running the drill tool on the active cell.
+    ''' </summary>
+    Private Sub AddDrillDownMenuItemToContextMenu()
+        btnContextMenuDrillDown = CType(Application.CommandBars("Cell").Controls.Add(Type:=MsoControlType.msoControlButton, Temporary:=True), CommandBarButton)
+        btnContextMenuDrillDown.Caption = GetResValue("RIBBONDESIGNER_DRILL_DOWN", "Drill Down")
+        btnContextMenuDrillDown.Visible = False
+        AddHandler btnContextMenuDrillDown.Click, AddressOf btnContextMenuDrillDown_Click
+    End Sub
+
+    Private Sub btnContextMenuDrillDown_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean)
+        ExecuteDrillDown()
+    End Sub
+
     Public Sub ExecuteDrillDownSepThread()
         Dim co As Object
         Dim strReport As String

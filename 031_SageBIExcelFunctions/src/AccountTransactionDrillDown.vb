@@ -171,9 +171,8 @@ Public Class AccountTransactionDrillDownViaIntelligence
         Finally
             _excelApp.DisplayAlerts = previousDisplayAlert
             If oRs IsNot Nothing Then
-                ' The recordset is a COM object, so it is released here rather than left to
-                ' the garbage collector.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
+                ' A COM recordset is released here rather than left to the garbage collector.
+                If System.Runtime.InteropServices.Marshal.IsComObject(oRs) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oRs)
                 oRs = Nothing
             End If
             If sdk IsNot Nothing Then

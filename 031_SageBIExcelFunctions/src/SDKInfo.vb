@@ -351,7 +351,7 @@ Friend Class SDKInfo
     End Function
 
     Friend Sub Dispose()
-        If mobjADODBFactory IsNot Nothing Then
+        If mobjADODBFactory IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(mobjADODBFactory) Then
             System.Runtime.InteropServices.Marshal.ReleaseComObject(mobjADODBFactory)
         End If
     End Sub

@@ -97,7 +97,7 @@ Friend NotInheritable Class SecString
             Throw
 
         Finally
-            If Not objCADareFactory Is Nothing Then Marshal.ReleaseComObject(objCADareFactory)
+            If Not objCADareFactory Is Nothing AndAlso Marshal.IsComObject(objCADareFactory) Then Marshal.ReleaseComObject(objCADareFactory)
         End Try
 
     End Function
@@ -189,7 +189,7 @@ Friend NotInheritable Class SecString
             Throw
 
         Finally
-            If Not objCADareFactory Is Nothing Then Marshal.ReleaseComObject(objCADareFactory)
+            If Not objCADareFactory Is Nothing AndAlso Marshal.IsComObject(objCADareFactory) Then Marshal.ReleaseComObject(objCADareFactory)
         End Try
 
     End Function
@@ -250,7 +250,7 @@ Friend NotInheritable Class SecString
         Catch ee As Exception
             Throw
         Finally
-            If Not objCADAO Is Nothing Then
+            If Not objCADAO Is Nothing AndAlso Marshal.IsComObject(objCADAO) Then
                 Marshal.ReleaseComObject(objCADAO)
             End If
         End Try
@@ -299,7 +299,7 @@ Friend NotInheritable Class SecString
         Catch ee As Exception
             Throw
         Finally
-            If Not objCADAO Is Nothing Then
+            If Not objCADAO Is Nothing AndAlso Marshal.IsComObject(objCADAO) Then
                 Marshal.ReleaseComObject(objCADAO)
             End If
 

@@ -1,5 +1,6 @@
 // Stands in for ADODB (ActiveX Data Objects, COM): a Connection that hands the SQL to the
-// ADO.NET provider that its OLE DB provider name stands for, and the enums the code uses.
+// ADO.NET provider that its OLE DB provider name stands for (SQL Server Compact, Jet through the
+// Jet stand-in System.Data.Jet), a Command, and the enums the code uses.
 using System;
 using System.Data;
 using System.Data.Common;
@@ -12,12 +13,22 @@ namespace ADODB
 
         public string ConnectionString { get; set; }
 
+        public int CommandTimeout { get; set; } = 30;
+
         /// <summary>
         /// "Provider=Microsoft.SQLSERVER.CE.OLEDB..." opens the SQL Server Compact database (its
-        /// ADO.NET classes, System.Data.SqlServerCe, take the same string without Provider).
+        /// ADO.NET classes, System.Data.SqlServerCe, take the same string without Provider); a Jet
+        /// string opens its file through the Jet stand-in (System.Data.Jet, beside this assembly).
         /// </summary>
         public void Open()
         {
+            Type jet = Type.GetType("System.Data.Jet.JetConnection, System.Data.Jet", false);
+            if (jet != null && (bool)jet.GetMethod("IsJet").Invoke(null, new object[] { ConnectionString }))
+            {
+                _db = (DbConnection)Activator.CreateInstance(jet, ConnectionString);
+                _db.Open();
+                return;
+            }
             var b = new DbConnectionStringBuilder { ConnectionString = ConnectionString };
             object provider;
             b.TryGetValue("Provider", out provider);
@@ -36,11 +47,20 @@ namespace ADODB
             _db = null;
         }
 
+        /// <summary>Runs the SQL and hands back its rows as a recordset.</summary>
+        public Recordset Execute(string CommandText)
+        {
+            var rs = new Recordset { ActiveConnection = this };
+            Fill(rs, CommandText);
+            return rs;
+        }
+
         internal void Fill(Recordset rs, string sql)
         {
             using (DbCommand cmd = _db.CreateCommand())
             {
                 cmd.CommandText = sql;
+                cmd.CommandTimeout = CommandTimeout;
                 using (DbDataReader r = cmd.ExecuteReader())
                 {
                     DataTable schema = r.GetSchemaTable();
@@ -76,6 +96,15 @@ namespace ADODB
             if (t == typeof(string)) return DataTypeEnum.adVarWChar;
             return DataTypeEnum.adVariant;
         }
+    }
+
+    /// <summary>SQL text to run on a connection (a recordset's Open takes it as its source).</summary>
+    public class Command
+    {
+        public object ActiveConnection { get; set; }
+        public string CommandText { get; set; }
+        public int CommandTimeout { get; set; } = 30;
+        public object CommandType { get; set; } = CommandTypeEnum.adCmdText;
     }
 
     public enum DataTypeEnum

@@ -19,6 +19,9 @@ namespace ADODB
 
         public bool EOF => Position >= Rows.Count;
 
+        /// <summary>Never moved before the first row here, so only an empty recordset is at BOF.</summary>
+        public bool BOF => Rows.Count == 0;
+
         public int RecordCount => Rows.Count;
 
         // CursorLocation and Open's cursor and lock types are objects: the code also sets them
@@ -27,14 +30,25 @@ namespace ADODB
 
         public int CacheSize { get; set; } = 1;
 
+        public object ActiveConnection { get; set; }
+        public object CursorType { get; set; } = CursorTypeEnum.adOpenStatic;
+        public object LockType { get; set; } = LockTypeEnum.adLockReadOnly;
+
         /// <summary>
-        /// With a Connection and SQL text, runs the query there and holds its fields and rows;
-        /// with neither, opens the fields appended so far as an empty recordset to add rows to.
+        /// With a Connection (given, else the recordset's own) and SQL text or a Command (on its own
+        /// connection), runs the query there and holds its fields and rows; with neither, opens the
+        /// fields appended so far as an empty recordset to add rows to.
         /// </summary>
-        public void Open(object Source, object ActiveConnection, object CursorType, object LockType, int Options)
+        public void Open(object Source = null, object ActiveConnection = null, object CursorType = null, object LockType = null, int Options = -1)
         {
             Rows.Clear();
             Position = 0;
+            if (!(ActiveConnection is Connection)) ActiveConnection = this.ActiveConnection;
+            if (Source is Command cmd)
+            {
+                if (cmd.ActiveConnection is Connection) ActiveConnection = cmd.ActiveConnection;
+                Source = cmd.CommandText;
+            }
             if (Source is string && ActiveConnection is Connection)
                 ((Connection)ActiveConnection).Fill(this, (string)Source);
         }

@@ -74,11 +74,23 @@ namespace Microsoft.Office.Core
         public void Delete() => owner.Items.Remove(this);
     }
 
+    public delegate void _CommandBarButtonEvents_ClickEventHandler(CommandBarButton Ctrl, ref bool CancelDefault);
+
     public class CommandBarButton : CommandBarControl
     {
         internal CommandBarButton(CommandBarControls owner) : base(owner) { }
 
         public MsoButtonStyle Style { get; set; } = MsoButtonStyle.msoButtonCaption;
+
+        /// <summary>Raised when the user picks the button (an add-in's handler, where OnAction names no macro).</summary>
+        public event _CommandBarButtonEvents_ClickEventHandler Click;
+
+        /// <summary>The user's pick of the button: raises Click.</summary>
+        public void Execute()
+        {
+            bool cancel = false;
+            Click?.Invoke(this, ref cancel);
+        }
     }
 
     public class CommandBarPopup : CommandBarControl

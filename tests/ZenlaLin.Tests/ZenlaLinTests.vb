@@ -9,7 +9,7 @@ Imports XLBI = Evdavia.XLBI
 ''' opened in that Excel and the ribbon's jobs run on them.
 ''' </summary>
 Public Class ZenlaLinTests
-    Private Shared ReadOnly App As Excel.Application = StartAddIn()
+    Friend Shared ReadOnly App As Excel.Application = StartAddIn()
 
     Private Shared Function StartAddIn() As Excel.Application
         Dim host As New Excel.Application With {.DisplayAlerts = False}

@@ -1,0 +1,141 @@
+Imports System.Data.Common
+Imports System.IO
+Imports ALDATA
+Imports Evdavia.NET.Integration.Interfaces
+Imports Sage.BI.ExcelFunctions
+Imports Xunit
+Imports Excel = Microsoft.Office.Interop.Excel
+
+''' <summary>
+''' The licensor plug-in that LOAD.INI names in the drill's product folder: no licences, its repository the test's folder.
+''' </summary>
+Public Class DrillLicensor
+    Implements IIntegrator, ILicensing, IRepositorySettings
+
+    Public Shared RepositoryPath As String = ""
+
+    Public ReadOnly Property Licensing As ILicensing Implements IIntegrator.Licensing
+        Get
+            Return Me
+        End Get
+    End Property
+    Public ReadOnly Property Repository As IRepositorySettings Implements IIntegrator.Repository
+        Get
+            Return Me
+        End Get
+    End Property
+    Public ReadOnly Property WhiteLabelling As IWhiteLabelling Implements IIntegrator.WhiteLabelling
+    Public ReadOnly Property FeautrueSupport As IFeatureSupport Implements IIntegrator.FeautrueSupport
+    Public ReadOnly Property AppEvents As IAppEvents Implements IIntegrator.AppEvents
+    Public Property CultureCode As String Implements IIntegrator.CultureCode
+    Public ReadOnly Property DatabaseSystemType As Integer Implements IIntegrator.DatabaseSystemType
+    Public Property SessionVariables As Dictionary(Of String, ISessionVariable) Implements IIntegrator.SessionVariables
+
+    Public ReadOnly Property UsesEvdaviaLicensing As Boolean Implements ILicensing.UsesEvdaviaLicensing
+    Public Property RepositoryConnectionString As String Implements ILicensing.RepositoryConnectionString
+    Public Property IntegratedDBConnectionString As String Implements ILicensing.IntegratedDBConnectionString
+    Public ReadOnly Property IntegrationKey As String = "" Implements ILicensing.IntegrationKey
+    Public ReadOnly Property IntegrationPartner As String = "DrillTest" Implements ILicensing.IntegrationPartner
+    Public ReadOnly Property ReportManagerLicenses As Integer Implements ILicensing.ReportManagerLicenses
+    Public ReadOnly Property GeneratorLicenses As Integer Implements ILicensing.GeneratorLicenses
+    Public ReadOnly Property TrialMechanismDays As Integer Implements ILicensing.TrialMechanismDays
+    Public ReadOnly Property ViewerLicenses As Integer Implements ILicensing.ViewerLicenses
+    Public ReadOnly Property AdministratorToolLicensed As Boolean Implements ILicensing.AdministratorToolLicensed
+    Public ReadOnly Property OLAPManagerLicensed As Boolean Implements ILicensing.OLAPManagerLicensed
+    Public ReadOnly Property ETLManagerLicensed As Boolean Implements ILicensing.ETLManagerLicensed
+    Public ReadOnly Property RequestServerLicensed As Boolean Implements ILicensing.RequestServerLicensed
+    Public Function SystemUserList() As String() Implements ILicensing.SystemUserList
+        Return New String() {}
+    End Function
+
+    Public ReadOnly Property Path As String Implements IRepositorySettings.Path
+        Get
+            Return RepositoryPath
+        End Get
+    End Property
+    Public ReadOnly Property MetaDataCAB As String = "" Implements IRepositorySettings.MetaDataCAB
+    Public ReadOnly Property TemplatesCAB As String = "" Implements IRepositorySettings.TemplatesCAB
+End Class
+
+''' <summary>
+''' 031's transaction drill of an account cell as the Pastel plug-in sets it up (033's FinaliseActualDrillDown, reached
+''' only behind the licence check): the product folder (ENG_BI_CORE_LOCATION) is the add-in's, with 019's SDK and a
+''' LOAD.INI naming DrillLicensor; the metabase and the company's database are Jet files made here.
+''' </summary>
+Public Class TransactionDrillDownTests
+    Private Const DrillReport As String = "Report Designer - GL Drill 1-0 (Pv14)"
+    Private ReadOnly mstrRepos As String = Path.Combine(Path.GetTempPath(), "drill_" & Guid.NewGuid().ToString("N"))
+
+    Private Function NewDatabase(ByVal Name As String, ByVal Script As String) As CData
+        File.WriteAllBytes(Path.Combine(mstrRepos, Name), New Byte() {})
+        Dim data As New CData("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Path.Combine(mstrRepos, Name) & ";")
+        data.ExecTransaction(Script)
+        Return data
+    End Function
+
+    Private Shared Sub Exec(ByVal data As CData, ByVal Sql As String, ByVal ParamArray Values() As Object)
+        Using cmd As DbCommand = data.Connection.CreateCommand()
+            cmd.CommandText = Sql
+            For Each v In Values
+                Dim p = cmd.CreateParameter()
+                p.Value = v
+                cmd.Parameters.Add(p)
+            Next
+            If data.Connection.State <> ConnectionState.Open Then data.Connection.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    Private Function Drill(ByVal App As Excel.Application) As Excel.Worksheet
+        Dim drillDown As New AccountTransactionDrillDownViaIntelligence(App, "ACME", DrillReport)
+        drillDown.AddParameter("@CONAME@", "ACME")
+        drillDown.AddParameter("@ACCOUNT@", "1000")
+        drillDown.AddParameter("@GLYEAR@", "2024")
+        drillDown.AddParameter("@PERIOD@", "03")
+        drillDown.Execute()
+        Return App.ActiveSheet
+    End Function
+
+    <Fact>
+    Public Sub AnAccountCellDrillsToItsTransactionsInANewSheet()
+        Directory.CreateDirectory(mstrRepos)
+        DrillLicensor.RepositoryPath = mstrRepos
+        Dim loadIni = Path.Combine(Host.Folder, "LOAD.INI")
+        File.WriteAllText(loadIni, "[Main]" & vbCrLf & "Loader=ExcelFunctions.Tests.dll" & vbCrLf & "LoaderClass=ExcelFunctions.Tests.DrillLicensor" & vbCrLf)
+
+        Dim company = NewDatabase("acme.db", "CREATE TABLE gl_transaction (account TEXT(20), period INTEGER, tx_date DATETIME, reference TEXT(20), amount DOUBLE)")
+        For Each row As Object() In {New Object() {"1000", 3, #3/9/2024#, "INV2", 50.5}, New Object() {"1000", 3, #3/5/2024#, "INV1", 100.0}, New Object() {"2000", 3, #3/5/2024#, "PAY1", -20.0}, New Object() {"1000", 4, #4/1/2024#, "INV3", 10.0}}
+            Exec(company, "INSERT INTO gl_transaction VALUES (?, ?, ?, ?, ?)", row)
+        Next
+        Dim metabase = NewDatabase("evdavia.svd", File.ReadAllText(Path.Combine(Host.Folder, "Metabase.sql")))
+        Exec(metabase, "INSERT INTO report (id, name) VALUES (?, ?)", 1, DrillReport)
+        Exec(metabase, "INSERT INTO report_entity (id, report_id, report_entity_type_id, entity_id) VALUES (?, ?, ?, ?)", 1, 1, 1, 5)
+        Exec(metabase, "INSERT INTO container (id, connection_info_id, source) VALUES (?, ?, ?)", 5, 3,
+             "SELECT tx_date AS [Date], reference AS [Reference], amount AS [Amount] FROM gl_transaction WHERE account = '@ACCOUNT@' AND period = @PERIOD@ ORDER BY tx_date")
+        Exec(metabase, "INSERT INTO connection_info (id, connection_type_id) VALUES (?, ?)", 3, 2)
+        Exec(metabase, "INSERT INTO connection_type (id, format) VALUES (?, ?)", 2, "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=%SERVER%\%CAT%")
+        Exec(metabase, "INSERT INTO tenant (id, code) VALUES (?, ?)", 1, "ACME")
+        Exec(metabase, "INSERT INTO tenant_conn_cache (tenant_id, conn_type_id, db_server, db_catalog) VALUES (?, ?, ?, ?)", 1, 2, mstrRepos, "acme.db")
+        metabase.DisConnect()
+
+        Try
+            Dim book = Host.NewWorkbook("ENG_BI_CORE_LOCATION", "=""" & Host.Folder & """")
+            Dim sheet = Drill(Host.App)
+            Assert.Equal(StringResourceTable.GetStringByResourceID("LABEL_TRANSACTION_DRILLDOWN_SHEET_PREFIX"), sheet.Name)
+            Assert.Equal({"Date", "Reference", "Amount"}, {sheet.Range("A1").Value, sheet.Range("B1").Value, sheet.Range("C1").Value})
+            Assert.Equal({#3/5/2024#, "INV1", 100.0, #3/9/2024#, "INV2", 50.5},
+                         {sheet.Range("A2").Value, sheet.Range("B2").Value, sheet.Range("C2").Value, sheet.Range("A3").Value, sheet.Range("B3").Value, sheet.Range("C3").Value})
+            Assert.Null(sheet.Range("B4").Value)
+
+            ' A cell whose drill-down report the metabase lacks gets its message, and no sheet.
+            Exec(metabase, "DELETE FROM report WHERE id = ?", 1)
+            metabase.DisConnect()
+            Dim count = book.Worksheets.Count
+            Dim ex = Assert.Throws(Of DrillDownException)(Sub() Drill(Host.App))
+            Assert.Equal(StringResourceTable.GetStringByResourceID("ERR_DRILL_COULDNT_LOCATE_DRILLDOWN_REPORT", DrillReport), ex.Message)
+            Assert.Equal(count, book.Worksheets.Count)
+        Finally
+            File.Delete(loadIni)
+        End Try
+    End Sub
+End Class
