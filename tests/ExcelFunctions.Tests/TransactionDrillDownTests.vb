@@ -100,9 +100,6 @@ Public Class TransactionDrillDownTests
     Public Sub AnAccountCellDrillsToItsTransactionsInANewSheet()
         Directory.CreateDirectory(mstrRepos)
         DrillLicensor.RepositoryPath = mstrRepos
-        Dim loadIni = Path.Combine(Host.Folder, "LOAD.INI")
-        File.WriteAllText(loadIni, "[Main]" & vbCrLf & "Loader=ExcelFunctions.Tests.dll" & vbCrLf & "LoaderClass=ExcelFunctions.Tests.DrillLicensor" & vbCrLf)
-
         Dim company = NewDatabase("acme.db", "CREATE TABLE gl_transaction (account TEXT(20), period INTEGER, tx_date DATETIME, reference TEXT(20), amount DOUBLE)")
         For Each row As Object() In {New Object() {"1000", 3, #3/9/2024#, "INV2", 50.5}, New Object() {"1000", 3, #3/5/2024#, "INV1", 100.0}, New Object() {"2000", 3, #3/5/2024#, "PAY1", -20.0}, New Object() {"1000", 4, #4/1/2024#, "INV3", 10.0}}
             Exec(company, "INSERT INTO gl_transaction VALUES (?, ?, ?, ?, ?)", row)
@@ -118,6 +115,8 @@ Public Class TransactionDrillDownTests
         Exec(metabase, "INSERT INTO tenant_conn_cache (tenant_id, conn_type_id, db_server, db_catalog) VALUES (?, ?, ?, ?)", 1, 2, mstrRepos, "acme.db")
         metabase.DisConnect()
 
+        Dim loadIni = Path.Combine(Host.Folder, "LOAD.INI")
+        File.WriteAllText(loadIni, "[Main]" & vbCrLf & "Loader=ExcelFunctions.Tests.dll" & vbCrLf & "LoaderClass=ExcelFunctions.Tests.DrillLicensor" & vbCrLf)
         Try
             Dim book = Host.NewWorkbook("ENG_BI_CORE_LOCATION", "=""" & Host.Folder & """")
             Dim sheet = Drill(Host.App)
