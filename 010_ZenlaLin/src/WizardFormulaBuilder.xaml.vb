@@ -227,8 +227,8 @@ Public Class WizardFormulaBuilder
 
 
   ''' <summary>
-  ''' Works like LoadCalculation for row groups. A DataGroup gives a data tile, and any other
-  ''' RowGroupBase is cast to CalcGroup. The group's ID is saved and its Name shown.
+  ''' Works like LoadCalculation for row groups (the rows of a row set). A data row gives a data tile,
+  ''' and any other row is cast to a calc row. The row's ID is saved and its text shown.
   ''' </summary>
   Private Sub LoadRowCalculation(ByVal Value As String, ByVal Parts As List(Of Object))
     gStrCalculation = Value
@@ -242,15 +242,15 @@ Public Class WizardFormulaBuilder
       ID = ""
       paramTag = 3
 
-      If TypeOf CurrentObject Is Global.Evdavia.XLBI.RowGroupBase Then
-        ID = CType(CurrentObject, Global.Evdavia.XLBI.RowGroupBase).ID
+      If TypeOf CurrentObject Is Global.Evdavia.XLBI.RowSetRowBase Then
+        ID = CType(CurrentObject, Global.Evdavia.XLBI.RowSetRowBase).ID
 
-        If TypeOf CurrentObject Is Global.Evdavia.XLBI.DataGroup Then
-          ParamName = CType(CurrentObject, Global.Evdavia.XLBI.DataGroup).Name
+        If TypeOf CurrentObject Is Global.Evdavia.XLBI.RowSetDataRow Then
+          ParamName = CType(CurrentObject, Global.Evdavia.XLBI.RowSetDataRow).Text
           paramTag = 1
 
         Else
-          ParamName = CType(CurrentObject, Global.Evdavia.XLBI.CalcGroup).Name
+          ParamName = CType(CurrentObject, Global.Evdavia.XLBI.RowSetCalcRow).Text
           paramTag = 2
         End If
 

@@ -124,7 +124,7 @@ Partial Public Class WizardReportLayout
         gLstGroupMarkers = New List(Of String)
         gLstGroupMarkersIndex = New List(Of Integer)
 
-        For Each r As Evdavia.Engines.cReportLayoutItemData In DataSource.DataColumns
+        For Each r As Evdavia.Engines.cReportLayoutItemDataMetro In DataSource.DataColumns
             'something like THIS_12_1 or MAXIMUM_PRICE12
             Dim name As String = r.Name
             ' Names shorter than two characters make Substring throw. A name ending in "12", such

@@ -478,16 +478,16 @@ Partial Public Class WizardReportLayout
 
     ''' <summary>
     ''' The match is a case-insensitive substring test on DisplayName, so "sal" matches "Net Sales".
-    ''' Once the text is non-empty, items that are not cReportLayoutItemData are hidden.
+    ''' Once the text is non-empty, items that are not cReportLayoutItemDataMetro are hidden.
     ''' </summary>
     Private Function FilterItems(ByVal param As Object) As Boolean
         Dim FilterStr As String
-        Dim ReportItem As Evdavia.Engines.cReportLayoutItemData
+        Dim ReportItem As Evdavia.Engines.cReportLayoutItemDataMetro
         Dim boolReturn As Boolean
 
         FilterStr = txtFilter.Text
 
-        ReportItem = TryCast(param, Evdavia.Engines.cReportLayoutItemData)
+        ReportItem = TryCast(param, Evdavia.Engines.cReportLayoutItemDataMetro)
 
         boolReturn = False
 

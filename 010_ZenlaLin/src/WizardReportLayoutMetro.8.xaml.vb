@@ -35,7 +35,7 @@ Partial Public Class WizardReportLayoutMetro
             'Get the data context object
             Dim obj As cReportOptionItemDataMetro = btn.DataContext
             'Check the lookup type
-            If obj.LookupType = LookupTypes.ReportingTree Then
+            If obj.LookupType = LookupTypes.ReportingTreeUnitSelect Then
                 'Show the available reporting trees list
                 Dim frm As New frmInputSelect(GetTreeNamesList, GetResValue("SELECT_A_REPORTING_TREE_WIZARDREPORTLAYOUT_BTNSELECTREPORTINGTREE_CLICK", "Select a Reporting Tree"))
                 frm.ShowDialog()
@@ -62,7 +62,7 @@ Partial Public Class WizardReportLayoutMetro
                 Dim rs = obj.LookupData.ResultSet
                 Dim blnLookupChanged As Boolean = False
                 'Check the lookup type
-                If obj.LookupType = LookupTypes.SingleValue Then
+                If obj.LookupType = LookupTypes.SingleValueSelect Then
                     'Get the selected index for single select
                     Dim selectedIndex As Integer = -1
                     ' With nothing selected, -1 is passed as the only preselected index.
@@ -79,7 +79,7 @@ Partial Public Class WizardReportLayoutMetro
                         blnLookupChanged = True
                     End If
 
-                ElseIf obj.LookupType = LookupTypes.MultiValue Then
+                ElseIf obj.LookupType = LookupTypes.MultiValueSelect Then
                     'Initialize an instance of the select from table popup and launch the window [TFS 32331 - Change title]
                     Dim dsfrm As New frmDataTableListSelector(True, GetDataTableFromResultSet(rs), obj.SelectedIndices, String.Format(GetResValue("ZENLALIN_SELECTVALUES", "Select {0} Value(s)"), obj.DisplayName))
                     dsfrm.ShowDialog()
@@ -126,7 +126,7 @@ Partial Public Class WizardReportLayoutMetro
             'Get the data context object
             Dim obj As cReportOptionItemDataMetro = btn.DataContext
             'Handle the reporting tree lookup
-            If obj.LookupType = LookupTypes.ReportingTree Then
+            If obj.LookupType = LookupTypes.ReportingTreeUnitSelect Then
                 ' Clearing stores an empty path for tree lookups and an empty index list for value
                 ' lookups, matching the type each Save overload takes.
                 obj.Save("")

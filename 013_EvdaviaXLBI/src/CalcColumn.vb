@@ -17,6 +17,8 @@ Public Class CalcColumn
     ''' </summary>
     <XmlAttribute("isvariance")>
     Public Property IsVariance As Boolean
+    <XmlAttribute("handledivbyzero")>
+    Public Property HandleDivByZero As Boolean
 End Class
 
 ''' <summary>
@@ -28,6 +30,7 @@ Public Class ColumnCalculationParser
     Public Enum ColumnPropertyUsedInCalc
         calculation
         ReportDefinitionCalcPlaceHolder
+        IsVariance
     End Enum
 
     Private ReadOnly mlstColumns As List(Of ColumnBase)
@@ -59,6 +62,15 @@ Public Class ColumnCalculationParser
             End If
         Next
     End Sub
+
+    ''' <summary>
+    ''' Checks the calculation: the names of the given columns, numbers, + - * / and brackets.
+    ''' </summary>
+    Public Function Parse(calc As String) As ExpressionParser.ParseResult
+        Dim strMarked As String = System.Text.RegularExpressions.Regex.Replace(If(calc, ""), "[^-\s+*/()]+", Function(m) If(Char.IsDigit(m.Value(0)) OrElse m.Value(0) = "."c, m.Value, "@" & m.Value & "@"))
+        Dim lstOperands As List(Of String) = mlstColumns.Select(Function(c) "@" & c.Name & "@").ToList
+        Return New ExpressionParser(New List(Of String) From {"+", "-", "*", "/"}, lstOperands, New List(Of Char) From {"@"c}).Parse(strMarked)
+    End Function
 
     Private Shared Function Operands(calc As String) As List(Of String)
         Dim strText As String = System.Text.RegularExpressions.Regex.Replace(If(calc, ""), """([^""]|"""")*""", "|")

@@ -24,6 +24,8 @@ Partial Public Class ColumnSet
     ''' sheetName is the data sheet the column names refer to (a workbook keeps one column set).
     ''' </summary>
     Public Sub New(ByVal workbook As Object, ByVal sheetName As String)
+        mobjWB = workbook
+        mstrSheetName = sheetName
         For i As Integer = 1 To workbook.CustomXMLParts.Count
             Dim objPart As Object = workbook.CustomXMLParts(i)
             If String.Compare(objPart.DocumentElement.BaseName, GetType(ColumnSet).Name, True) <> 0 Then Continue For

@@ -143,6 +143,8 @@ Public Class RowSetXMLRow
 	Public Property SwitchSign As Boolean
 	<Xml.Serialization.XmlAttribute("customdefaultnumberformat")>
 	Public Property CustomDefaultNumberFormat As String
+	<Xml.Serialization.XmlAttribute("handledivbyzero")>
+	Public Property HandleDivByZero As Boolean
 	<Xml.Serialization.XmlAttribute("datalinktype")>
 	Public Property DataLinkType As RowSetDataRow.DataLinkTypes = RowSetDataRow.DataLinkTypes.rule
 	<Xml.Serialization.XmlAttribute("datalinktypename")>
@@ -306,6 +308,8 @@ Public Class StaticColumn
 		na = 0
 		dimension = 1
 		measure = 2
+		' the layout designer's name for a measure: a data item (a number) of the data sheet
+		DataItem = measure
 	End Enum
 #End Region
 

@@ -319,6 +319,7 @@ Public Enum LookupTypes
 	SingleValueSelect = 2
 	MultiValueSelect = 3
 	ReportingTreeUnitSelect = 4
+	FiscalTimeSelect = 5
 End Enum
 
 Friend Sub New(ByVal parameterset As ParameterSet, ByVal configparameterset As Sage.BI.ExcelFunctions.Sage.BI.ExcelFunctions.Configuration.MasterParametersConfiguration, ByVal definition As ParameterLookupDefinition, ByVal excelProcessID As Integer)
@@ -587,6 +588,8 @@ Private Sub LoadPropertiesFromDefinitionText(ByVal definitionText As String)
 									Type = ParameterLookup.LookupTypes.MultiValueSelect
 								Case "REPORTINGTREEUNITSELECT"
 									Type = ParameterLookup.LookupTypes.ReportingTreeUnitSelect
+								Case "FISCALTIMESELECT"
+									Type = ParameterLookup.LookupTypes.FiscalTimeSelect
 							End Select
 						Case "DATASOURCE"
 							DataSourceName = value

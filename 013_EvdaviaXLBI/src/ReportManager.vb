@@ -36,6 +36,29 @@ Public Class ReportManager
             Return CType(New XmlSerializer(GetType(ReportDefinition)).Deserialize(objReader), ReportDefinition)
         End Using
     End Function
+
+    ''' <summary>
+    ''' A new, empty report of that name; it is kept in the workbook once saved (SaveToWorkbook).
+    ''' </summary>
+    Public Function GetNewReport(reportName As String) As ReportDefinition
+        Return New ReportDefinition With {.Name = reportName}
+    End Function
+
+    Public Function DoesReportExist(reportName As String) As Boolean
+        Return GetReportNameList.Exists(Function(n) String.Equals(n, reportName, StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    ''' <summary>
+    ''' The stored report under a new name, saved by the caller; a name already taken, or a source
+    ''' that is not there, is refused.
+    ''' </summary>
+    Public Function CopyReport(reportNameToCopyFrom As String, reportNameToCopyTo As String) As ReportDefinition
+        If DoesReportExist(reportNameToCopyTo) Then Throw New Exception(reportNameToCopyTo & LangResource.GetResValue("DALBENO_REPORTMANAGER_COPYREPORT_ALREADY_EXISTS", " already exists"))
+        If Not DoesReportExist(reportNameToCopyFrom) Then Throw New Exception(reportNameToCopyFrom & LangResource.GetResValue("DALBENO_REPORTMANAGER_COPYREPORT_DOESNT_EXIST", " doesn't exist"))
+        Dim objCopy As ReportDefinition = GetExistingReport(reportNameToCopyFrom)
+        objCopy.Name = reportNameToCopyTo
+        Return objCopy
+    End Function
 End Class
 
 <XmlRoot("report")>
@@ -51,7 +74,13 @@ Public Class ReportDefinition
     <XmlArray("customgrouporder"), XmlArrayItem("item")>
     Public Property CustomGroupOrderItems As ReportGroupOrderItem()
     <XmlArray("verticalgroupbycolumns"), XmlArrayItem("column")>
-    Public Property VerticalGroupByColumns As ColumnBase()
+    Public Property VerticalGroupByColumns As ReportColumn() = {}
+    <XmlElement("identifiercolumn")>
+    Public Property IdentifierColumn As ReportColumn
+    <XmlArray("identifiercolumns"), XmlArrayItem("column")>
+    Public Property IdentifierColumns As ReportColumn() = {}
+    <XmlElement("filter")>
+    Public Property Filter As ReportFilter
     <XmlArray("leftcolumns"), XmlArrayItem("column")>
     Public Property LeftColumns As ReportColumn() = {}
     <XmlArray("measurecolumns"), XmlArrayItem("column")>
@@ -66,6 +95,15 @@ Public Class ReportDefinition
     Public Property PageField As ReportColumn
     <XmlAttribute("reportheading")>
     Public Property ReportHeading As String
+    <XmlElement("reportheadingstyle")>
+    Public Property ReportHeadingStyle As StyleInfo
+    ''' <summary>
+    ''' Text kept for above and below the report; the layout designer clears both on saving.
+    ''' </summary>
+    <XmlElement("headerregion")>
+    Public Property HeaderRegion As String
+    <XmlElement("footerregion")>
+    Public Property FooterRegion As String
     <XmlAttribute("subtotalsatbottom")>
     Public Property SubtotalsAtBottom As Boolean
     <XmlAttribute("showdetailrows")>
@@ -106,6 +144,29 @@ Public Class ReportDefinition
         lst.Add(item)
         CustomGroupOrderItems = lst.ToArray
     End Sub
+
+    Public Sub AddIdentifierColumn(column As ReportColumn)
+        IdentifierColumns = Append(IdentifierColumns, column)
+    End Sub
+
+    Public Sub AddLeftColumn(column As ReportColumn)
+        LeftColumns = Append(LeftColumns, column)
+    End Sub
+
+    Public Sub AddMeasureColumn(column As ReportColumn)
+        MeasureColumns = Append(MeasureColumns, column)
+    End Sub
+
+    ''' <summary>
+    ''' The rows are grouped by the columns in the order added; the first names the row set.
+    ''' </summary>
+    Public Sub AddGroupByColumn(column As ReportColumn)
+        VerticalGroupByColumns = Append(VerticalGroupByColumns, column)
+    End Sub
+
+    Private Shared Function Append(columns As ReportColumn(), column As ReportColumn) As ReportColumn()
+        Return If(columns, {}).Concat({column}).ToArray
+    End Function
 End Class
 
 ''' <summary>
@@ -115,6 +176,10 @@ Public Class ReportColumn
     Public Enum ReportColumnType
         Dimension = 1
         Spacer = 2
+        ' The layout designer's names for a column that is not a spacer: the renderer makes it a
+        ' dimension among the left columns and a measure among the measure columns.
+        Normal = Dimension
+        Measure = Dimension
     End Enum
 
     <XmlAttribute("name")>
@@ -125,6 +190,25 @@ Public Class ReportColumn
     Public Property Type As ReportColumnType = ReportColumnType.Dimension
     <XmlAttribute("customnumberformat")>
     Public Property CustomNumberFormat As String
+End Class
+
+''' <summary>
+''' The column and values a report is filtered on.
+''' </summary>
+Public Class ReportFilter
+    <XmlAttribute("column")>
+    Public Property FilterColumn As String
+    <XmlArray("values"), XmlArrayItem("value")>
+    Public Property FilterValues As ReportFilterValue() = {}
+
+    Public Sub AddFilterValue(value As ReportFilterValue)
+        FilterValues = If(FilterValues, {}).Concat({value}).ToArray
+    End Sub
+End Class
+
+Public Class ReportFilterValue
+    <XmlAttribute("value")>
+    Public Property Value As String
 End Class
 
 Public Class ReportParameter

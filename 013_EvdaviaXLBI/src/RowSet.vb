@@ -208,7 +208,7 @@ Public Class RowSet
                     ' The ID and RowCode from the XML replace the constructor's default. No
                     ' handler can be attached during construction, so loaded calculations are not
                     ' validated here.
-                    Me.AddRow(New RowSetCalcRow(row.Text, row.Calculation) With {.ID = row.ID, .RowCode = row.RowCode, .Hidden = row.Hidden, .CustomDefaultNumberFormat = row.CustomDefaultNumberFormat})
+                    Me.AddRow(New RowSetCalcRow(row.Text, row.Calculation) With {.ID = row.ID, .RowCode = row.RowCode, .Hidden = row.Hidden, .CustomDefaultNumberFormat = row.CustomDefaultNumberFormat, .HandleDivByZero = row.HandleDivByZero})
                 Else
                     ' Rows added before an unknown type stay in the set when this throws.
                     Throw New Exception("Unhandled row type")
@@ -245,6 +245,7 @@ Public Class RowSet
                 rowXML.Text = CType(row, RowSetCalcRow).Text
                 rowXML.Calculation = CType(row, RowSetCalcRow).Calculation
                 rowXML.CustomDefaultNumberFormat = CType(row, RowSetCalcRow).CustomDefaultNumberFormat
+                rowXML.HandleDivByZero = CType(row, RowSetCalcRow).HandleDivByZero
             Else
                 Throw New Exception("Unhandled row type")
             End If

@@ -43,3 +43,14 @@ Public Module modXLBI
     End Function
 
 End Module
+
+''' <summary>
+''' Binds the module's workbook and data sheet (gBIWorkbook, gDataSheet) to a workbook and the
+''' sheet that holds its data.
+''' </summary>
+Public Class ExcelBI
+    Public Sub New(ByVal workbook As Object, ByVal sheetName As String)
+        gBIWorkbook = workbook
+        gDataSheet = workbook.Worksheets(sheetName)
+    End Sub
+End Class

@@ -26,7 +26,7 @@ Public Class RendererTests
         rs.SaveToWorkbook(book)
         book.CustomXMLParts.Add(columnSet)
         report.ID = ReportDefinition.BASE_ID & "|" & report.Name
-        report.VerticalGroupByColumns = {New ColumnBase With {.Name = "Income"}}
+        report.VerticalGroupByColumns = {New ReportColumn With {.Name = "Income"}}
         Using w As New StringWriter
             Call New XmlSerializer(GetType(ReportDefinition)).Serialize(w, report)
             book.CustomXMLParts.Add(w.ToString)

@@ -10,37 +10,37 @@ Namespace Evdavia.Engines
 Public Class cFormulaBuilder
     Implements INotifyPropertyChanged
 
-    Private gStandardSelectionItems As New ObservableCollection(Of cReportLayoutItemData)
-    Private gCustomSelectionItems As New ObservableCollection(Of cReportLayoutItemData)
-    Private gFunctionItems As New ObservableCollection(Of cReportLayoutItemData)
+    Private gStandardSelectionItems As New ObservableCollection(Of cReportLayoutItemDataMetro)
+    Private gCustomSelectionItems As New ObservableCollection(Of cReportLayoutItemDataMetro)
+    Private gFunctionItems As New ObservableCollection(Of cReportLayoutItemDataMetro)
     Private gBlnInitStarted As Boolean
 
     'Implemented through INotifyPropertyChanged Interface
     Public Event PropertyChanged As PropertyChangedEventHandler Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
 
-    Public Property StandardSelectionItems As ObservableCollection(Of cReportLayoutItemData)
+    Public Property StandardSelectionItems As ObservableCollection(Of cReportLayoutItemDataMetro)
         Get
             Return gStandardSelectionItems
         End Get
-        Set(value As ObservableCollection(Of cReportLayoutItemData))
+        Set(value As ObservableCollection(Of cReportLayoutItemDataMetro))
             gStandardSelectionItems = value
         End Set
     End Property
 
-    Public Property CustomSelectionItems As ObservableCollection(Of cReportLayoutItemData)
+    Public Property CustomSelectionItems As ObservableCollection(Of cReportLayoutItemDataMetro)
         Get
             Return gCustomSelectionItems
         End Get
-        Set(value As ObservableCollection(Of cReportLayoutItemData))
+        Set(value As ObservableCollection(Of cReportLayoutItemDataMetro))
             gCustomSelectionItems = value
         End Set
     End Property
 
-    Public Property FunctionItems As ObservableCollection(Of cReportLayoutItemData)
+    Public Property FunctionItems As ObservableCollection(Of cReportLayoutItemDataMetro)
         Get
             Return gFunctionItems
         End Get
-        Set(value As ObservableCollection(Of cReportLayoutItemData))
+        Set(value As ObservableCollection(Of cReportLayoutItemDataMetro))
             gFunctionItems = value
         End Set
     End Property
@@ -51,7 +51,7 @@ Public Class cFormulaBuilder
 
     ''' <summary>
     ''' Runs once per instance; later calls return at once, even with other items. Both arguments
-    ''' are enumerated late-bound, so Nothing throws and the items must be cReportLayoutItemData for
+    ''' are enumerated late-bound, so Nothing throws and the items must be cReportLayoutItemDataMetro for
     ''' Add to succeed.
     ''' </summary>
     Public Sub InitEngine(StandardItems As Object, CustomItems As Object)
@@ -151,9 +151,9 @@ Public Class cFormulaBuilder
     Private Sub AddFunction(Name As String,
                             DisplayName As String,
                             Tag As String)
-        Dim lioSelection As cReportLayoutItemData
+        Dim lioSelection As cReportLayoutItemDataMetro
 
-        lioSelection = New cReportLayoutItemData(Name, DisplayName, Tag, "", False, False, False)
+        lioSelection = New cReportLayoutItemDataMetro(Name, DisplayName, Tag, "", False, False, False)
 
         gFunctionItems.Add(item:=lioSelection)
 
@@ -162,9 +162,9 @@ Public Class cFormulaBuilder
     Private Sub AddSelection(Name As String,
                             DisplayName As String,
                             Tag As String)
-        Dim lioSelection As cReportLayoutItemData
+        Dim lioSelection As cReportLayoutItemDataMetro
 
-        lioSelection = New cReportLayoutItemData(Name, DisplayName, Tag, "", False, False, False)
+        lioSelection = New cReportLayoutItemDataMetro(Name, DisplayName, Tag, "", False, False, False)
         gStandardSelectionItems.Add(item:=lioSelection)
 
     End Sub
@@ -172,9 +172,9 @@ Public Class cFormulaBuilder
     Private Sub AddCustomSelection(Name As String,
                             DisplayName As String,
                             Tag As String)
-        Dim lioSelection As cReportLayoutItemData
+        Dim lioSelection As cReportLayoutItemDataMetro
 
-        lioSelection = New cReportLayoutItemData(Name, DisplayName, Tag, "", False, False, False)
+        lioSelection = New cReportLayoutItemDataMetro(Name, DisplayName, Tag, "", False, False, False)
         gCustomSelectionItems.Add(item:=lioSelection)
 
     End Sub

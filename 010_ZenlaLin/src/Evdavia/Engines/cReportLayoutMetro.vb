@@ -34,7 +34,7 @@ Namespace Evdavia.Engines
         Private gObjXLApp As Object
         Private gObjWB As Object
         Private gObjCS As XLBI.ColumnSet
-        Private gObjGS As XLBI.RowGroupSet
+        Private gObjGS As XLBI.RowSet
         Private gobjPS As XLBI.ParameterSet
         Private gObjReportDef As XLBI.ReportDefinition
 
@@ -474,6 +474,27 @@ Namespace Evdavia.Engines
             collSet.Add(New ReportColumnSimple("Test06", ReportColumnSimple.eReportColumnSimpleType.Spacer))
 
         End Sub
+
+        ''' <summary>
+        ''' True only while a designer (Visual Studio) hosts the engine.
+        ''' </summary>
+        Private Function IsInDesignMode() As Boolean
+            Return LicenseManager.UsageMode = LicenseUsageMode.Designtime
+        End Function
+
+        ''' <summary>
+        ''' The detail of all accounts, as the spreadsheet functions add-in would send it over its pipe
+        ''' for show-detail rows, is more than MAX_ACCOUNT_DETAIL_BYTES. An add-in that does not
+        ''' answer sends nothing (size 0).
+        ''' </summary>
+        Private Function DoesTotalAccountDetailViaNamedPipeExceedMaxSize() As Boolean
+            Return New Sage.BI.ExcelFunctions.RDAtoRDBridge.RDAIPCClient().GetMaxSizeInBytesForAllAccountsLink() > MAX_ACCOUNT_DETAIL_BYTES
+        End Function
+        Private Const MAX_ACCOUNT_DETAIL_BYTES As Integer = 10485760
+
+        Private Function DoesReportingTreeExist(ByVal TreeName As String) As Boolean
+            Return GetReportingTreeManager().DoesTreeExist(TreeName)
+        End Function
 #End Region
 
 #Region "Layout Functions"
@@ -995,7 +1016,7 @@ Namespace Evdavia.Engines
                 RowGroupingField1 = gObjReportDef.VerticalGroupByColumns(0).Name
                 'may load a different display column name from the report def
                 RowGroupingField1Display = GetDisplayNameFromName(RowGroupingField1)
-                gObjGS = New XLBI.RowGroupSet(gObjWB, Globals.ThisAddIn.GetFirstSheetName(), RowGroupingField1)
+                gObjGS = New XLBI.RowSetManager(gObjWB).GetExistingRowset(RowGroupingField1)
 
             End If
 
@@ -1029,7 +1050,7 @@ Namespace Evdavia.Engines
 
             'have to search through the text and data column collections
             'and the group by fields
-            For Each data In TextColumns
+            For Each data As cReportLayoutItemDataMetro In TextColumns
                 If data.Name = Name Then
                     Res = data.DisplayName
                     Exit For
@@ -1038,7 +1059,7 @@ Namespace Evdavia.Engines
 
             ' An empty display name counts as not found, so the search moves on to the next list.
             If Res = "" Then
-                For Each data In DataColumns
+                For Each data As cReportLayoutItemDataMetro In DataColumns
                     If data.Name = Name Then
                         Res = data.DisplayName
                         Exit For
@@ -1047,7 +1068,7 @@ Namespace Evdavia.Engines
             End If
 
             If Res = "" Then
-                For Each data In GroupByFields
+                For Each data As Tuple(Of String, String) In GroupByFields
                     If data.Item1 = Name Then
                         Res = data.Item2
                         Exit For
@@ -1067,9 +1088,11 @@ Namespace Evdavia.Engines
             RowGroupingField1 = NewField
             'This is set through the Reporting Tree field now
             RowGroupingField1Display = NewFieldDisplay
-            gObjGS = New XLBI.RowGroupSet(gObjWB, Globals.ThisAddIn.GetFirstSheetName(), NewField)
+            ' The field's row groups are the rows of the row set of that name; a new one is made empty.
+            Dim objRM As New XLBI.RowSetManager(gObjWB)
+            gObjGS = If(objRM.DoesRowSetExist(NewField), objRM.GetExistingRowset(NewField), objRM.GetNewRowSet(NewField))
 
-            gObjGS.Save()
+            gObjGS.SaveToWorkbook(gObjWB)
             LoadGroupSet()
 
         End Sub
@@ -1122,8 +1145,8 @@ Namespace Evdavia.Engines
         ''' </summary>
         Private Sub LoadGroupSet()
             If gObjGS Is Nothing Then Return
-            Dim objDataGroup As XLBI.DataGroup
-            Dim objCalcGroup As XLBI.CalcGroup
+            Dim objDataGroup As XLBI.RowSetDataRow
+            Dim objCalcGroup As XLBI.RowSetCalcRow
             Dim Tag As String
             Dim IsDataItem As Boolean
             Dim blnPercentageRow As Boolean
@@ -1131,25 +1154,25 @@ Namespace Evdavia.Engines
             'Data rows
             DataRows.Clear()
 
-            For Each objDataGroup In gObjGS.DataGroups
+            For Each objDataGroup In gObjGS.Rows.OfType(Of XLBI.RowSetDataRow)
                 If Not String.IsNullOrEmpty(objDataGroup.ID) Then
                     Tag = "DataItem" 'objDataGroup.Name Column
                     'Add Trim to display names
-                    DataRows.Add(New cReportLayoutItemDataMetro(objDataGroup.ID, Trim(objDataGroup.Name), Tag, "", objDataGroup.SwitchSign, False, False, "", ""))
+                    DataRows.Add(New cReportLayoutItemDataMetro(objDataGroup.ID, Trim(objDataGroup.Text), Tag, "", objDataGroup.SwitchSign, False, False, "", ""))
                 End If
             Next
 
             'Calculated rows
             blnPercentageRow = False
             CustomRows.Clear()
-            For Each objCalcGroup In gObjGS.CalcGroups
+            For Each objCalcGroup In gObjGS.Rows.OfType(Of XLBI.RowSetCalcRow)
                 If objCalcGroup.CustomDefaultNumberFormat IsNot Nothing Then
                     blnPercentageRow = (objCalcGroup.CustomDefaultNumberFormat = "0.00%")
                 End If
 
                 If Not String.IsNullOrEmpty(objCalcGroup.ID) Then
                     'Add Trim to display names
-                    CustomRows.Add(New cReportLayoutItemDataMetro(objCalcGroup.ID, Trim(objCalcGroup.Name), "CalcItem", objCalcGroup.Calculation, False, blnPercentageRow, False, "", ""))
+                    CustomRows.Add(New cReportLayoutItemDataMetro(objCalcGroup.ID, Trim(objCalcGroup.Text), "CalcItem", objCalcGroup.Calculation, False, blnPercentageRow, False, "", ""))
                 End If
             Next
 
@@ -1249,7 +1272,7 @@ Namespace Evdavia.Engines
                 'using this logic to ensure Time and Business Unit parameters are excluded. See changeset 36253 for the logic that adds them in.
                 Dim blnExcludeParam As Boolean = False
                 If objParam.Lookup IsNot Nothing Then
-                    If objParam.Lookup.Type = XLBI.ParameterLookup.LookupTypes.FiscalTime Then
+                    If objParam.Lookup.Type = XLBI.ParameterLookup.LookupTypes.FiscalTimeSelect Then
                         blnExcludeParam = True
                     End If
                 End If
