@@ -26,11 +26,13 @@ Public Module modWizard
         Return mblnRDAMode
     End Function
 
-    ''' <summary>The spreadsheet-functions add-in's configuration (the .config beside this add-in), or Nothing.</summary>
+    ''' <summary>The spreadsheet-functions add-in's configuration, as it sends it over its pipe (as 013's parameter set reads it).</summary>
     Public Function GetRDAConfiguration() As Global.Sage.BI.ExcelFunctions.Sage.BI.ExcelFunctions.Configuration.RDAConfiguration
-        Dim strFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Sage.BI.ExcelFunctions.config")
-        If Not File.Exists(strFile) Then Return Nothing
-        Return Global.Sage.BI.ExcelFunctions.Sage.BI.ExcelFunctions.Configuration.RDAConfiguration.LoadFromFile(strFile)
+        Dim objClient As New Sage.BI.ExcelFunctions.RDAtoRDBridge.RDAIPCClient
+        Dim strConfig As String = objClient.GetRDAConfigText()
+        If TypeOf objClient.Error Is TimeoutException Then Throw GetRDABridgeTimeOutError()
+        If objClient.Error IsNot Nothing Then Throw objClient.Error
+        Return Global.Sage.BI.ExcelFunctions.Sage.BI.ExcelFunctions.Configuration.RDAConfiguration.LoadFromString(strConfig)
     End Function
 
     Public Function GetRDABridgeTimeOutError() As Exception

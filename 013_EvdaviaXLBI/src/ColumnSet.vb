@@ -43,7 +43,7 @@ Partial Public Class ColumnSet
         End Get
         Set(value As Boolean)
             mblnReportDesignMode = value
-            For Each objColumn As ColumnBase In IdentifierColumns.Concat(CalcOperands)
+            For Each objColumn As ColumnBase In CalcOperands.Concat(IdentifierColumns)
                 ShowForDesign(objColumn)
             Next
         End Set

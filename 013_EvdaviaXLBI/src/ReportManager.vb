@@ -72,7 +72,7 @@ Public Class ReportDefinition
     <XmlArray("parameters"), XmlArrayItem("parameter")>
     Public Property Parameters As ReportParameter()
     <XmlArray("customgrouporder"), XmlArrayItem("item")>
-    Public Property CustomGroupOrderItems As ReportGroupOrderItem()
+    Public Property CustomGroupOrderItems As ReportGroupOrderItem() = {}
     <XmlArray("verticalgroupbycolumns"), XmlArrayItem("column")>
     Public Property VerticalGroupByColumns As ReportColumn() = {}
     <XmlElement("identifiercolumn")>
