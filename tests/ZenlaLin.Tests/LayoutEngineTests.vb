@@ -72,7 +72,7 @@ Public Class LayoutEngineTests
         Return App.Workbooks.Open(strFile)
     End Function
 
-    ''' <summary>A new layout as the designer makes one: row set, left and measure columns, a calculation, a filter.</summary>
+    ''' <summary>A new layout as the designer makes one: row set and its rows, left and measure columns, a calculation, a filter.</summary>
     Private Shared Function NewProfitLayout() As cReportLayoutMetro
         Dim engine As New cReportLayoutMetro
         engine.InitEngine("Profit", True)
@@ -82,6 +82,9 @@ Public Class LayoutEngineTests
         engine.LeftColumns.Add(New ReportColumnSimple("AccDesc", ReportColumnSimple.eReportColumnSimpleType.Normal))
         engine.MeasureColumns.Add(New ReportColumnSimple("Actual", ReportColumnSimple.eReportColumnSimpleType.Normal))
         engine.MeasureColumns.Add(New ReportColumnSimple("Double", ReportColumnSimple.eReportColumnSimpleType.Normal))
+        For Each row In engine.DataRows.Concat(engine.CustomRows)
+            engine.Rows.Add(New ReportColumnSimple(row.Name, ReportColumnSimple.eReportColumnSimpleType.Normal))
+        Next
         engine.FilterField = "AccNo"
         engine.FilterValues.Add("4000")
         Assert.True(engine.SaveLayout(True))
@@ -90,7 +93,7 @@ Public Class LayoutEngineTests
 
     ''' <summary>
     ''' 017's render steps after RenderReport's licence check, with the state its Initiliase leaves (whose parameter
-    ''' set asks Excel's window for its process): the layout's rows in the row set's order.
+    ''' set asks Excel's window for its process): the layout's rows in its order.
     ''' </summary>
     Private Shared Sub RenderBehindLicenceCheck(book As Excel.Workbook, layoutName As String)
         Dim renderer As New XLBI.RDAExcelReportRenderer
@@ -100,9 +103,8 @@ Public Class LayoutEngineTests
         master.LoadFromWorkbook(book, def.VerticalGroupByColumns(0).Name)
         Dim rows As New XLBI.RowSet
         Dim tree As New XLBI.Tree(Of KeyValuePair(Of XLBI.RowSetRowBase, Dictionary(Of String, String)))
-        For Each row In master.Rows
+        For Each row In def.CustomGroupOrderItems.Select(Function(i) master.Rows.First(Function(m) m.ID = i.ID))
             rows.AddRow(row)
-            def.AddCustomGroupOrderItem(New XLBI.ReportGroupOrderItem With {.ID = row.ID, .Name = row.ID})
             tree.Nodes.Add(New XLBI.TreeNode(Of KeyValuePair(Of XLBI.RowSetRowBase, Dictionary(Of String, String)))(New KeyValuePair(Of XLBI.RowSetRowBase, Dictionary(Of String, String))(row, Nothing), Nothing, tree))
         Next
         For Each field In {New With {.Name = "mobjWB", .Value = CObj(book)}, New With {.Name = "mobjReportDef", .Value = CObj(def)},
@@ -142,6 +144,7 @@ Public Class LayoutEngineTests
         Assert.Equal({"Actual", "Double"}, edit.MeasureColumns.Select(Function(c) c.Name))
         Assert.Equal({"Double Actual"}, edit.CustomColumns.Select(Function(c) c.DisplayName))
         Assert.Equal({"Income", "AccNo", "4000"}, {edit.RowGroupingField1, edit.FilterField, edit.FilterValues.Single})
+        Assert.Equal(engine.Rows.Select(Function(r) r.Name), edit.Rows.Select(Function(r) r.Name))
 
         Assert.Throws(Of XLBI.GenieWorkbookNotLicensedException)(Sub() GenerateLayout("Profit"))
         RenderBehindLicenceCheck(book, "Profit")
