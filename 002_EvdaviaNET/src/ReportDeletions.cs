@@ -27,11 +27,7 @@ namespace Evdavia.NET
         const string SQL_COUNT_OTHER_REPS_THAT_USE_CONTAINER = "SELECT COUNT(entity_id) FROM report_entity WHERE report_entity_type_id = 1 AND report_id <> {0} AND entity_id = {1}";
         const string SQL_GET_CONTAINER_NAME = "SELECT name FROM [container] WHERE id in ({0})";
 
-        /// <summary>
-        /// Despite its name, this is a SELECT. Running it through ExecTransaction removes no
-        /// tenant_access rows.
-        /// </summary>
-        const string SQL_DELETE_SCOPE_RECORDS_FOR_REPORT = "SELECT tenant_id FROM tenant_access WHERE object_id = {0} AND object_type_id = 6";
+        const string SQL_DELETE_SCOPE_RECORDS_FOR_REPORT = "DELETE FROM tenant_access WHERE object_id = {0} AND object_type_id = 6";
         const string SQL_DELETE_ACE_RECORDS_FOR_REPORT = "DELETE FROM ace WHERE acl_id IN (SELECT acl.id FROM acl where acl.object_type_id = 6 AND acl.object_id = {0})";
         const string SQL_DELETE_ACL_RECORDS_FOR_REPORT = "DELETE FROM acl where acl.object_type_id = 6 AND acl.object_id = {0}";
 
@@ -48,11 +44,7 @@ namespace Evdavia.NET
         const string SQL_COUNT_REPORTS_USING_TEMPLATE = "SELECT COUNT(*) FROM report WHERE ID <> {0} AND UCASE(output_template) = UCASE('{1}');";
         const string SQL_GET_REP_TEMPLATE_NAME = "SELECT output_template FROm report WHERE id = {0}";
 
-        /// <summary>
-        /// The field is static, so every instance shares the last connection that was opened,
-        /// including ones built from a different connection string.
-        /// </summary>
-        static CData objData;
+        CData objData;
         string _conn = "";
 
         public ReportDeletions(string ConnectionString)
@@ -84,8 +76,6 @@ namespace Evdavia.NET
         public void DeleteReport(int ID, bool DeleteContainer, bool DeleteSubReports)
         {
 
-            // Reuses the shared connection when one exists, even if this instance was given a
-            // different connection string.
             if (objData == null)
                 objData = MetadataConnection();
 
