@@ -255,6 +255,7 @@ namespace Evdavia.NET.WinUI
 
                 //Change the Icon
                 this.Icon = My.Resources.ReportViewer;
+                ApplyWhiteLabelling();
                 LoadReportsMenu();
             }
             catch (Exception ex)
