@@ -59,6 +59,12 @@ namespace ADODB
                 this.Fields[names[i]].Value = values[i];
         }
 
+        public void MoveFirst()
+        {
+            if (Rows.Count == 0) throw new InvalidOperationException("Either BOF or EOF is True, or the current record has been deleted.");
+            Position = 0;
+        }
+
         public void MoveNext()
         {
             if (EOF) throw new InvalidOperationException("Either BOF or EOF is True, or the current record has been deleted.");

@@ -21,6 +21,8 @@ Public Class SQLPlannerTests
 
         Assert.Equal(2, rs.RecordCount)
         Assert.Equal("Name", rs.Fields(0).Name)
+        Assert.Equal("Acme", rs.Fields("Name").Value)
+        rs.MoveNext()
         Assert.Equal("Bolt", rs.Fields("Name").Value)
         Assert.Null(rs.Fields("OrderNo").Value)
     End Sub

@@ -127,13 +127,14 @@ public class PlannerTests
 
         Assert.Equal(new[] { "Name", "OrderNo", "Amount" }, rs.Fields.Cast<ADODB.Field>().Select(f => f.Name));
         Assert.Equal(4, rs.RecordCount);
-        // The recordset is left on the last row added, as ADO leaves it after AddNew/Update.
-        Assert.Equal("Cog", rs.Fields["Name"].Value);
-        Assert.Null(rs.Fields["OrderNo"].Value);
+        // The recordset is handed back at its first row.
+        Assert.Equal("Acme", rs.Fields["Name"].Value);
+        Assert.Equal(2, Convert.ToInt32(rs.Fields["OrderNo"].Value));
 
         // Through the worker as a DataTable; TOP and ORDER BY run there.
         exec.ReturnADODBRecordset = false;
         var dt = (DataTable)exec.Execute("SELECT TOP 3 cu.Name, od.OrderNo, od.Amount FROM Customers cu LEFT JOIN Orders AS od ON cu.Code = od.CustCode ORDER BY od.OrderNo, cu.Name");
+        Assert.Equal(new[] { "Name", "OrderNo", "Amount" }, dt.Columns.Cast<DataColumn>().Select(c => c.ColumnName));
         Assert.Equal(new[] { "Cog  ", "Acme 1 10.5", "Acme 2 20" }, dt.Rows.Cast<DataRow>().Select(r => r[0] + " " + r[1] + " " + r[2]));
     }
 

@@ -93,6 +93,8 @@ namespace SQL_Planner.SQL_Execution
                 rs.AddNew(Type.Missing, Type.Missing);
                 rs.Update(names, values);
             }
+            if (dt.Rows.Count > 0)
+                rs.MoveFirst();
             return rs;
         }
 
@@ -156,7 +158,24 @@ namespace SQL_Planner.SQL_Execution
                         + (string.IsNullOrEmpty(field.Alias) ? "" : " AS " + Utilities.WrapSQLTableOrField(field.Alias));
                 };
                 string workerSQL = Render(query, renamer, false);
-                return ReturnADODBRecordset ? worker.ExecuteADODBQuery(workerSQL) : worker.ExecuteQuery(workerSQL);
+                if (ReturnADODBRecordset)
+                {
+                    ADODB.Recordset rs = (ADODB.Recordset)worker.ExecuteADODBQuery(workerSQL);
+                    if (rs.RecordCount > 0)
+                        rs.MoveFirst();
+                    return rs;
+                }
+                // The worker's columns carry their table's number ("0_Code"): they are named as on the direct path.
+                DataTable result = worker.ExecuteQuery(workerSQL);
+                foreach (DataColumn col in result.Columns)
+                {
+                    int cut = col.ColumnName.IndexOf('_');
+                    int number;
+                    if (cut > 0 && int.TryParse(col.ColumnName.Substring(0, cut), out number) && number < workerTables.Count
+                        && !result.Columns.Contains(col.ColumnName.Substring(cut + 1)))
+                        col.ColumnName = col.ColumnName.Substring(cut + 1);
+                }
+                return result;
             }
             finally
             {
