@@ -19,6 +19,8 @@ Public Class RangeSelector
     Public Sub UserSelectRange(ByRef TheBook As Excel.Workbook)
 
         frmSelector = New frmRangeSelector(TheBook)
+        ' A pick gives the address of its top-left cell.
+        frmSelector.SelectRangeType = eRangeSelectType.eCell
 
         Try
         Catch ex As Exception
