@@ -152,7 +152,14 @@ namespace Evdavia.NET.WpfUi.Publishing
         public event Action CellRangeSelectorActivated;
         public event Action CellRangeSelectorDeActivated;
 
-        public ucBodyTextBox() { AcceptsReturn = true; }
+        public ucBodyTextBox()
+        {
+            AcceptsReturn = true;
+            // The cell picker is asked for from the box's menu; the form that hosts the box opens it.
+            var insertCellRef = new MenuItem { Header = "Insert cell reference" };
+            insertCellRef.Click += (s, e) => CellRangeSelectorActivated?.Invoke();
+            ContextMenu = new ContextMenu { Items = { insertCellRef } };
+        }
 
         public Workbook ExcelBook { get; set; }
         public object MainForm { get; private set; }

@@ -145,9 +145,10 @@ Public Class frmPublishDirective
             End If
             Me.Text = strDistributionInstruction & strFilePath
 
-            ' Both the body textbox and the e-mail directive raise picker events. The form
-            ' minimises while a cell is being picked and is restored afterwards.
-            AddHandler ucPublishDirective.EmailDirective.rtwtBodyPublic.CellRangeSelectorActivated, AddressOf CellRangeSelectorActivated_Handler
+            ' Both the body textbox and the e-mail directive raise picker events. The body's
+            ' opens the cell picker; the form minimises while a cell is being picked and is
+            ' restored afterwards.
+            AddHandler ucPublishDirective.EmailDirective.rtwtBodyPublic.CellRangeSelectorActivated, Sub() btnInsertCellRef_Click(Me, EventArgs.Empty)
             AddHandler ucPublishDirective.EmailDirective.rtwtBodyPublic.CellRangeSelectorDeActivated, AddressOf CellRangeSelectorDeActivated_Handler
             AddHandler ucPublishDirective.EmailDirective.CellRangeSelectorActivated, AddressOf CellRangeSelectorActivated_Handler
             AddHandler ucPublishDirective.EmailDirective.CellRangeSelectorDeActivated, AddressOf CellRangeSelectorDeActivated_Handler
@@ -248,8 +249,8 @@ Public Class frmPublishDirective
                                        ByVal RangeFriendlyName As String) Handles rangeSel.SelectionMade
 
         Try
-            ' Sheet "Sales" and friendly name "B2" give "[CELLVALUE(Sales!B2)}".
-            Dim TotalName As String = "[CELLVALUE(" & SheetName & "!" & RangeFriendlyName & ")}"
+            ' Sheet "Sales" and friendly name "B2" give "[CELLVALUE(Sales!B2)]".
+            Dim TotalName As String = "[CELLVALUE(" & SheetName & "!" & RangeFriendlyName & ")]"
 
             ' Set to Nothing so that the next pick builds a fresh selector.
             rangeSel.ReleaseForm()
