@@ -35,12 +35,21 @@ namespace Evdavia.NET.WpfUi.Publishing
         }
     }
 
-    /// <summary>The reporting trees (.tre files) of the trees folder, for ucManageTrees (which lists this collection itself).</summary>
+    /// <summary>
+    /// The reporting trees of the trees folder (.tre files), or of the workbook when no folder is given, for
+    /// ucManageTrees (which lists this collection itself).
+    /// </summary>
     public class ManageTreesBackEnd : ObservableCollection<TreeMeta>
     {
         public void LoadTrees(Workbook workbook, string treesPath)
         {
             Clear();
+            if (string.IsNullOrEmpty(treesPath))
+            {
+                foreach (string name in new ReportTreeManager(workbook).TreeList().OrderBy(n => n))
+                    Add(new TreeMeta(name, name));
+                return;
+            }
             foreach (string file in new ReportTreeManager(treesPath).TreeList().OrderBy(f => f))
                 Add(new TreeMeta(Path.GetFileNameWithoutExtension(file), file));
         }
