@@ -1,10 +1,11 @@
 Module modLangResource
     ''' <summary>
-    ''' Returns the table entry for Key, or DefaultValue when the lookup yields Nothing.
+    ''' Returns the table entry for Key, or DefaultValue when the table has none.
     ''' </summary>
     Public Function GetResValue(ByVal Key As String, ByVal DefaultValue As String) As String
-        If (StringResourceTable.GetStringByResourceID(Key)) IsNot Nothing Then
-            Return StringResourceTable.GetStringByResourceID(Key)
+        Dim value As String = StringResourceTable.GetStringByResourceID(Key)
+        If value IsNot Nothing AndAlso Not value.StartsWith(StringResourceTable.MissingResource) Then
+            Return value
         End If
         Return DefaultValue
     End Function

@@ -3,6 +3,8 @@
 ''' case.
 ''' </summary>
 Friend Class StringResourceTable
+    ''' <summary>The start of the answer for a key that the table lacks (or holds empty).</summary>
+    Friend Const MissingResource As String = "MISSING RESOURCE: "
     Private Shared _stringtable As Dictionary(Of String, String)
     Private Shared _languageCode As String
 
@@ -67,7 +69,7 @@ Friend Class StringResourceTable
         End If
         ' An empty stored value is reported the same way as an absent key.
         If String.IsNullOrEmpty(resourceString) Then
-            resourceString = "MISSING RESOURCE: " & key
+            resourceString = MissingResource & key
         End If
         Return resourceString
     End Function
