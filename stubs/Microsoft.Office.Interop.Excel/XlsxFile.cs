@@ -1,5 +1,6 @@
 // Stand-in for Excel: reads and writes a workbook as a real .xlsx/.xlsm file through DocumentFormat.OpenXml:
-// cell values, formula text (with the value last saved), sheets, defined names, custom document properties and custom XML parts.
+// cell values, formula text (with the value last saved), sheets, defined names, custom document properties and custom XML parts;
+// saved with Excel's relationship ids and core properties part.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -81,9 +82,13 @@ namespace Microsoft.Office.Interop.Excel
         {
             using (var doc = SpreadsheetDocument.Create(file, macroEnabled ? SpreadsheetDocumentType.MacroEnabledWorkbook : SpreadsheetDocumentType.Workbook))
             {
+                // Parts get Excel's relationship ids: the workbook rId1, the core properties rId2; in the workbook
+                // the sheets rId1..rIdN in order (as readers take a sheet's position from its id), then the others.
                 var part = doc.AddWorkbookPart();
+                doc.ChangeIdOfPart(part, "rId1");
                 part.Workbook = new X.Workbook();
-                var styles = part.AddNewPart<WorkbookStylesPart>();
+                int rel = wb.SheetList.Count;
+                var styles = part.AddNewPart<WorkbookStylesPart>("rId" + ++rel);
                 styles.Stylesheet = new X.Stylesheet(
                     new X.Fonts(new X.Font()) { Count = 1 },
                     new X.Fills(new X.Fill(new X.PatternFill { PatternType = X.PatternValues.None }), new X.Fill(new X.PatternFill { PatternType = X.PatternValues.Gray125 })) { Count = 2 },
@@ -94,7 +99,7 @@ namespace Microsoft.Office.Interop.Excel
                 uint id = 1;
                 foreach (var ws in wb.SheetList)
                 {
-                    var wsPart = part.AddNewPart<WorksheetPart>();
+                    var wsPart = part.AddNewPart<WorksheetPart>("rId" + id);
                     var data = new X.SheetData();
                     foreach (var row in ws.Cells_.OrderBy(k => k.Key).GroupBy(k => (uint)(k.Key >> 14)))
                         data.AppendChild(new X.Row(row.Select(k => ToXml(k.Key, k.Value))) { RowIndex = row.Key });
@@ -116,9 +121,11 @@ namespace Microsoft.Office.Interop.Excel
                         names.AppendChild(d);
                     }
                 }
+                WriteCoreProperties(doc);
                 if (wb.CustomDocumentProperties.Count > 0)
                 {
                     var props = doc.AddCustomFilePropertiesPart();
+                    doc.ChangeIdOfPart(props, "rId3");
                     props.Properties = new Properties();
                     int pid = 2;
                     foreach (DocumentProperty p in wb.CustomDocumentProperties)
@@ -126,11 +133,24 @@ namespace Microsoft.Office.Interop.Excel
                 }
                 foreach (CustomXMLPart x in wb.CustomXMLParts)
                 {
-                    var xPart = part.AddCustomXmlPart(CustomXmlPartType.CustomXml);
+                    var xPart = part.AddCustomXmlPart(CustomXmlPartType.CustomXml, "rId" + ++rel);
                     using (var w = new StreamWriter(xPart.GetStream(FileMode.Create))) w.Write(x.XML);
-                    xPart.AddNewPart<CustomXmlPropertiesPart>().DataStoreItem = new DataStoreItem { ItemId = x.Id };
+                    xPart.AddNewPart<CustomXmlPropertiesPart>("rId1").DataStoreItem = new DataStoreItem { ItemId = x.Id };
                 }
             }
+        }
+
+        /// <summary>The core properties part (docProps/core.xml) as Excel writes it: author, last saved by, created and modified.</summary>
+        private static void WriteCoreProperties(SpreadsheetDocument doc)
+        {
+            var core = doc.AddCoreFilePropertiesPart();
+            doc.ChangeIdOfPart(core, "rId2");
+            string now = DateTime.UtcNow.ToString("yyyy-MM-ddTHH:mm:ssZ", Inv), user = System.Security.SecurityElement.Escape(Environment.UserName);
+            using (var w = new StreamWriter(core.GetStream(FileMode.Create)))
+                w.Write("<?xml version=\"1.0\" encoding=\"UTF-8\" standalone=\"yes\"?>\r\n<cp:coreProperties xmlns:cp=\"http://schemas.openxmlformats.org/package/2006/metadata/core-properties\" "
+                    + "xmlns:dc=\"http://purl.org/dc/elements/1.1/\" xmlns:dcterms=\"http://purl.org/dc/terms/\" xmlns:dcmitype=\"http://purl.org/dc/dcmitype/\" "
+                    + "xmlns:xsi=\"http://www.w3.org/2001/XMLSchema-instance\"><dc:creator>" + user + "</dc:creator><cp:lastModifiedBy>" + user + "</cp:lastModifiedBy>"
+                    + "<dcterms:created xsi:type=\"dcterms:W3CDTF\">" + now + "</dcterms:created><dcterms:modified xsi:type=\"dcterms:W3CDTF\">" + now + "</dcterms:modified></cp:coreProperties>");
         }
 
         private static X.Cell ToXml(long key, Cell cell)
