@@ -17,7 +17,7 @@ Public NotInheritable Class PastelFunctions
    ''' <summary>
    ''' Shared by every drill-mode call. The drill-down evaluators append one result set per
    ''' company, and FinaliseActualDrillDown or FinaliseGeneralDrillDown removes the empty ones
-   ''' and passes the rest on. Only GLActualPastel clears it before evaluating.
+   ''' and passes the rest on. Each drill-mode function clears it before evaluating.
    ''' </summary>
    Private Shared mobjDrillRSes As New List(Of IResultSet)
 #End Region
@@ -193,7 +193,7 @@ Public NotInheritable Class PastelFunctions
                                   COLUMN("Actuals_Fin", "CompanyName").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_ACTUAL_COLUMN_COMPANYNO")). _
                                   COLUMN("Actuals_Fin", "FiscalYear").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_ACTUAL_COLUMN_FISCALYEARNUMBER")). _
                                   COLUMN("Actuals_Fin", "FiscalPeriod").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_ACTUAL_COLUMN_FISCALPERIOD")). _
-                                  StringTemplate("=GLActualPastel(""{Actuals_Fin,CompanyName}"",""{Accounts,GLAccountNumber}"",{Actuals_Fin,FiscalYear},{Actuals_Fin,FiscalPeriod},""" & FinancialCategory & """,""" & ReportWriterCategory & """,""" & ReportingTreeUnit & """)").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_ACTUAL_COLUMN_AMOUNT")).FROM("Actuals_Fin").INNERJOIN("Accounts").ON.COLUMN("Actuals_Fin", "GLAccountNumber").EqualsTo.COLUMN("Accounts", "GLAccountNumber"). _
+                                  StringTemplate("=GLActualPastel(""{Actuals_Fin,CompanyName}"",""{Accounts,GLAccountNumber}"",{Actuals_Fin,FiscalYear},{Actuals_Fin,FiscalPeriod},""" & FinancialCategory & """,""" & ReportWriterCategory & """,""" & ReportingTreeUnit & """)").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_ACTUAL_COLUMN_AMOUNT")).FROM("Actuals_Fin").INNERJOIN("Accounts").ON.COLUMN("Actuals_Fin", "GLAccountNumber").EqualsTo.COLUMN("Accounts", "GLAccountNumber").AND.COLUMN("Actuals_Fin", "CompanyName").EqualsTo.COLUMN("Accounts", "CompanyName"). _
                                    WHERE.COLUMN("GLAccountNumber").IN(FinancialReportingBase.GetMatchingAccountKeysArray(gllinkoperand, CompanyCode, GetAttributesArray(FinancialCategory, ReportWriterCategory))).AND. _
                                    COLUMN("FiscalYear").In(years).AND. _
                                    COLUMN("FiscalPeriod").In(periods).AND. _
@@ -212,18 +212,18 @@ Public NotInheritable Class PastelFunctions
       Dim rs As IResultSet
 
       For Each CompanyCode In companies
-         rs = ReportDB.SELECT.COLUMN("Accounts", "Account").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_ACTUAL_COLUMN_ACCOUNT")). _
-            COLUMN("Accounts", "AccountDesc").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_ACTUAL_COLUMN_ACCOUNTDESC")). _
-            COLUMN("Actuals_Fin", "CompanyCode").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_ACTUAL_COLUMN_COMPANYNO")). _
+         rs = ReportDB.SELECT.COLUMN("Accounts", "GLAccountNumber").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_ACTUAL_COLUMN_ACCOUNT")). _
+            COLUMN("Accounts", "GLAccountDescription").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_ACTUAL_COLUMN_ACCOUNTDESC")). _
+            COLUMN("Actuals_Fin", "CompanyName").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_ACTUAL_COLUMN_COMPANYNO")). _
             StringTemplate("N/A").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_ACTUAL_COLUMN_COMPANYDESC")). _
-            COLUMN("Actuals_Fin", "FiscalYearNumber").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_ACTUAL_COLUMN_FISCALYEARNUMBER")). _
+            COLUMN("Actuals_Fin", "FiscalYear").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_ACTUAL_COLUMN_FISCALYEARNUMBER")). _
             COLUMN("Actuals_Fin", "FiscalPeriod").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_ACTUAL_COLUMN_FISCALPERIOD")). _
             COLUMN("Actuals_Fin", balancecolumn).As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_ACTUAL_COLUMN_AMOUNT")). _
-            FROM("Actuals_Fin").INNERJOIN("Accounts").ON.COLUMN("Actuals_Fin", "Account").EqualsTo.COLUMN("Accounts", "Account"). _
-            WHERE.COLUMN("Account").IN(FinancialReportingBase.GetMatchingAccountKeysArray(gllinkoperand, CompanyCode, GetAttributesArray(FinancialCategory, ReportingCategory))).AND. _
+            FROM("Actuals_Fin").INNERJOIN("Accounts").ON.COLUMN("Actuals_Fin", "GLAccountNumber").EqualsTo.COLUMN("Accounts", "GLAccountNumber").AND.COLUMN("Actuals_Fin", "CompanyName").EqualsTo.COLUMN("Accounts", "CompanyName"). _
+            WHERE.COLUMN("GLAccountNumber").IN(FinancialReportingBase.GetMatchingAccountKeysArray(gllinkoperand, CompanyCode, GetAttributesArray(FinancialCategory, ReportingCategory))).AND. _
             COLUMN("FiscalYear").In(years).AND. _
             COLUMN("FiscalPeriod").In(periods).AND. _
-            COLUMN("CompanyCode").EqualsTo(CompanyCode).Execute
+            COLUMN("CompanyName").EqualsTo(CompanyCode).Execute
          mobjDrillRSes.Add(rs)
       Next
 
@@ -438,8 +438,9 @@ Public NotInheritable Class PastelFunctions
          Dim evaluator As Func(Of GLLinkOperand, Double)
 
          If FinancialReportingBase.DrillMode Then
-            ' Unlike GLActualPastel, the shared drill list is not cleared here before
-            ' evaluation.
+            ' Cleared first, as in GLActualPastel, so that only this call's result sets are
+            ' passed on.
+            mobjDrillRSes.Clear()
             evaluator = Function(gllinkoperand As GLLinkOperand) GetBudgetDrillDown(gllinkoperand, Companies, Years, Periods, BalanceColumn, FinancialCategory, ReportingCategory)
          Else
             evaluator = Function(gllinkoperand As GLLinkOperand) GetBudget(gllinkoperand, Companies, Years, Periods, BalanceColumn, FinancialCategory, ReportingCategory, ReportTreeUnitPath)
@@ -643,31 +644,26 @@ Public NotInheritable Class PastelFunctions
 
    ''' <summary>
    ''' Always returns 0 and adds one result set per company to mobjDrillRSes. The period column
-   ''' is filled with "N/A" because these rows are per year, not per period. Ledger type
-   ''' descriptions are filtered to Language "ENG".
+   ''' is filled with "N/A" because these rows are per year, not per period: the period 1 rows of
+   ''' Actuals_Fin, whose balance column GetOpeningBalance sums.
    ''' </summary>
    Private Shared Function GetOpeningBalanceDrillDown(ByVal gllinkoperand As GLLinkOperand, ByVal companies As List(Of String), ByVal years() As Object, ByVal balancecolumn As String, ByVal FinancialCategory As String, ByVal ReportingCategory As String) As Double
       Dim CompanyCode As String
       Dim rs As IResultSet
 
       For Each CompanyCode In companies
-         rs = ReportDB.SELECT.COLUMN("Accounts", "Account").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_OPENBAL_COLUMN_ACCOUNT")). _
-               COLUMN("Accounts", "AccountDesc").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_OPENBAL_COLUMN_ACCOUNTDESC")). _
-               COLUMN("BeginningBalances_Fin", "ChartOfAccounts").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_OPENBAL_COLUMN_COA")). _
-                COLUMN("BeginningBalances_Fin", "CompanyCode").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_OPENBAL_COLUMN_COMPANYNO")). _
+         rs = ReportDB.SELECT.COLUMN("Accounts", "GLAccountNumber").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_OPENBAL_COLUMN_ACCOUNT")). _
+               COLUMN("Accounts", "GLAccountDescription").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_OPENBAL_COLUMN_ACCOUNTDESC")). _
+                COLUMN("Actuals_Fin", "CompanyName").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_OPENBAL_COLUMN_COMPANYNO")). _
                 StringTemplate("N/A").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_OPENBAL_COLUMN_COMPANYDESC")). _
-                COLUMN("BeginningBalances_Fin", "SiteCode").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_OPENBAL_COLUMN_SITECODE")). _
-                COLUMN("Sites", "SiteName").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_OPENBAL_COLUMN_SITENAME")). _
-                COLUMN("LedgerTypes", "LedgerTypeDesc").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_OPENBAL_COLUMN_LEDGERTYPEDESC")). _
-                COLUMN("BeginningBalances_Fin", "FiscalYearNumber").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_OPENBAL_COLUMN_FISCALYEARNUMBER")). _
+                COLUMN("Actuals_Fin", "FiscalYear").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_OPENBAL_COLUMN_FISCALYEARNUMBER")). _
                 StringTemplate("N/A").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_OPENBAL_COLUMN_FISCALPERIOD")). _
-                COLUMN("BeginningBalances_Fin", "SourceCurrency").As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_OPENBAL_COLUMN_CURRENCY")). _
-                COLUMN("BeginningBalances_Fin", balancecolumn).As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_OPENBAL_COLUMN_AMOUNT")). _
-                FROM("BeginningBalances_Fin").INNERJOIN("Accounts").ON.COLUMN("BeginningBalances_Fin", "Account").EqualsTo.COLUMN("Accounts", "Account").LEFTJOIN("Sites").ON.COLUMN("BeginningBalances_Fin", "SiteCode").EqualsTo.COLUMN("Sites", "SiteCode").LEFTJOIN("LedgerTypes").ON.COLUMN("BeginningBalances_Fin", "LedgerType").EqualsTo.COLUMN("LedgerTypes", "LedgerType"). _
-                 WHERE.COLUMN("BeginningBalances_Fin", "Account").IN(FinancialReportingBase.GetMatchingAccountKeysArray(gllinkoperand, CompanyCode, GetAttributesArray(FinancialCategory, ReportingCategory))).AND. _
+                COLUMN("Actuals_Fin", balancecolumn).As(IntegratedStringResourceTable.GetStringByResourceID("BALDRILLDOWN_OPENBAL_COLUMN_AMOUNT")). _
+                FROM("Actuals_Fin").INNERJOIN("Accounts").ON.COLUMN("Actuals_Fin", "GLAccountNumber").EqualsTo.COLUMN("Accounts", "GLAccountNumber").AND.COLUMN("Actuals_Fin", "CompanyName").EqualsTo.COLUMN("Accounts", "CompanyName"). _
+                 WHERE.COLUMN("Actuals_Fin", "GLAccountNumber").IN(FinancialReportingBase.GetMatchingAccountKeysArray(gllinkoperand, CompanyCode, GetAttributesArray(FinancialCategory, ReportingCategory))).AND. _
                  COLUMN("FiscalYear").IN(years).AND. _
-                 COLUMN("LedgerTypes", "Language").EQUALSTO("ENG").AND. _
-                 COLUMN("BeginningBalances_Fin", "CompanyCode").EQUALSTO(CompanyCode).Execute
+                 COLUMN("FiscalPeriod").In({"1"}).AND. _
+                 COLUMN("Actuals_Fin", "CompanyName").EQUALSTO(CompanyCode).Execute
          mobjDrillRSes.Add(rs)
       Next
 
@@ -698,20 +694,22 @@ Public NotInheritable Class PastelFunctions
          AssertWorkbookValid()
 
          AssertFunctionParameterNotEmpty(Year, "Year")
-         ' Year must be a single integer; it becomes the one-element years list.
+         ' Year must be a single integer; it becomes the one-element years list, as text like the
+         ' years of GetGLYearExpression (a joined query matches text only).
          AssertIsInt(Year, "Year")
 
          Dim fldOB As Double = 0
-         Dim Years() As Object = {CType(Year, Integer)}
+         Dim Years() As Object = {CType(Year, Integer).ToString}
          Dim Companies As List(Of String) = GetCompanyCodes(Company)
          Dim Categories() As Object = GetCSVStringAsObjectArray(FinancialCategory)
          Dim glle As GLLinkExpression = GetGLLinkExpression(Account)
-         ' This column is read by the drill-down query. GetOpeningBalance substitutes its own
-         ' column name.
-         Dim BalanceColumn As String = "OpeningBalanceLed"
+         ' This column is read by the drill-down query. GetOpeningBalance sets the same column
+         ' itself.
+         Dim BalanceColumn As String = "OpeningBalances"
          Dim evaluator As Func(Of GLLinkOperand, Double)
 
          If FinancialReportingBase.DrillMode Then
+            mobjDrillRSes.Clear()
             evaluator = Function(gllinkoperand As GLLinkOperand) GetOpeningBalanceDrillDown(gllinkoperand, Companies, Years, BalanceColumn, FinancialCategory, ReportingCategory)
          Else
             evaluator = Function(gllinkoperand As GLLinkOperand) GetOpeningBalance(gllinkoperand, Companies, Years, BalanceColumn, FinancialCategory, ReportingCategory, ReportTreeUnitPath)
@@ -914,9 +912,11 @@ Public NotInheritable Class PastelFunctions
          Accounts(ctr) = un.AccountNumber
          ctr = ctr + 1
       Next
-      ' The filter uses account numbers only, so the same number in another company is returned
-      ' too. DISTINCT removes duplicate rows.
-      Return reportDB.SELECT.DISTINCT.COLUMN("Accounts", "CompanyName").As("Company Name").COLUMN("Accounts", "GLAccountNumber").As("Account Number").COLUMN("Accounts", "GLAccountDescription").As("Account Description").COLUMN("Accounts", "FinancialCategoryDescription").As("Financial Category").FROM("Accounts").WHERE.COLUMN("GLAccountNumber").IN(Accounts).Execute()
+      ' The query filters by account number, which other companies share; the rows kept are those
+      ' whose company and number belong to one missing key. DISTINCT removes duplicate rows.
+      Dim rs As IResultSet = reportDB.SELECT.DISTINCT.COLUMN("Accounts", "CompanyName").As("Company Name").COLUMN("Accounts", "GLAccountNumber").As("Account Number").COLUMN("Accounts", "GLAccountDescription").As("Account Description").COLUMN("Accounts", "FinancialCategoryDescription").As("Financial Category").FROM("Accounts").WHERE.COLUMN("GLAccountNumber").IN(Accounts).Execute()
+      rs.Rows.RemoveAll(Function(row) Not missingAccountKeys.Exists(Function(un) un.Company = CStr(row.Values(0)) AndAlso un.AccountNumber = CStr(row.Values(1))))
+      Return rs
    End Function
 
    ''' <summary>

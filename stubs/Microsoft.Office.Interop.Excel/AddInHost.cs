@@ -91,7 +91,8 @@ namespace Microsoft.Office.Interop.Excel
 
         /// <summary>
         /// A formula as one cell would work it out: a number, "text", TRUE/FALSE, a cell reference, or a registered
-        /// worksheet function (Macros) called with such arguments (nested calls allowed). Other formulas fail as #NAME?.
+        /// worksheet function (Macros) called with such arguments (nested calls allowed), and sums, differences,
+        /// products and quotients of these. Other formulas fail as #NAME?.
         /// </summary>
         public object Evaluate(object Name)
         {
@@ -110,14 +111,29 @@ namespace Microsoft.Office.Interop.Excel
     internal static class Formula
     {
         private static readonly Regex Call = new Regex(@"^\s*([A-Za-z_][\w.]*)\s*\((.*)\)\s*$", RegexOptions.Singleline);
+        private static readonly Regex Name = new Regex(@"([A-Za-z_][\w.]*)\s*\(");
 
-        public static object Evaluate(Application app, string text)
+        /// <summary>The formula (with its "=") calls a registered worksheet function.</summary>
+        public static bool CallsRegistered(Application app, string formula) =>
+            Name.Matches(formula).Cast<Match>().Any(m => app.Macros.ContainsKey(m.Groups[1].Value));
+
+        /// <summary>Cell references without a sheet name are read on the given sheet (else the active one).</summary>
+        public static object Evaluate(Application app, string text, Worksheet on = null)
         {
             text = text.Trim();
             if (text.Length >= 2 && text[0] == '"' && text[text.Length - 1] == '"') return text.Substring(1, text.Length - 2).Replace("\"\"", "\"");
             if (double.TryParse(text, NumberStyles.Float, CultureInfo.CurrentCulture, out var number)) return number;
             if (string.Equals(text, "TRUE", StringComparison.OrdinalIgnoreCase)) return true;
             if (string.Equals(text, "FALSE", StringComparison.OrdinalIgnoreCase)) return false;
+            int at = LastOperator(text, "+-");
+            if (at < 0) at = LastOperator(text, "*/");
+            if (at > 0)
+            {
+                object left = Evaluate(app, text.Substring(0, at), on), right = Evaluate(app, text.Substring(at + 1), on);
+                if (left is Enum || right is Enum) return left is Enum ? left : right; // an error value (an add-in's ExcelError) passes on
+                double l = Number(left), r = Number(right);
+                switch (text[at]) { case '+': return l + r; case '-': return l - r; case '*': return l * r; default: return l / r; }
+            }
             var m = Call.Match(text);
             if (m.Success && app.Macros.TryGetValue(m.Groups[1].Value, out var function))
             {
@@ -126,7 +142,7 @@ namespace Microsoft.Office.Interop.Excel
                 var args = new object[parameters.Length];
                 for (int i = 0; i < parameters.Length; i++)
                 {
-                    var value = i < given.Count && given[i].Trim().Length > 0 ? Evaluate(app, given[i]) : null;
+                    var value = i < given.Count && given[i].Trim().Length > 0 ? Evaluate(app, given[i], on) : null;
                     var type = parameters[i].ParameterType;
                     args[i] = value == null ? (type == typeof(object) ? System.Reflection.Missing.Value : type.IsValueType ? Activator.CreateInstance(type) : null)
                             : type == typeof(object) || type.IsInstanceOfType(value) ? value : Convert.ChangeType(value, type, CultureInfo.CurrentCulture);
@@ -136,10 +152,34 @@ namespace Microsoft.Office.Interop.Excel
             if (Regex.IsMatch(text, @"^('[^']+'|[\w.]+!)?\$?[A-Za-z]{1,3}\$?\d+$"))
             {
                 int bang = text.LastIndexOf('!');
-                var sheet = bang < 0 ? app.ActiveSheet : (Worksheet)app.ActiveWorkbook.Sheets[text.Substring(0, bang).Trim('\'')];
+                var sheet = bang < 0 ? on ?? app.ActiveSheet : (Worksheet)(on?.Parent ?? app.ActiveWorkbook).Sheets[text.Substring(0, bang).Trim('\'')];
                 return sheet.Range(text.Substring(bang + 1)).Value;
             }
             throw new COMException("#NAME? " + text, unchecked((int)0x800A07E7));
+        }
+
+        /// <summary>Where the last of these operators stands outside quotes and brackets, not as a sign; -1 if none.</summary>
+        private static int LastOperator(string text, string operators)
+        {
+            int depth = 0, last = -1;
+            bool quoted = false;
+            for (int i = 0; i < text.Length; i++)
+            {
+                char c = text[i];
+                if (c == '"') quoted = !quoted;
+                else if (!quoted && c == '(') depth++;
+                else if (!quoted && c == ')') depth--;
+                else if (!quoted && depth == 0 && operators.IndexOf(c) >= 0 && text.Substring(0, i).Trim().Length > 0
+                         && "+-*/".IndexOf(text.Substring(0, i).TrimEnd().Last()) < 0) last = i;
+            }
+            return last;
+        }
+
+        /// <summary>A value as arithmetic takes it; text that is no number is #VALUE!.</summary>
+        private static double Number(object value)
+        {
+            if (value is string s) return double.TryParse(s, NumberStyles.Float, CultureInfo.CurrentCulture, out var d) ? d : throw new COMException("#VALUE! " + s, unchecked((int)0x800A07DF));
+            return value == null || value is System.Reflection.Missing ? 0 : Convert.ToDouble(value, CultureInfo.InvariantCulture);
         }
 
         /// <summary>The arguments at the top level, split on the list separator outside quotes and brackets.</summary>
@@ -174,7 +214,35 @@ namespace Microsoft.Office.Interop.Excel
         private ListObjects listObjects;
         private SheetNames names;
 
-        public bool EnableCalculation { get; set; } = true;
+        private bool enableCalculation = true;
+
+        /// <summary>Turned back on (the way add-ins force a sheet's recalculation), the sheet is calculated.</summary>
+        public bool EnableCalculation
+        {
+            get => enableCalculation;
+            set
+            {
+                bool forced = value && !enableCalculation;
+                enableCalculation = value;
+                if (forced) Calculate();
+            }
+        }
+
+        /// <summary>
+        /// The formulas that call a registered worksheet function get their values anew (a failing one #VALUE!, or the
+        /// error it names); other formulas keep the values they hold. Then SheetCalculate is raised.
+        /// </summary>
+        public void Calculate()
+        {
+            foreach (var cell in Cells_.Values.Where(c => c.Formula != null && Formula.CallsRegistered(Application, c.Formula)).ToList())
+            {
+                try { cell.Value = Formula.Evaluate(Application, cell.Formula.Substring(1), this); }
+                catch (COMException e) when (e.Message.StartsWith("#")) { cell.Value = e.Message.Split(' ')[0]; }
+                catch (Exception) { cell.Value = "#VALUE!"; }
+            }
+            Application.Calculated(this);
+        }
+
         public ListObjects ListObjects => listObjects ?? (listObjects = new ListObjects(this));
         public SheetNames Names => names ?? (names = new SheetNames(this));
         public Range Columns => new Range(this, 1, 1, MaxRows, MaxColumns).Columns;
