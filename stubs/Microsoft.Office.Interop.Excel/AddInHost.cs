@@ -365,9 +365,11 @@ namespace Microsoft.Office.Interop.Excel
         public void ClearContents()
         {
             if (areas != null) { foreach (var area in areas) area.ClearContents(); return; }
-            for (int r = Row; r <= LastRow; r++)
-                for (int c = Column; c <= LastColumn; c++)
-                    if (sheet.Get(r, c) != null) sheet.Put(r, c, null);
+            foreach (long key in sheet.Cells_.Keys.ToList())
+            {
+                int r = (int)(key >> 14), c = (int)(key & 0x3FFF) + 1;
+                if (r >= Row && r <= LastRow && c >= Column && c <= LastColumn) sheet.Put(r, c, null);
+            }
         }
 
         public void ClearFormats() { }
