@@ -251,4 +251,59 @@ Public Module modWizard
             Layout.ReportingTreeName.ToLower = ReportingTreeName.ToLower.Replace(".tre", "") & ".tre"
     End Function
 
+#Region "Layout designer: period groups"
+
+    ''' <summary>
+    ''' The period (1-12) a column name ends in: its last run of one or two digits, e.g. Actual07 and Sales_07_Q give 7;
+    ''' 0 where there is none (Actual2012 has a year, not a period).
+    ''' </summary>
+    Private Function GetPeriod(ByVal Name As String) As Integer
+        Dim m As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(If(Name, ""), "(?<!\d)(\d{1,2})(?!\d)\D*$")
+        If Not m.Success Then Return 0
+        Dim intPeriod As Integer = CInt(m.Groups(1).Value)
+        Return If(intPeriod >= 1 AndAlso intPeriod <= 12, intPeriod, 0)
+    End Function
+
+    ''' <summary>The column is the twelfth period of a set of twelve (the set's marker, as the designer's group markers are found).</summary>
+    Public Function IsGroupItem12(ByVal Name As String) As Boolean
+        Return GetPeriod(Name) = 12
+    End Function
+
+    ''' <summary>
+    ''' A column's display text without its numbers and month names: the name of its set of periods ("Actual Jan 01" gives "Actual").
+    ''' </summary>
+    Public Function RemoveNumericAndMonthText(ByVal Text As String) As String
+        Dim months = Globalization.CultureInfo.CurrentCulture.DateTimeFormat.MonthNames.
+            Concat(Globalization.CultureInfo.CurrentCulture.DateTimeFormat.AbbreviatedMonthNames).
+            Concat(Globalization.CultureInfo.InvariantCulture.DateTimeFormat.MonthNames).
+            Concat(Globalization.CultureInfo.InvariantCulture.DateTimeFormat.AbbreviatedMonthNames)
+        Dim words = If(Text, "").Split({" "c}, StringSplitOptions.RemoveEmptyEntries).
+            Select(Function(w) New String(w.Where(Function(c) Not Char.IsDigit(c)).ToArray())).
+            Where(Function(w) w <> "" AndAlso Not months.Contains(w, StringComparer.CurrentCultureIgnoreCase))
+        Return String.Join(" ", words)
+    End Function
+
+    ''' <summary>
+    ''' The column (display Text, Name) is a period of the set GroupName; Period gets its number as two digits ("07").
+    ''' </summary>
+    Public Function IsGroupItem(ByVal GroupName As String, ByVal Text As String, ByVal Name As String, Optional ByRef Period As String = "") As Boolean
+        Dim intPeriod As Integer = GetPeriod(Name)
+        If intPeriod = 0 OrElse RemoveNumericAndMonthText(Text) <> GroupName Then Return False
+        Period = intPeriod.ToString("00")
+        Return True
+    End Function
+
+    ''' <summary>The period (1-12) falls in the quarter (1-4).</summary>
+    Public Function IsQuarter(ByVal Quarter As Integer, ByVal Period As Integer) As Boolean
+        Return (Period - 1) \ 3 + 1 = Quarter
+    End Function
+
+    ''' <summary>The list item's name (ContentTwo) of a designer toggle.</summary>
+    <Runtime.CompilerServices.Extension()>
+    Public Function GetContentTwo(ByVal Button As System.Windows.Controls.Primitives.ToggleButton) As String
+        Return ToggleButtonExtra.GetContentTwo(Button)
+    End Function
+
+#End Region
+
 End Module
