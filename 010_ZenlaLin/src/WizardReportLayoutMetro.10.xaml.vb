@@ -19,7 +19,7 @@ Partial Public Class WizardReportLayoutMetro
     Private _contentLoaded As Boolean
 
     <System.Diagnostics.DebuggerNonUserCode()>
-    Public Sub InitializeComponent()
+    Public Sub InitializeComponent() Implements System.Windows.Markup.IComponentConnector.InitializeComponent
         If _contentLoaded Then
             Return
         End If

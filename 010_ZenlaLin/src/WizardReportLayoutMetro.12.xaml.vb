@@ -15,6 +15,8 @@ Partial Public Class WizardReportLayoutMetro
         OthersMaybeTheseAreColumns = 1
         RowSets
         GroupByFields
+        ''' <summary>The data filter's field is picked from the same field list.</summary>
+        DataFilter = OthersMaybeTheseAreColumns
     End Enum
 
 #Region "ContextButtons & Delegates"

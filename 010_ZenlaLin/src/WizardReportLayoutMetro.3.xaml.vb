@@ -26,7 +26,7 @@ Partial Public Class WizardReportLayoutMetro
     ''' Sets every visible label from the localised resources, each with an English default. An
     ''' exception stops at the failing line and leaves the remaining labels with their XAML text.
     ''' </summary>
-    Private Sub WizardReportLayout_Loaded(sender As Object, e As RoutedEventArgs)
+    Private Sub WizardReportLayout_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
 
         Try
             ResetSizeChanges()
@@ -227,7 +227,7 @@ Partial Public Class WizardReportLayoutMetro
     ''' handled while gBlnLoading is set stops mouse clicks from reaching the designer controls
     ''' during loading.
     ''' </summary>
-    Private Sub WizardReportLayout_PreviewMouseDown(sender As Object, e As MouseButtonEventArgs)
+    Private Sub WizardReportLayout_PreviewMouseDown(sender As Object, e As MouseButtonEventArgs) Handles Me.PreviewMouseDown
 
         If gBlnLoading Then e.Handled = True
 

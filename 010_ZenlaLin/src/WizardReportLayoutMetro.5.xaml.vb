@@ -552,21 +552,21 @@ Partial Public Class WizardReportLayoutMetro
                     txtSelectField1.Text = GetResValue("ZENLALIN_SELECT_A_ROWSET", "Select a Row Set")
 
                     Me.lstRowSetsSelect.Visibility = Visibility.Visible
-                    GetScrollViewer(lstRowSetsSelect).ScrollToTop()
+                    FindVisualChild(Of ScrollViewer)(lstRowSetsSelect).ScrollToTop()
                 Case gridSelect_SelectionTypes.GroupByFields
                     txtSelectField1.Text = GetResValue("ZENLALIN_WIZARDREPORTLAYOUTMETRO_SELECT_GROUPBY_FIELD",
                                                        "Select a Group By Field")
                     Me.lstHorizontalGroupByItemsSelect.Visibility = Visibility.Visible
-                    GetScrollViewer(lstHorizontalGroupByItemsSelect).ScrollToTop()
+                    FindVisualChild(Of ScrollViewer)(lstHorizontalGroupByItemsSelect).ScrollToTop()
                 Case gridSelect_SelectionTypes.OthersMaybeTheseAreColumns
                     txtSelectField1.Text = GetResValue("ZENLALIN_WIZARDREPORTLAYOUT_SELECT_A_FIELD",
                                                        "Select a field")
                     Me.lstDataItemsSelect.Visibility = Visibility.Visible
-                    GetScrollViewer(lstDataItemsSelect).ScrollToTop()
+                    FindVisualChild(Of ScrollViewer)(lstDataItemsSelect).ScrollToTop()
             End Select
         Else
             Me.lstDataItemsSelect.Visibility = Visibility.Visible
-            GetScrollViewer(lstDataItemsSelect).ScrollToTop()
+            FindVisualChild(Of ScrollViewer)(lstDataItemsSelect).ScrollToTop()
         End If
 
         ' The Tag is cleared so that a later completion without a new selection type shows the

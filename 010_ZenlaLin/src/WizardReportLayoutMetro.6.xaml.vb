@@ -747,7 +747,7 @@ Partial Public Class WizardReportLayoutMetro
 
 #Region "Event Handlers: Panels & Toggles"
 
-    Private Sub ddcHost_PanelRemoved(ByRef Panel As dragPanel)
+    Private Sub ddcHost_PanelRemoved(ByRef Panel As dragPanel) Handles ddcHost.PanelRemoved
 
         'Button must untoggle, using the reset() call
 
@@ -803,7 +803,7 @@ Partial Public Class WizardReportLayoutMetro
     ''' Only the data and calc column lists are unchecked here. Text column and row lists are
     ''' left as they are. A button with IsChecked Nothing counts as unchecked.
     ''' </summary>
-    Private Sub ddcHost_RemoveAllPanels()
+    Private Sub ddcHost_RemoveAllPanels() Handles ddcHost.RemoveAllPanels
 
         ' This "for" is needed to uncheck elements that are disabled and grayed-out but still 'selected' due to unavailability.
 

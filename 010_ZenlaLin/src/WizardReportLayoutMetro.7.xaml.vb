@@ -17,7 +17,7 @@ Partial Public Class WizardReportLayoutMetro
     ''' Removing a panel from the canvas unchecks the matching list toggle and runs its click
     ''' handler, so the list and canvas stay in step.
     ''' </summary>
-    Private Sub ddcHostLeft_PanelRemoved(ByRef Panel As dragPanel)
+    Private Sub ddcHostLeft_PanelRemoved(ByRef Panel As dragPanel) Handles ddcHostLeft.PanelRemoved
 
         If Me.btnGrouping.Tag <> "" Then
             CloseBorderGrouping()
@@ -58,7 +58,7 @@ Partial Public Class WizardReportLayoutMetro
         Next
         Me.txtInfo.Text = ""
     End Sub
-    Private Sub ddcvHostRows_PanelRemoved(ByRef Panel As dragPanelHoriz)
+    Private Sub ddcvHostRows_PanelRemoved(ByRef Panel As dragPanelHoriz) Handles ddcvHostRows.PanelRemoved
 
         If Me.btnGrouping.Tag <> "" Then
             CloseBorderGrouping()
@@ -100,7 +100,7 @@ Partial Public Class WizardReportLayoutMetro
     ''' Only checked toggles are unchecked and passed to the click handler, one at a time, in both
     ''' row lists.
     ''' </summary>
-    Private Sub ddcvHostRows_RemoveAllPanels()
+    Private Sub ddcvHostRows_RemoveAllPanels() Handles ddcvHostRows.RemoveAllPanels
 
         If Me.btnGrouping.Tag <> "" Then
             CloseBorderGrouping()

@@ -31,7 +31,7 @@ Partial Public Class WizardReportLayoutMetro
     Private Sub btnLayoutLookup_Click(sender As System.Object, e As System.Windows.RoutedEventArgs)
         Try
             'Get the clicked button
-            Dim btn As Controls.Button = e.OriginalSource
+            Dim btn As System.Windows.Controls.Button = e.OriginalSource
             'Get the data context object
             Dim obj As cReportOptionItemDataMetro = btn.DataContext
             'Check the lookup type
@@ -39,7 +39,7 @@ Partial Public Class WizardReportLayoutMetro
                 'Show the available reporting trees list
                 Dim frm As New frmInputSelect(GetTreeNamesList, GetResValue("SELECT_A_REPORTING_TREE_WIZARDREPORTLAYOUT_BTNSELECTREPORTINGTREE_CLICK", "Select a Reporting Tree"))
                 frm.ShowDialog()
-                If frm.DialogResult = Forms.DialogResult.OK Then
+                If frm.DialogResult = System.Windows.Forms.DialogResult.OK Then
                     'Get the selected tree name
                     Dim strTree = frm.InputValue
                     'Get the entity stored in the list against that name
@@ -73,7 +73,7 @@ Partial Public Class WizardReportLayoutMetro
                     Dim dsfrm As New frmDataTableListSelector(False, GetDataTableFromResultSet(rs), (Enumerable.Repeat(selectedIndex, 1).ToList), String.Format(GetResValue("ZENLALIN_SELECTAVALUE", "Select a {0} Value"), obj.DisplayName))
                     dsfrm.ShowDialog()
                     ' Only OK saves. Closing any other way keeps the current selection.
-                    If dsfrm.DialogResult = Forms.DialogResult.OK Then
+                    If dsfrm.DialogResult = System.Windows.Forms.DialogResult.OK Then
                         'Save and update the data
                         obj.Save(dsfrm.InputIndices)
                         blnLookupChanged = True
@@ -83,7 +83,7 @@ Partial Public Class WizardReportLayoutMetro
                     'Initialize an instance of the select from table popup and launch the window [TFS 32331 - Change title]
                     Dim dsfrm As New frmDataTableListSelector(True, GetDataTableFromResultSet(rs), obj.SelectedIndices, String.Format(GetResValue("ZENLALIN_SELECTVALUES", "Select {0} Value(s)"), obj.DisplayName))
                     dsfrm.ShowDialog()
-                    If dsfrm.DialogResult = Forms.DialogResult.OK Then
+                    If dsfrm.DialogResult = System.Windows.Forms.DialogResult.OK Then
                         'Save and update the data
                         obj.Save(dsfrm.InputIndices)
                         blnLookupChanged = True
@@ -122,7 +122,7 @@ Partial Public Class WizardReportLayoutMetro
     Private Sub btnLayoutClear_Click(sender As System.Object, e As System.Windows.RoutedEventArgs)
         Try
             'Get the clicked button
-            Dim btn As Controls.Button = e.OriginalSource
+            Dim btn As System.Windows.Controls.Button = e.OriginalSource
             'Get the data context object
             Dim obj As cReportOptionItemDataMetro = btn.DataContext
             'Handle the reporting tree lookup
@@ -266,7 +266,7 @@ Partial Public Class WizardReportLayoutMetro
 
     End Sub
 
-    Private Sub ddcHostLeft_RemoveAllPanels()
+    Private Sub ddcHostLeft_RemoveAllPanels() Handles ddcHostLeft.RemoveAllPanels
         For Each item In lstDataItemsText.Items
             Dim button As ToggleButton
             button = GetToggleButton(item, "LeftColumn")
