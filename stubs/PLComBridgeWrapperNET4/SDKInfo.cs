@@ -1,9 +1,10 @@
 // Stand-in for PLComBridgeWrapperNET4.SDKInfo, the product's COM wrapper that gives 031 the
 // integration SDK's answers: 019's Integrator, loaded from the product folder through 022's
 // Bridge, with the licensor plug-in that LOAD.INI in that folder names, answers the metadata
-// path, the integration key and the integrated database connection.
+// path, the integration key and the integrated database connection (the licensor read through its interfaces).
 using System.Collections.Generic;
 using System.Runtime.InteropServices;
+using Evdavia.NET.Integration.Interfaces;
 using Evdavia.NET4.COM;
 
 namespace PLComBridgeWrapperNET4
@@ -32,9 +33,9 @@ namespace PLComBridgeWrapperNET4
         }
 
         /// <summary>The licensor's repository folder (where evdavia.svd is), ending in a separator.</summary>
-        public string MetadataPath => ((string)_sdk.Specifics.Repository.Path).TrimEnd('\\', '/') + "\\";
+        public string MetadataPath => ((IIntegrator)_sdk.Specifics).Repository.Path.TrimEnd('\\', '/') + "\\";
 
-        public string IntegrationKey => _sdk.Specifics.Licensing.IntegrationKey;
+        public string IntegrationKey => ((IIntegrator)_sdk.Specifics).Licensing.IntegrationKey;
 
         /// <summary>True when the licensor names the integrated database's connection type.</summary>
         public bool UsesIntegratedDatabaseConnection => (int)_sdk.DatabaseConnectionDetails.ConnectionType != 0;

@@ -7,60 +7,9 @@ Imports Xunit
 Imports Excel = Microsoft.Office.Interop.Excel
 
 ''' <summary>
-''' The licensor plug-in that LOAD.INI names in the drill's product folder: no licences, its repository the test's folder.
-''' </summary>
-Public Class DrillLicensor
-    Implements IIntegrator, ILicensing, IRepositorySettings
-
-    Public Shared RepositoryPath As String = ""
-
-    Public ReadOnly Property Licensing As ILicensing Implements IIntegrator.Licensing
-        Get
-            Return Me
-        End Get
-    End Property
-    Public ReadOnly Property Repository As IRepositorySettings Implements IIntegrator.Repository
-        Get
-            Return Me
-        End Get
-    End Property
-    Public ReadOnly Property WhiteLabelling As IWhiteLabelling Implements IIntegrator.WhiteLabelling
-    Public ReadOnly Property FeautrueSupport As IFeatureSupport Implements IIntegrator.FeautrueSupport
-    Public ReadOnly Property AppEvents As IAppEvents Implements IIntegrator.AppEvents
-    Public Property CultureCode As String Implements IIntegrator.CultureCode
-    Public ReadOnly Property DatabaseSystemType As Integer Implements IIntegrator.DatabaseSystemType
-    Public Property SessionVariables As Dictionary(Of String, ISessionVariable) Implements IIntegrator.SessionVariables
-
-    Public ReadOnly Property UsesEvdaviaLicensing As Boolean Implements ILicensing.UsesEvdaviaLicensing
-    Public Property RepositoryConnectionString As String Implements ILicensing.RepositoryConnectionString
-    Public Property IntegratedDBConnectionString As String Implements ILicensing.IntegratedDBConnectionString
-    Public ReadOnly Property IntegrationKey As String = "" Implements ILicensing.IntegrationKey
-    Public ReadOnly Property IntegrationPartner As String = "DrillTest" Implements ILicensing.IntegrationPartner
-    Public ReadOnly Property ReportManagerLicenses As Integer Implements ILicensing.ReportManagerLicenses
-    Public ReadOnly Property GeneratorLicenses As Integer Implements ILicensing.GeneratorLicenses
-    Public ReadOnly Property TrialMechanismDays As Integer Implements ILicensing.TrialMechanismDays
-    Public ReadOnly Property ViewerLicenses As Integer Implements ILicensing.ViewerLicenses
-    Public ReadOnly Property AdministratorToolLicensed As Boolean Implements ILicensing.AdministratorToolLicensed
-    Public ReadOnly Property OLAPManagerLicensed As Boolean Implements ILicensing.OLAPManagerLicensed
-    Public ReadOnly Property ETLManagerLicensed As Boolean Implements ILicensing.ETLManagerLicensed
-    Public ReadOnly Property RequestServerLicensed As Boolean Implements ILicensing.RequestServerLicensed
-    Public Function SystemUserList() As String() Implements ILicensing.SystemUserList
-        Return New String() {}
-    End Function
-
-    Public ReadOnly Property Path As String Implements IRepositorySettings.Path
-        Get
-            Return RepositoryPath
-        End Get
-    End Property
-    Public ReadOnly Property MetaDataCAB As String = "" Implements IRepositorySettings.MetaDataCAB
-    Public ReadOnly Property TemplatesCAB As String = "" Implements IRepositorySettings.TemplatesCAB
-End Class
-
-''' <summary>
 ''' 031's transaction drill of an account cell as the Pastel plug-in sets it up (033's FinaliseActualDrillDown, reached
 ''' only behind the licence check): the product folder (ENG_BI_CORE_LOCATION) is the add-in's, with 019's SDK and a
-''' LOAD.INI naming DrillLicensor; the metabase and the company's database are Jet files made here.
+''' LOAD.INI naming the licensor the SDK's tests load (TestLicensor); the metabase and the company's database are Jet files made here.
 ''' </summary>
 Public Class TransactionDrillDownTests
     Private Const DrillReport As String = "Report Designer - GL Drill 1-0 (Pv14)"
@@ -99,7 +48,7 @@ Public Class TransactionDrillDownTests
     <Fact>
     Public Sub AnAccountCellDrillsToItsTransactionsInANewSheet()
         Directory.CreateDirectory(mstrRepos)
-        DrillLicensor.RepositoryPath = mstrRepos
+        TestLicensor.Reset(mstrRepos)
         Dim company = NewDatabase("acme.db", "CREATE TABLE gl_transaction (account TEXT(20), period INTEGER, tx_date DATETIME, reference TEXT(20), amount DOUBLE)")
         For Each row As Object() In {New Object() {"1000", 3, #3/9/2024#, "INV2", 50.5}, New Object() {"1000", 3, #3/5/2024#, "INV1", 100.0}, New Object() {"2000", 3, #3/5/2024#, "PAY1", -20.0}, New Object() {"1000", 4, #4/1/2024#, "INV3", 10.0}}
             Exec(company, "INSERT INTO gl_transaction VALUES (?, ?, ?, ?, ?)", row)
@@ -116,7 +65,7 @@ Public Class TransactionDrillDownTests
         metabase.DisConnect()
 
         Dim loadIni = Path.Combine(Host.Folder, "LOAD.INI")
-        File.WriteAllText(loadIni, "[Main]" & vbCrLf & "Loader=ExcelFunctions.Tests.dll" & vbCrLf & "LoaderClass=ExcelFunctions.Tests.DrillLicensor" & vbCrLf)
+        File.WriteAllText(loadIni, "[Main]" & vbCrLf & "Loader=ExcelFunctions.Tests.dll" & vbCrLf & "LoaderClass=ExcelFunctions.Tests.TestLicensor" & vbCrLf)
         Try
             Dim book = Host.NewWorkbook("ENG_BI_CORE_LOCATION", "=""" & Host.Folder & """")
             Dim sheet = Drill(Host.App)
