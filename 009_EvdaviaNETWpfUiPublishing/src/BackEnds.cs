@@ -35,6 +35,55 @@ namespace Evdavia.NET.WpfUi.Publishing
         }
     }
 
+    /// <summary>A report layout as the layout list shows it.</summary>
+    public class LayoutMeta
+    {
+        public LayoutMeta(string name)
+        {
+            Name = name;
+        }
+
+        public string Name { get; set; }
+    }
+
+    /// <summary>
+    /// The report layouts kept in a workbook (013's ReportManager), for ucManageLayouts; the list is read
+    /// again after a layout is copied or deleted.
+    /// </summary>
+    public class ManageLayoutsBackEnd
+    {
+        private Workbook _workbook;
+
+        public ObservableCollection<LayoutMeta> Layouts { get; } = new ObservableCollection<LayoutMeta>();
+
+        public void LoadLayouts(Workbook workbook)
+        {
+            _workbook = workbook;
+            Layouts.Clear();
+            foreach (string name in new ReportManager(workbook).GetReportNameList())
+                Layouts.Add(new LayoutMeta(name));
+        }
+
+        /// <summary>Whether the workbook holds a layout of that name, in any case.</summary>
+        public bool LayoutNameExists(string name)
+        {
+            return new ReportManager(_workbook).DoesReportExist(name);
+        }
+
+        /// <summary>Saves the layout under a new name; a name already taken is refused.</summary>
+        public void CopyLayout(string fromName, string toName)
+        {
+            new ReportManager(_workbook).CopyReport(fromName, toName).SaveToWorkbook(_workbook);
+            LoadLayouts(_workbook);
+        }
+
+        public void DeleteLayout(string name)
+        {
+            new ReportManager(_workbook).DeleteReport(name);
+            LoadLayouts(_workbook);
+        }
+    }
+
     /// <summary>
     /// The reporting trees of the trees folder (.tre files), or of the workbook when no folder is given, for
     /// ucManageTrees (which lists this collection itself).

@@ -13,6 +13,8 @@ Partial Public Class WizardLoadMetro
 
     Public Event ButtonClicked(ByVal ButtonClicked As String, ByVal ButtonTag As String) Implements iMenuChild.ButtonClicked
 
+    Private manageL As Global.Evdavia.NET.WpfUi.Publishing.ucManageLayouts
+
 #Region " Interface Methods and Properties"
 
     Private Sub InitMenuChild() Implements iMenuChild.InitMenuChild

@@ -59,6 +59,15 @@ Public Class ReportManager
         objCopy.Name = reportNameToCopyTo
         Return objCopy
     End Function
+
+    ''' <summary>
+    ''' Takes the stored report out of the workbook; one that is not there is refused.
+    ''' </summary>
+    Public Sub DeleteReport(reportName As String)
+        Dim objPart As Object = GetCustomXMLPartForSerialisedXLBIObject(mobjWB, ReportDefinition.BASE_ID & "|" & reportName)
+        If objPart Is Nothing Then Throw New Exception(reportName & LangResource.GetResValue("DALBENO_REPORTMANAGER_DELETEREPORT_DOESNT_EXIST", " doesn't exist"))
+        objPart.Delete()
+    End Sub
 End Class
 
 <XmlRoot("report")>
