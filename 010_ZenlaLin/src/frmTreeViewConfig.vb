@@ -31,7 +31,22 @@ Public Class frmTreeViewConfig
         AddHandler Me.Load, AddressOf Form1_Load
     End Sub
 
+    ''' <summary>
+    ''' The tree of the trees folder for editing in pnlRepTree: a new one under the given name, or
+    ''' the stored one.
+    ''' </summary>
+    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        If mblnCreateNewTree Then
+            mucReportingTree = New ucReportingTree(Nothing, GetReportingTreesPath(), New Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity(mstrTreeFileName, mstrTreeFileName), True, False)
+        Else
+            mucReportingTree = New ucReportingTree(GetReportingTreesPath(), mstrTreeFileName, True, False)
+        End If
+        mucReportingTree.Dock = DockStyle.Fill
+        Me.pnlRepTree.Controls.Add(mucReportingTree)
+    End Sub
+
     Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
+        mucReportingTree.SaveTree()
     End Sub
 
 End Class
