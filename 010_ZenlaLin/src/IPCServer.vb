@@ -1,5 +1,6 @@
 #Region "Imports"
 Imports System.IO.Pipes
+Imports Sage.BI.ExcelFunctions.RDAtoRDBridge
 #End Region
 
 ''' <summary>
@@ -31,9 +32,9 @@ Partial Friend Class IPCServer
         ' Only the first call creates the pipe and the listener thread; later calls are
         ' ignored, even with a different pipeName.
         If Not _serverstarted Then
-            ' Allows one server instance, in message mode with overlapped I/O, and 10-byte in
-            ' and out buffers.
-            _npserver = New NamedPipeServerStream(pipeName, PipeDirection.InOut, 1, PipeTransmissionMode.Message, PipeOptions.Asynchronous, 10, 10)
+            ' Allows one server instance, in 032's transmission mode (message mode where there is one)
+            ' with overlapped I/O, and 10-byte in and out buffers.
+            _npserver = New NamedPipeServerStream(pipeName, PipeDirection.InOut, 1, Protocol.TransmissionMode, PipeOptions.Asynchronous, 10, 10)
             ' Set only after the constructor succeeds, so a call that fails can be retried.
             _serverstarted = True
             Dim d1 As New Threading.ThreadStart(AddressOf ListenForRequest)
@@ -48,6 +49,22 @@ Partial Friend Class IPCServer
     End Sub
 
 #End Region
+
+    ''' <summary>
+    ''' One client at a time, one request and one reply per connection (032's framing), answered as
+    ''' the pipe of the spreadsheet-functions add-in answers them (RDACommsIPCServer.Answer).
+    ''' </summary>
+    Private Shared Sub ListenForRequest()
+        Do
+            _npserver.WaitForConnection()
+            Protocol.WaitForPipeDrain(_npserver)
+            _npserver.ReadMode = PipeTransmissionMode.Byte
+            Dim data() As Byte = RDACommsIPCServer.Answer(_npserver)
+            _npserver.Write(data, 0, data.Length)
+            Protocol.WaitForPipeDrain(_npserver)
+            _npserver.Disconnect()
+        Loop
+    End Sub
 
 
     Private Delegate Function Del1() As String

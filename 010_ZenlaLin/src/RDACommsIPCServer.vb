@@ -40,8 +40,6 @@ Class RDACommsIPCServer
     End Sub
 
     Private Shared Sub ListenForRequest()
-        Dim data() As Byte = New Byte() {}
-        Dim request As Request
         'success, or failure are both okay, just so long as the awaiter doesn't time out
         '(and we don't throw an exception because the server is already running)
         _npserver.WaitForConnection()
@@ -50,10 +48,25 @@ Class RDACommsIPCServer
         'BeginWaitForConnection used BeginWaitForPipeDrain, which ALWAYS throws a timeout exception
         '(so even if the client connects and sends data, we fall to this next statement)
         _npserver.ReadMode = PipeTransmissionMode.Byte
+        Dim data() As Byte = Answer(_npserver)
+        _npserver.Write(data, 0, data.Length)
+        ' Waits until the client has read the reply, so disconnecting does not cut it off.
+        Protocol.WaitForPipeDrain(_npserver)
+        _npserver.Disconnect()
+        ' Listens for the next client, so requests are served one after another.
+        ListenForRequest()
+    End Sub
+
+    ''' <summary>
+    ''' Reads one request from the pipe and makes its reply (also for the X3 bridge's pipe, IPCServer).
+    ''' </summary>
+    Friend Shared Function Answer(ByVal pipe As NamedPipeServerStream) As Byte()
+        Dim data() As Byte = New Byte() {}
+        Dim request As Request
         Try
             ' Any failure in reading or handling the request becomes a FAIL reply, so the
             ' client always gets an answer.
-            request = Protocol.GetRequest(_npserver)
+            request = Protocol.GetRequest(pipe)
             Select Case request.RequestType
                 Case RDAToRDRequest.RequestTypes.ReloadRDAAddIn
                     ' Kept so a later GetReloadAddinConfigName request can return it.
@@ -117,13 +130,8 @@ Class RDACommsIPCServer
         Catch ex As Exception
             data = Protocol.MakeResponseMessage(Response.ResponseTypes.FAIL, ex.Message)
         End Try
-        _npserver.Write(data, 0, data.Length)
-        ' Waits until the client has read the reply, so disconnecting does not cut it off.
-        Protocol.WaitForPipeDrain(_npserver)
-        _npserver.Disconnect()
-        ' Listens for the next client, so requests are served one after another.
-        ListenForRequest()
-    End Sub
+        Return data
+    End Function
 
     ''' <summary>
     ''' Queues the wizard on the add-in dispatcher after a one second pause and returns without

@@ -5,7 +5,8 @@ Partial Public Class ThisAddIn
     ''' <summary>
     ''' Add-in start (the host raises Startup after the ribbon has loaded): the UI dispatcher, the
     ''' integration bridges (*.excelconfig), Excel's workbook and sheet events, the pipe server the
-    ''' spreadsheet-functions add-in calls, the Cell menu's Drill Down item, and the checks on a
+    ''' spreadsheet-functions add-in calls (and in X3 mode the one the X3 bridge calls), the Cell
+    ''' menu's Drill Down item, and the checks on a
     ''' workbook that is already open.
     ''' </summary>
     Private Sub ThisAddIn_Startup(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -19,6 +20,7 @@ Partial Public Class ThisAddIn
         AddHandler Application.SheetActivate, AddressOf App_Sheet_Activate
 
         RDACommsIPCServer.EnsureServerStarted()
+        If IsX3Mode Then IPCServer.EnsureServerStarted(WizardPipeName)
         AddDrillDownMenuItemToContextMenu()
 
         If Application.ActiveWorkbook IsNot Nothing Then App_Workbook_Open(Application.ActiveWorkbook)
