@@ -1,7 +1,8 @@
 ''' <summary>
-''' The wizard window's WPF content (hosted by fmWizard): it asks its window to come to the front,
-''' to close, or to show a text after its title. The layout designer screens it would hold are not
-''' in this build (see README), so there is no unsaved layout to save.
+''' The earlier wizard's window content (hosted by fmWizard): it asks its window to come to the front, to close, or to
+''' show a text after its title. Nothing opens fmWizard (ThisAddIn.mainWizard, which the workbook's close closes, is never
+''' set); the wizard is fmWizardMetro with WizardHomeMetro. The earlier screens it would hold are left out of the build
+''' (see README), so it shows nothing and has no layout to save.
 ''' </summary>
 Public Class WizardHome
     Inherits System.Windows.Controls.UserControl

@@ -70,6 +70,50 @@ Public Module modWizard
         wizard.Show()
     End Sub
 
+    ''' <summary>The wizard's screens, as a screen's ButtonClicked(tag, args) leads to them (WizardNextScreen).</summary>
+    Public Enum WizardScreen
+        ''' <summary>The screen shown stays.</summary>
+        Stay
+        NewLayoutName
+        LoadLayouts
+        CopyLayoutName
+        ReportLayout
+        Close
+    End Enum
+
+    ''' <summary>What the new layout name dialog puts before the name it raises with ReportLayout.</summary>
+    Private Const NEW_LAYOUT_MARK As String = "╚╚╚"
+
+    ''' <summary>
+    ''' Where the wizard home goes on a screen's ButtonClicked(Tag, Args): NewReport (the earlier wizard menu's tag) to the
+    ''' new layout name dialog, LoadReport to the load screen, CopyReportLayout (Args: the layout) to the copy name dialog,
+    ''' ReportLayout (Args: the layout, a new one after the new name dialog's mark) to the designer; CLOSE and EXIT close
+    ''' the wizard; RunReport generates the layout in Args and stays. LayoutName and NewLayout give the layout to open. A
+    ''' report layout is active while the designer is the screen.
+    ''' </summary>
+    Public Function WizardNextScreen(ByVal Tag As String, ByVal Args As String, ByRef LayoutName As String, ByRef NewLayout As Boolean) As WizardScreen
+        Dim screen As WizardScreen
+        LayoutName = Args
+        NewLayout = False
+        Select Case Tag
+            Case "NewReport" : screen = WizardScreen.NewLayoutName
+            Case "LoadReport" : screen = WizardScreen.LoadLayouts
+            Case "CopyReportLayout" : screen = WizardScreen.CopyLayoutName
+            Case "ReportLayout"
+                NewLayout = Args.StartsWith(NEW_LAYOUT_MARK)
+                If NewLayout Then LayoutName = Args.Substring(NEW_LAYOUT_MARK.Length)
+                screen = WizardScreen.ReportLayout
+            Case "CLOSE", "EXIT" : screen = WizardScreen.Close
+            Case "RunReport"
+                GenerateLayout(Args)
+                Return WizardScreen.Stay
+            Case Else
+                Return WizardScreen.Stay
+        End Select
+        Globals.ThisAddIn.ReportLayoutActive = (screen = WizardScreen.ReportLayout)
+        Return screen
+    End Function
+
     ''' <summary>Builds the named layout's report on its sheet of the active workbook.</summary>
     Public Sub GenerateLayout(ByVal LayoutName As String)
         Dim objRenderer As New Global.Evdavia.XLBI.RDAExcelReportRenderer
