@@ -148,10 +148,7 @@ Public Class ReportDefinition
     End Sub
 
     Public Sub AddCustomGroupOrderItem(item As ReportGroupOrderItem)
-        Dim lst As New List(Of ReportGroupOrderItem)
-        If CustomGroupOrderItems IsNot Nothing Then lst.AddRange(CustomGroupOrderItems)
-        lst.Add(item)
-        CustomGroupOrderItems = lst.ToArray
+        CustomGroupOrderItems = Append(CustomGroupOrderItems, item)
     End Sub
 
     Public Sub AddIdentifierColumn(column As ReportColumn)
@@ -173,8 +170,8 @@ Public Class ReportDefinition
         VerticalGroupByColumns = Append(VerticalGroupByColumns, column)
     End Sub
 
-    Private Shared Function Append(columns As ReportColumn(), column As ReportColumn) As ReportColumn()
-        Return If(columns, {}).Concat({column}).ToArray
+    Private Shared Function Append(Of T)(items As T(), item As T) As T()
+        Return If(items, {}).Concat({item}).ToArray
     End Function
 End Class
 
