@@ -1343,6 +1343,6 @@ Partial Public Class ThisAddIn
     Friend clientPipe As ZenlaLintoSyracuseBridge.X3AddInIPCClient
 
     Public Shared Function Invoke(ByVal toInvoke As [Delegate]) As Object
-        Return System.Windows.Threading.Dispatcher.CurrentDispatcher.Invoke(toInvoke)
+        Return Globals.ThisAddIn.Dispatcher.Invoke(toInvoke)
     End Function
 End Class

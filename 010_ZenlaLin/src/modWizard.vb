@@ -238,13 +238,13 @@ Public Module modWizard
         Return File.Exists(WrapPath(GetPublishingDirectivePath()) & DirName.Replace(".rul", "") & ".rul")
     End Function
 
-    ''' <summary>Takes the instruction off every unit of every reporting tree, and saves each tree to its own file.</summary>
+    ''' <summary>Takes the instruction off every unit of every reporting tree, and saves each tree where it was found (its file or the workbook).</summary>
     Public Sub DeleteDirectiveFromAllFoundReportingTrees(ByVal DirName As String)
         Dim treeMgr = GetReportingTreeManager()
-        For Each strTree As String In treeMgr.TreeList
-            Dim treeEntity As New Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity(strTree)
+        For Each strTree As String In treeMgr.GetTreeList()
+            Dim treeEntity = treeMgr.GetExistingReportingTree(strTree)
             RemoveDirective(treeEntity, DirName.Replace(".rul", ""))
-            treeEntity.Save(strTree)
+            treeMgr.SaveReportTree(treeEntity, strTree)
         Next
     End Sub
 

@@ -77,6 +77,8 @@ namespace Microsoft.Office.Interop.Excel
     {
         internal readonly List<Worksheet> SheetList = new List<Worksheet>();
         internal string FilePath;
+        /// <summary>The author and creation time (W3CDTF) of the file's core properties, kept when it is saved again.</summary>
+        internal string Creator, Created;
         private Worksheet active;
 
         internal Workbook(Application app, string name)

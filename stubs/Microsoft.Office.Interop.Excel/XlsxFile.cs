@@ -59,6 +59,8 @@ namespace Microsoft.Office.Interop.Excel
                 foreach (var x in part.CustomXmlParts)
                     using (var r = new StreamReader(x.GetStream()))
                         wb.CustomXMLParts.Keep(r.ReadToEnd(), x.CustomXmlPropertiesPart?.DataStoreItem?.ItemId?.Value ?? "{" + Guid.NewGuid().ToString().ToUpper() + "}");
+                wb.Creator = doc.PackageProperties.Creator;
+                wb.Created = doc.PackageProperties.Created?.ToUniversalTime().ToString("yyyy-MM-ddTHH:mm:ssZ", Inv);
             }
             wb.Saved = true;
         }
@@ -121,7 +123,7 @@ namespace Microsoft.Office.Interop.Excel
                         names.AppendChild(d);
                     }
                 }
-                WriteCoreProperties(doc);
+                WriteCoreProperties(doc, wb);
                 if (wb.CustomDocumentProperties.Count > 0)
                 {
                     var props = doc.AddCustomFilePropertiesPart();
@@ -140,17 +142,20 @@ namespace Microsoft.Office.Interop.Excel
             }
         }
 
-        /// <summary>The core properties part (docProps/core.xml) as Excel writes it: author, last saved by, created and modified.</summary>
-        private static void WriteCoreProperties(SpreadsheetDocument doc)
+        /// <summary>The core properties part (docProps/core.xml) as Excel writes it: the author and creation time the file has (else the
+        /// user and now), the user as last saver, modified now.</summary>
+        private static void WriteCoreProperties(SpreadsheetDocument doc, Workbook wb)
         {
             var core = doc.AddCoreFilePropertiesPart();
             doc.ChangeIdOfPart(core, "rId2");
             string now = DateTime.UtcNow.ToString("yyyy-MM-ddTHH:mm:ssZ", Inv), user = System.Security.SecurityElement.Escape(Environment.UserName);
+            wb.Creator = wb.Creator ?? Environment.UserName;
+            wb.Created = wb.Created ?? now;
             using (var w = new StreamWriter(core.GetStream(FileMode.Create)))
                 w.Write("<?xml version=\"1.0\" encoding=\"UTF-8\" standalone=\"yes\"?>\r\n<cp:coreProperties xmlns:cp=\"http://schemas.openxmlformats.org/package/2006/metadata/core-properties\" "
                     + "xmlns:dc=\"http://purl.org/dc/elements/1.1/\" xmlns:dcterms=\"http://purl.org/dc/terms/\" xmlns:dcmitype=\"http://purl.org/dc/dcmitype/\" "
-                    + "xmlns:xsi=\"http://www.w3.org/2001/XMLSchema-instance\"><dc:creator>" + user + "</dc:creator><cp:lastModifiedBy>" + user + "</cp:lastModifiedBy>"
-                    + "<dcterms:created xsi:type=\"dcterms:W3CDTF\">" + now + "</dcterms:created><dcterms:modified xsi:type=\"dcterms:W3CDTF\">" + now + "</dcterms:modified></cp:coreProperties>");
+                    + "xmlns:xsi=\"http://www.w3.org/2001/XMLSchema-instance\"><dc:creator>" + System.Security.SecurityElement.Escape(wb.Creator) + "</dc:creator><cp:lastModifiedBy>" + user + "</cp:lastModifiedBy>"
+                    + "<dcterms:created xsi:type=\"dcterms:W3CDTF\">" + wb.Created + "</dcterms:created><dcterms:modified xsi:type=\"dcterms:W3CDTF\">" + now + "</dcterms:modified></cp:coreProperties>");
         }
 
         private static X.Cell ToXml(long key, Cell cell)

@@ -73,6 +73,21 @@ Partial Public Class ZenlaLinTests
     End Sub
 
     <Fact>
+    Public Sub RemovingAnInstructionFromAllTreesKeptInTheWorkbookSavesThemThere()
+        OpenBook("wbtrees.xlsx", Sub(b)
+                                     Dim inBook As New ReportTreeManager(b)
+                                     inBook.SaveReportTree(New ReportTreeEntity("1", "Group") With {.DistributionDirective = "Monthly; Board"}, "Company")
+                                     inBook.SaveReportTree(New ReportTreeEntity("1", "Region") With {.DistributionDirective = "Weekly"}, "Regions")
+                                 End Sub)
+
+        DeleteDirectiveFromAllFoundReportingTrees("Monthly.rul")
+
+        Dim trees As New ReportTreeManager(App.ActiveWorkbook)
+        Assert.Equal("Board", trees.GetExistingReportingTree("Company").DistributionDirective)
+        Assert.Equal("Weekly", trees.GetExistingReportingTree("Regions").DistributionDirective)
+    End Sub
+
+    <Fact>
     Public Sub AQuickGenerateItemAddedWhileRunningIsClickedAsAHostMacro()
         Assert.True(App.Macros.ContainsKey("EvdaviaRibbon.btnServerSettings"))
         OpenBook("quick.xlsx", Sub(b) Call New XLBI.ReportDefinition With {.Name = "Sales"}.SaveToWorkbook(b))
