@@ -139,6 +139,21 @@ public class PlannerTests
     }
 
     [Fact]
+    public void NamesTheWorkerColumnsAsTheDirectPathDoes()
+    {
+        string conn = NewSourceDatabase();
+        new ALDATA.CData(conn).ExecTransaction("CREATE TABLE Regions (Code TEXT(10), Name TEXT(50));");
+        string sql = "SELECT cu.Name, rg.Name, COUNT(od.OrderNo) FROM Orders od LEFT JOIN Customers AS cu ON cu.Code = od.CustCode LEFT JOIN Regions AS rg ON rg.Code = od.CustCode GROUP BY cu.Name, rg.Name";
+        foreach (bool recordset in new[] { false, true })
+            foreach (bool worker in new[] { false, true })
+            {
+                object result = new SQLExecuter(conn, worker) { ReturnADODBRecordset = recordset }.Execute(sql);
+                Assert.Equal(new[] { "Name", "Name1", "COUNT(od.OrderNo)" }, recordset ? ((ADODB.Recordset)result).Fields.Cast<ADODB.Field>().Select(f => f.Name)
+                    : ((DataTable)result).Columns.Cast<DataColumn>().Select(c => c.ColumnName));
+            }
+    }
+
+    [Fact]
     public void RunsOnTheDatabaseWhenItSupportsTheJoins()
     {
         var exec = new SQLExecuter(NewSourceDatabase(), false);

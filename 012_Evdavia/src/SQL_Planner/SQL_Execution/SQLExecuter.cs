@@ -157,6 +157,20 @@ namespace SQL_Planner.SQL_Execution
                     return Utilities.WrapSQLTableOrField(field.TableName) + "." + Utilities.WrapSQLTableOrField(index + "_" + field.FieldName)
                         + (string.IsNullOrEmpty(field.Alias) ? "" : " AS " + Utilities.WrapSQLTableOrField(field.Alias));
                 };
+                // The fields of the SELECT list take the names the direct path gives: the alias, a table field's name or the
+                // text as the query writes it, a name met before numbered on as a DataTable numbers it ("Name1").
+                List<string> columns = new List<string>();
+                foreach (ISQLPatternEater part in query.SELECT.Items)
+                {
+                    IOperand item = part as IOperand;
+                    if (item == null)
+                        continue;
+                    string name = !string.IsNullOrEmpty(item.Alias) ? item.Alias : part is TABLEFIELDSPECIFIER ? ((TABLEFIELDSPECIFIER)part).FieldName : Written(part);
+                    item.Alias = name;
+                    for (int n = 1; columns.Exists(c => string.Equals(c, item.Alias, StringComparison.OrdinalIgnoreCase)); n++)
+                        item.Alias = name + n;
+                    columns.Add(item.Alias);
+                }
                 string workerSQL = Render(query, renamer, false);
                 if (ReturnADODBRecordset)
                 {
@@ -165,7 +179,7 @@ namespace SQL_Planner.SQL_Execution
                         rs.MoveFirst();
                     return rs;
                 }
-                // The worker's columns carry their table's number ("0_Code"): they are named as on the direct path.
+                // The columns that * brings carry their table's number ("0_Code"): it is dropped where the name is free.
                 DataTable result = worker.ExecuteQuery(workerSQL);
                 foreach (DataColumn col in result.Columns)
                 {
@@ -190,6 +204,18 @@ namespace SQL_Planner.SQL_Execution
                 else
                     worker.Delete();
             }
+        }
+
+        /// <summary>
+        /// A part's text as the query writes it, which the database names an unaliased column by.
+        /// </summary>
+        private static string Written(object part)
+        {
+            if (part is PatternBase)
+                return string.Concat(((PatternBase)part).ConsumedParts.ConvertAll(Written));
+            if (part is ISQLPatternEater)
+                return string.Concat(((ISQLPatternEater)part).AtePortion.ConvertAll(Written));
+            return ((ISQLEater)part).AtePortion;
         }
 
         /// <summary>
