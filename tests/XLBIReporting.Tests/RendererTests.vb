@@ -47,10 +47,6 @@ Public Class RendererTests
             .MeasureColumns = {New ReportColumn With {.Name = "Actual"}, New ReportColumn With {.Name = "Double"}}}
     End Function
 
-    Private Shared Sub SetField(renderer As RDAExcelReportRenderer, name As String, value As Object)
-        GetType(RDAExcelReportRenderer).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(renderer, value)
-    End Sub
-
     ''' <summary>
     ''' The render steps of RenderReport after its licence check and Initiliase (whose parameter set
     ''' needs the RDA add-in's pipe): the state Initiliase leaves for a report without detail rows is
@@ -88,19 +84,7 @@ Public Class RendererTests
         SetField(renderer, "mobjParamSet", Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(ParameterSet)))
         SetField(renderer, "mobjRST", rows)
         SetField(renderer, "mobjRowTree", tree)
-        For Each strStep In {"SetUpRenderColumns", "SwitchOffAutoCalculation", "SetUpReportSheet", "DetermineLanguageSpecifics", "RenderColumns",
-                             "HideHiddenRows", "RenderDetailBands", "SetRowGroupCoordinates", "MapDataGroups", "StyleReport", "StyleDataColumns",
-                             "StyleGroupRows", "RenderPageFieldRowIfHasPageField", "RenderColumnHeadings", "RenderColumnGroupHeadingsIfHaveHorizontalGroupBy",
-                             "FancifyHeadings", "PrepareReportHeadingIfDefined", "RenderReportParameters", "RenderColumnRDAMetaData", "HideColumnRDAMetaData",
-                             "FreezePanesIfNecessary", "CollapseGroupings", "SwitchOnAutoCalculation", "RenderColumnsFormulae", "RenderSubTotalRows",
-                             "RenderCalculatedRowFormulae", "ClearMeasureSpacerCols", "SetReportHeadingTextHeadingIfDefined", "RemoveParameterNamedRanges",
-                             "AutoFitVisibleLeftCols", "SetActiveCell", "SwitchOffGridLines", "RunCustomScriptsIfAvailable"}
-            Try
-                GetType(RDAExcelReportRenderer).GetMethod(strStep, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(renderer, Nothing)
-            Catch ex As TargetInvocationException
-                Throw New Exception(strStep & ": " & ex.InnerException.Message, ex.InnerException)
-            End Try
-        Next
+        RunStepsAfterInitiliase(renderer)
         Return renderer
     End Function
 

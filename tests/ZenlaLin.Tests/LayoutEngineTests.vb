@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.IO.Pipes
-Imports System.Reflection
 Imports Sage.BI.ExcelFunctions.RDAtoRDBridge
 Imports Xunit
 Imports ZenlaLin.Evdavia.Engines
@@ -104,24 +103,13 @@ Public Class LayoutEngineTests
             rows.AddRow(row)
             tree.Nodes.Add(New XLBI.TreeNode(Of KeyValuePair(Of XLBI.RowSetRowBase, Dictionary(Of String, String)))(New KeyValuePair(Of XLBI.RowSetRowBase, Dictionary(Of String, String))(row, Nothing), Nothing, tree))
         Next
-        For Each field In {New With {.Name = "mobjWB", .Value = CObj(book)}, New With {.Name = "mobjReportDef", .Value = CObj(def)},
-                           New With {.Name = "mobjCS", .Value = CObj(New XLBI.ColumnSet(book, ""))}, New With {.Name = "mobjParamSet", .Value = CObj(New XLBI.ParameterSet)},
-                           New With {.Name = "mobjRST", .Value = CObj(rows)}, New With {.Name = "mobjRowTree", .Value = CObj(tree)}}
-            GetType(XLBI.RDAExcelReportRenderer).GetField(field.Name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(renderer, field.Value)
-        Next
-        For Each strStep In {"SetUpRenderColumns", "SwitchOffAutoCalculation", "SetUpReportSheet", "DetermineLanguageSpecifics", "RenderColumns",
-                             "HideHiddenRows", "RenderDetailBands", "SetRowGroupCoordinates", "MapDataGroups", "StyleReport", "StyleDataColumns",
-                             "StyleGroupRows", "RenderPageFieldRowIfHasPageField", "RenderColumnHeadings", "RenderColumnGroupHeadingsIfHaveHorizontalGroupBy",
-                             "FancifyHeadings", "PrepareReportHeadingIfDefined", "RenderReportParameters", "RenderColumnRDAMetaData", "HideColumnRDAMetaData",
-                             "FreezePanesIfNecessary", "CollapseGroupings", "SwitchOnAutoCalculation", "RenderColumnsFormulae", "RenderSubTotalRows",
-                             "RenderCalculatedRowFormulae", "ClearMeasureSpacerCols", "SetReportHeadingTextHeadingIfDefined", "RemoveParameterNamedRanges",
-                             "AutoFitVisibleLeftCols", "SetActiveCell", "SwitchOffGridLines", "RunCustomScriptsIfAvailable"}
-            Try
-                GetType(XLBI.RDAExcelReportRenderer).GetMethod(strStep, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(renderer, Nothing)
-            Catch ex As TargetInvocationException
-                Throw New Exception(strStep & ": " & ex.InnerException.Message, ex.InnerException)
-            End Try
-        Next
+        SetField(renderer, "mobjWB", book)
+        SetField(renderer, "mobjReportDef", def)
+        SetField(renderer, "mobjCS", New XLBI.ColumnSet(book, ""))
+        SetField(renderer, "mobjParamSet", New XLBI.ParameterSet)
+        SetField(renderer, "mobjRST", rows)
+        SetField(renderer, "mobjRowTree", tree)
+        RunStepsAfterInitiliase(renderer)
     End Sub
 
     <Fact>
