@@ -151,13 +151,20 @@ namespace VALNEREX
             // across, and this instance keeps its own file name and ProductID.
             objReader = new StreamReader(mstrRepositoriesFile);
             
-            // trips the reading of the repositories from file, until we're done. Then setting to null.
-            AppDomain.CurrentDomain.SetData("ReposDBBusy", "TRUE");    
-            RepositoryManager repManager = (RepositoryManager)objSerializer.Deserialize(objReader);
-            // Cleared straight after deserializing so that managers created later load normally.
-            AppDomain.CurrentDomain.SetData("ReposDBBusy", null);            
+            RepositoryManager repManager;
+            try
+            {
+                // trips the reading of the repositories from file, until we're done. Then setting to null.
+                AppDomain.CurrentDomain.SetData("ReposDBBusy", "TRUE");    
+                repManager = (RepositoryManager)objSerializer.Deserialize(objReader);
+            }
+            finally
+            {
+                // Cleared straight after deserializing so that managers created later load normally.
+                AppDomain.CurrentDomain.SetData("ReposDBBusy", null);            
 
-            objReader.Close();
+                objReader.Close();
+            }
 
             // Goes through the property setter so the COM collection is refilled.
             this.Repositories = repManager.Repositories;
@@ -232,7 +239,7 @@ namespace VALNEREX
             string data = (string)new Microsoft.VisualBasic.Devices.Computer().Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\RALTAZA International, Inc.\\RALTAZA\\Configuration", "SharedData", "");
 
             // Adds a trailing separator if the registry value lacks one.
-            if (data.Substring(data.Length - 1, 1) != "\\")
+            if (!string.IsNullOrEmpty(data) && data.Substring(data.Length - 1, 1) != "\\")
             { 
                 data += "\\";
             }
