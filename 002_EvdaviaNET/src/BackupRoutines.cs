@@ -50,6 +50,7 @@ namespace Evdavia.NET
             string cabEXE = null;
             string fileSpec;
             bool delFile = false;
+            string tempFile = null;
 
             string folderLocation = null;
             string folderName = "";
@@ -102,8 +103,8 @@ namespace Evdavia.NET
                     throw (new Exception("The specified backup folder " + folderLocation + " does not exist."));
                 }
 
-                // The old file is deleted before the archiver runs, so if the archive step then
-                // fails, no backup file is left at all.
+                // The old file is kept while the archiver writes to a new file, and is replaced
+                // only once the new archive exists.
                 if (File.Exists(backupFile))
                 {
                     if (PromptOverwrite)
@@ -116,7 +117,7 @@ namespace Evdavia.NET
                     }
                     if (delFile)
                     {
-                        File.Delete(backupFile);
+                        tempFile = Path.Combine(folderLocation, Path.GetRandomFileName());
                     }
                     else
                     {
@@ -139,12 +140,17 @@ namespace Evdavia.NET
                 // "C:\Data\Repo\" the prefix becomes "Data\Repo". The line assumes a drive-letter
                 // path of at least three characters; anything shorter throws.
                 folderName = folderName.Substring(3);
-                Compress(cabEXE, fileSpec, backupFile, " -r -p -P \"" + folderName + "\" N ");
+                Compress(cabEXE, fileSpec, tempFile ?? backupFile, " -r -p -P \"" + folderName + "\" N ");
 
                 // The archiver's exit code is barely checked in Compress, so the file's existence
                 // is the real success test.
-                if (File.Exists(backupFile))
+                if (File.Exists(tempFile ?? backupFile))
                 {
+                    if (tempFile != null)
+                    {
+                        File.Delete(backupFile);
+                        File.Move(tempFile, backupFile);
+                    }
                     return true;
                 }
                 else
@@ -157,6 +163,11 @@ namespace Evdavia.NET
             }
             catch (Exception ex)
             {
+
+                if (tempFile != null && File.Exists(tempFile))
+                {
+                    File.Delete(tempFile);
+                }
 
                 // Every failure, the user-facing messages above included, is rethrown with the
                 // original message text only, and the original stack trace is lost.
@@ -184,8 +195,8 @@ namespace Evdavia.NET
                 backupFile = BackupFile;
 
 
-                // The repository contents are wiped before the archiver and the backup file are
-                // checked, so a missing cabarc.exe or backup folder leaves the repository empty.
+                // The overwrite is confirmed here; the repository contents are wiped only after
+                // the archiver and the backup folder have been checked.
                 if (Directory.Exists(RepositoryPath))
                 {
                     if (PromptOverwrite)
@@ -197,11 +208,7 @@ namespace Evdavia.NET
                         overwrite = true;
                     }
 
-                    if (overwrite)
-                    {
-                        CommonRoutines.DeleteDirectoryContents(RepositoryPath);
-                    }
-                    else
+                    if (!overwrite)
                     {
                         // As with Backup, a refused overwrite returns false rather than throwing.
                         return false;
@@ -244,6 +251,11 @@ namespace Evdavia.NET
                     throw (new Exception("The specified backup folder " + folderLocation + " does not exist."));
                 }
 
+
+                if (overwrite)
+                {
+                    CommonRoutines.DeleteDirectoryContents(RepositoryPath);
+                }
 
                 cabEXE = BackupRoutines.WrapPath(cabFolder) + "cabarc.exe";
                 fileSpec = "\"" + BackupRoutines.WrapPath(repository) + "\"";
