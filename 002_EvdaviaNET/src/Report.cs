@@ -435,12 +435,12 @@ namespace Evdavia.NET
 
 
             Repository repository;
-            // Connection details are copied only when the report sits directly under a Repository;
-            // reports inside folders launch with the library's default connection. ParameterValues
+            // Connection details are copied from the report's repository, whether it is the parent
+            // or reached through a folder. ParameterValues
             // is not passed to the launch.
-            if (this.Parent is Repository)
+            if (this.Repository is Repository)
             {
-                repository = (Repository)this.Parent;
+                repository = (Repository)this.Repository;
                 dc = (DatabaseConnection)repository.AutoConnection;
 
                 olib.DatabaseConnectionDetails.ConnectionType = dc.ConnectionType;
@@ -572,7 +572,10 @@ namespace Evdavia.NET
                 // The new ID is taken as MAX(ID) after the insert, so a concurrent insert by
                 // another session can return that session's request number. If the table is empty,
                 // the result is NULL and GetInt32 throws.
-                iRequestId = GetFirstValue(objData.GetDataReader(sMaxId));
+                using (IDataReader reader = objData.GetDataReader(sMaxId))
+                {
+                    iRequestId = GetFirstValue(reader);
+                }
             }
             catch (Exception ex)
             {
