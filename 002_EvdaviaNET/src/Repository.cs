@@ -378,8 +378,8 @@ namespace Evdavia.NET
                 #region create metadata infrastructure if necessary
                 Connectivity.EnsureMetaDataExists(GlobalSessionState.SessionVariables);
                 #endregion
-                // Uses the same status and user filter as PendingRequests and RunningRequests, so
-                // all three return the same rows.
+                // Uses the same status and user filter as PendingRequests, so both return the
+                // same rows.
                 return RequestObjectDataInterface.GetRequestObjects(this, eRequestStatus.Queued, User,  null);
             }
         }
@@ -417,7 +417,7 @@ namespace Evdavia.NET
             #region create metadata infrastructure if necessary
             Connectivity.EnsureMetaDataExists(GlobalSessionState.SessionVariables);
             #endregion
-            return RequestObjectDataInterface.GetRequestObjects(this, eRequestStatus.Queued, User, null);
+            return RequestObjectDataInterface.GetRequestObjects(this, eRequestStatus.Running, User, null);
         }
         public RequestCollection HangingRequestsOrTerminationRequested(int hangingForMoreThanMinutes)
         {
