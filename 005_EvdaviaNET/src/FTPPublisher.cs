@@ -37,7 +37,7 @@ namespace Evdavia.NET
         private void ConvertWorkSheetIntoFile()
         {
             // This static switch is shared by every WorkbookPublisher call that follows. It
-            // defaults to values only and is changed only in the combined-file branch.
+            // defaults to values only and is changed by the directive's formula setting.
             Evdavia.NET.ExcelPublishingUtilities.WorkbookPublisher.ChangeFormulaeToValues = true;
             var stream = new byte[1000000];
             string FileExtension = ".tmp";
@@ -100,6 +100,8 @@ namespace Evdavia.NET
             }
             else
             {
+                if (_directive.FileDetails.Formulas != null)
+                    WorkbookPublisher.ChangeFormulaeToValues = _directive.FileDetails.Formulas.fileFormulas != eFileFormulas.eIncludeFormulas;
                 foreach (Worksheet worksheet in this._ExcelWorkSheets)
                 {
                     // Hidden sheets are skipped, so hidden sheets produce no file.
@@ -172,8 +174,8 @@ namespace Evdavia.NET
                 FtpWebRequest request;
                 if (_folder != "" && _folder != null)
                 {
-                    fileDestination = "ftp://" + _Server + "/" + _folder + "/" + transfer.Name;
-                    request = (FtpWebRequest)FtpWebRequest.Create(new Uri("ftp://" + _Server + "/" + _folder + "/" + transfer.Name));
+                    fileDestination = (_Server.ToLower().Contains("ftp://") ? "" : "ftp://") + _Server + "/" + _folder + "/" + transfer.Name;
+                    request = (FtpWebRequest)FtpWebRequest.Create(new Uri(fileDestination));
                 }
                 else
                 {
@@ -228,9 +230,8 @@ namespace Evdavia.NET
 
             foreach (FileInfo transfer in this._TransferFiles)
             {
-                // This check uses the bare file Name, which is resolved against the current
-                // directory, while the delete uses FullName.
-                if (File.Exists(transfer.Name))
+                // This check and the delete both use FullName.
+                if (File.Exists(transfer.FullName))
                 {
                     File.Delete(transfer.FullName);
                 }
