@@ -82,6 +82,10 @@ namespace Evdavia.NET.PublishingEngine {
 				}
 			}
 
+			if (this._directive.FileDetails.Formulas != null) {
+				WorkbookPublisher.ChangeFormulaeToValues = this._directive.FileDetails.Formulas.fileFormulas != Evdavia.NET.Publishing.Interfaces.eFileFormulas.eIncludeFormulas;
+			}
+
 			// Hidden sheets are skipped and produce no file. A format not matched below would
 			// write the unfilled buffer with a ".tmp" extension.
 			foreach (Excel.Worksheet worksheet in this._excelWorkSheets) {
