@@ -14,7 +14,7 @@ namespace Evdavia.NET.PublishingEngine
             object publisherPubSprLang = System.AppDomain.CurrentDomain.GetData("GlobalResourceForOtherDesignerDLLs");
             if (publisherPubSprLang != null)
             {
-                string GetValueResult = publisherPubSprLang.GetType().InvokeMember("GetResValue", System.Reflection.BindingFlags.InvokeMethod, null, publisherPubSprLang, new object[] { key, defaultValue }).ToString();
+                object GetValueResult = publisherPubSprLang.GetType().InvokeMember("GetResValue", System.Reflection.BindingFlags.InvokeMethod, null, publisherPubSprLang, new object[] { key, defaultValue });
 
                 if (!(GetValueResult == null))
                 {
