@@ -322,6 +322,7 @@ namespace Evdavia.NET.ReportTreeInterfaces
             this.Children = entity.Children;
             this.BusinessRule = entity.BusinessRule;
             this.DistributionDirective = entity.DistributionDirective;
+            this.SimpleFilterValue = entity.SimpleFilterValue;
         }
     }
 }
