@@ -52,9 +52,9 @@ namespace Evdavia.NET.ReportingTrees
                 }
 
 
-                // This collects each distinct non-alphanumeric character once, so Replace escapes
-                // it a single time. Example: "A-B" becomes "A\-B". '?' is left out because it is
-                // turned into '.' below.
+                // This collects each distinct non-alphanumeric character, and each one in the rule
+                // is passed through Regex.Escape. Example: "A.B" becomes "A\.B". '?' is left out
+                // because it is turned into '.' below.
                 List<char> toEscape = new List<char>();
                 foreach (char c in matchRuleString)
                 {
@@ -71,11 +71,13 @@ namespace Evdavia.NET.ReportingTrees
                 }
 
 
-                foreach (char c in toEscape)
+                string escapedRule = "";
+                foreach (char c in matchRuleString)
                 {
 
-                    matchRuleString = matchRuleString.Replace(c.ToString(), @"\" + c.ToString());
+                    escapedRule += toEscape.Contains(c) ? Regex.Escape(c.ToString()) : c.ToString();
                 }
+                matchRuleString = escapedRule;
                 // '?' is converted after escaping, so the '.' it becomes is a regex wildcard and
                 // not a literal dot.
                 matchRuleString = matchRuleString.Replace("?", ".");
