@@ -454,7 +454,7 @@ namespace Evdavia.UNISQL
 						//otherwise collect up the chars of unknown words in the buffer list - 'by'
 						//when we find a char that stops the buffering
 						//then store any unknown chars in the buffer
-						if (by.Count > 1 && IsUnknownBufferingStopChar(toscan[i]))
+						if ((by.Count > 1 || (by.Count == 1 && by[0] != "<" [0] && by[0] != ">" [0])) && IsUnknownBufferingStopChar(toscan[i]))
 						{
 							sb.Length = 0;
 							for (int bylistindex = 0; bylistindex < by.Count; bylistindex++)
@@ -650,7 +650,7 @@ namespace Evdavia.UNISQL
 								lstOutTokens.Add(new TokenInfo() { 
 									Token = lstTokens[k].Key, 
 									TokenID = lstTokens[k].Value.TokenID, 
-									StartPos = i - sb.Length, 
+									StartPos = i - lstTokens[k].Key.Length, 
 									EndPos = i, 
 									Type = lstTokens[k].Value.Type });
 
@@ -669,7 +669,7 @@ namespace Evdavia.UNISQL
 			}//while
 			
 			//if any chars still in the buffer store them as TOKEN_UNKNOWN
-			if (by.Count > 1){
+			if (by.Count > 0){
 				sb.Length = 0;
 				for (int bylistindex = 0; bylistindex < by.Count; bylistindex++)
 				{
