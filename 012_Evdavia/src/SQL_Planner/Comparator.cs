@@ -74,9 +74,10 @@ namespace SQL_Planner
                     if (SQLDinner.Length > 2)
                     {
                         string afterIN = SQLDinner.Substring(2, 1);
-                        // Any non-whitespace after IN clears the candidate, so "INNER" is not
-                        // eaten as IN.
+                        // Any non-whitespace other than "(" after IN clears the candidate, so
+                        // "INNER" is not eaten as IN.
                         if (afterIN != " " &&
+                            afterIN != "(" &&
                             afterIN != "\r" &&
                             afterIN != "\n" &&
                             afterIN != "\t")
