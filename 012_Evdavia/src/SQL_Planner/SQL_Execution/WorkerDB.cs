@@ -9,6 +9,7 @@ using SQL_Planner.SQL_Patterns;
 using System.Data.OleDb;
 using System.Data.Odbc;
 using System.Reflection;
+using System.Globalization;
 using System.Windows.Forms;
 using ADODB;
 
@@ -219,7 +220,7 @@ namespace SQL_Planner.SQL_Execution
         {
             // This path uses a separate ODBC connection built from the ADODB connection string, so
             // it relies on that string being an ODBC-style driver string.
-            OdbcConnection newconn = new OdbcConnection(_workerADODBConnStr);
+            using OdbcConnection newconn = new OdbcConnection(_workerADODBConnStr);
             newconn.Open();
 
             List<string> tableNames = new List<string>();
@@ -247,12 +248,14 @@ namespace SQL_Planner.SQL_Execution
                     // empty column definition.
                     if (col.DataType == typeof(string))
                         fields += string.Format("[{0}] TEXT({1}) NULL", selectedFields[ctr].FieldName, 255);
-                    if (col.DataType == typeof(short) || col.DataType == typeof(int) || col.DataType == typeof(long))
+                    if (col.DataType == typeof(short) || col.DataType == typeof(int) || col.DataType == typeof(long) || col.DataType == typeof(byte))
                         fields += string.Format("[{0}] LONG NULL", selectedFields[ctr].FieldName);
-                    if (col.DataType == typeof(double) || col.DataType == typeof(float))
+                    if (col.DataType == typeof(double) || col.DataType == typeof(float) || col.DataType == typeof(decimal))
                         fields += string.Format("[{0}] Double NULL", selectedFields[ctr].FieldName);
                     if (col.DataType == typeof(DateTime))
                         fields += string.Format("[{0}] Date NULL", selectedFields[ctr].FieldName);
+                    if (col.DataType == typeof(bool))
+                        fields += string.Format("[{0}] BIT NULL", selectedFields[ctr].FieldName);
                 }
                 sql += fields + ")";
 
@@ -270,7 +273,7 @@ namespace SQL_Planner.SQL_Execution
                 foreach (string tablename in tableNames)
                 {
                     string table = tablename;
-                    string sql = "INSERT INTO " + table;
+                    string sql = "INSERT INTO [" + table + "]";
                     string values = "";
                     string cols = "";
                     for (int ctr = 0; ctr < selectedFields.Count; ctr++)
@@ -293,18 +296,18 @@ namespace SQL_Planner.SQL_Execution
                                 // Access date literals are delimited with '#'. Other engines get a
                                 // quoted string in the form 01/Jan/2024 13:05:00.
                                 if (_dbType == "ACCESS")
-                                    values += "#" + row[ctr].ToString() + "#";
+                                    values += "#" + ((DateTime)row[ctr]).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) + "#";
                                 else
                                 {
                                     DateTime dt = (DateTime)row[ctr];
-                                    values += "'" + dt.ToString("dd/MMM/yyyy HH:mm:ss") + "'";
+                                    values += "'" + dt.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) + "'";
                                 }
                             }
                             else
                                 if (dataTable.Columns[ctr].DataType == typeof(string))
                                     values += "'" + row[ctr].ToString().Replace("'", "''").Replace("\0", "") + "'";
                                 else
-                                    values += row[ctr].ToString();
+                                    values += Convert.ToString(row[ctr], CultureInfo.InvariantCulture);
                     }
                     sql += "(" + cols + ") VALUES(" + values + ")";
 
@@ -361,7 +364,8 @@ namespace SQL_Planner.SQL_Execution
                     }
                     if (maxLength == 0)
                         maxLength = 100;
-                    fieldDef = string.Format("[{0}] nvarchar({1}) NULL", nameForColumn, maxLength);
+                    // Widths over 4000 use ntext instead.
+                    fieldDef = maxLength > 4000 ? string.Format("[{0}] ntext NULL", nameForColumn) : string.Format("[{0}] nvarchar({1}) NULL", nameForColumn, maxLength);
                 }
             }
             else if (col.DataType == typeof(short))
@@ -516,7 +520,7 @@ namespace SQL_Planner.SQL_Execution
             {
                 // Values are listed with no column names, so they must follow the CREATE TABLE
                 // column order, which is the column order of dataTable.
-                string sql1 = "INSERT INTO " + tableName + " VALUES(";
+                string sql1 = "INSERT INTO [" + tableName + "] VALUES(";
                 string vals = "";
                 for (int colnum = 0; colnum < dataTable.Columns.Count; colnum++)
                 {
@@ -528,11 +532,11 @@ namespace SQL_Planner.SQL_Execution
                         if (dataTable.Columns[colnum].DataType == typeof(DateTime))
                         {
                             if (_dbType == "ACCESS")
-                                vals += "#" + row[colnum].ToString() + "#";
+                                vals += "#" + ((DateTime)row[colnum]).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) + "#";
                             else
                             {
                                 DateTime dt = (DateTime)row[colnum];
-                                vals += "'" + dt.ToString("dd/MMM/yyyy HH:mm:ss") + "'";
+                                vals += "'" + dt.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) + "'";
                             }
                         }
                         else if(dataTable.Columns[colnum].DataType==typeof(bool))
@@ -561,7 +565,7 @@ namespace SQL_Planner.SQL_Execution
                                 vals += "'" + s + "'";
                             }
                             else
-                                vals += row[colnum].ToString();
+                                vals += Convert.ToString(row[colnum], CultureInfo.InvariantCulture);
                 }
                 sql1 += vals + ")";
 
@@ -832,7 +836,7 @@ namespace SQL_Planner.SQL_Execution
             {
                 // The column list is unbracketed here, so names containing spaces or reserved
                 // words would not parse.
-                string sqlx = "INSERT INTO " + tableName + "(" + updatefields + ") VALUES(";
+                string sqlx = "INSERT INTO [" + tableName + "](" + updatefields + ") VALUES(";
                 string vals = "";
                 for (int colnum = 0; colnum < dataTable.Columns.Count; colnum++)
                 {
@@ -844,11 +848,11 @@ namespace SQL_Planner.SQL_Execution
                         if (dataTable.Columns[colnum].DataType == typeof(DateTime))
                         {
                             if (_dbType == "ACCESS")
-                                vals += "#" + row[colnum].ToString() + "#";
+                                vals += "#" + ((DateTime)row[colnum]).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) + "#";
                             else
                             {
                                 DateTime dt = (DateTime)row[colnum];
-                                vals += "'" + dt.ToString("dd/MMM/yyyy HH:mm:ss") + "'";
+                                vals += "'" + dt.ToString("dd/MMM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) + "'";
                             }
                         }
                         else if (dataTable.Columns[colnum].DataType == typeof(bool))
@@ -868,7 +872,7 @@ namespace SQL_Planner.SQL_Execution
                                 vals += "'" + s1.Replace("'", "''").Replace("\0", "") + "'";
                             }
                             else
-                                vals += row[colnum].ToString();
+                                vals += Convert.ToString(row[colnum], CultureInfo.InvariantCulture);
 
                 }
                 sqlx += vals + ")";
