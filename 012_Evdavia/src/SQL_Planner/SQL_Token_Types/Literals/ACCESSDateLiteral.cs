@@ -1,6 +1,7 @@
 namespace SQL_Planner.SQL_Token_Types.Literals
 {
     using System;
+    using System.Globalization;
     using SQL_Planner;
     using SQL_Planner.Interfaces;
     using SQL_Planner.SQL_Token_Types;
@@ -79,10 +80,10 @@ namespace SQL_Planner.SQL_Token_Types.Literals
             {
                 return this.AtePortion;
             }
-            // Both # signs are removed before DateTime.Parse, which uses the current culture and
-            // throws FormatException on text it cannot read.
+            // Both # signs are removed before DateTime.Parse, which reads month-first with the
+            // invariant culture, as Access does, and throws FormatException on text it cannot read.
             string muf = this.AtePortion.Replace("#", "");
-            return "{ts '" + DateTime.Parse(muf).ToString("yyyy-MM-dd HH:mm:ss") + "'}";
+            return "{ts '" + DateTime.Parse(muf, CultureInfo.InvariantCulture).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) + "'}";
         }
 
         #region IArgument Members
