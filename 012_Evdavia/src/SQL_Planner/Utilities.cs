@@ -375,9 +375,9 @@ namespace SQL_Planner
         }
         if (isISQLPatternEater)
         {
-          // pattern[i] is a Type object, so this cast is applied to the Type instance, not to an
-          // instance of the named type.
-          ISQLPatternEater patternEater = ((object)pattern[i] as ISQLPatternEater);
+          // pattern[i] is a Type object, so an instance of the named type is created with its
+          // parameterless constructor.
+          ISQLPatternEater patternEater = System.Activator.CreateInstance(pattern[i]) as ISQLPatternEater;
           PatternEatResult patEater = patternEater.TryEat(Utilities.CopyListOfSQLEaters(sqlParts, i));
           if (!patEater.AteSomething)
           {
@@ -433,7 +433,7 @@ namespace SQL_Planner
         }
         if (isISQLPatternEater)
         {
-          ISQLPatternEater patternEater = ((object)pattern[i] as ISQLPatternEater);
+          ISQLPatternEater patternEater = System.Activator.CreateInstance(pattern[i]) as ISQLPatternEater;
           PatternEatResult patEater = patternEater.TryEat(Utilities.CopyListOfSQLEaters(sqlParts, i + itsp));
           if (!patEater.AteSomething)
           {
@@ -551,9 +551,9 @@ namespace SQL_Planner
           break;
         }
 
-        // Casting a Type object to ISQLEater or ISQLPatternEater tests the Type instance itself,
-        // not the type it names, so these checks depend on what the runtime Type class implements.
-        if (((object)pattern[i] as ISQLEater) != null)
+        // pattern[i] is a Type object, so these checks test which interface the named type
+        // implements.
+        if (typeof(ISQLEater).IsAssignableFrom(pattern[i]))
         {
           if (sqlParts[i].GetType() != pattern[i])
           {
@@ -561,9 +561,9 @@ namespace SQL_Planner
             break;
           }
         }
-        if (((object)pattern[i] as ISQLPatternEater) != null)
+        if (typeof(ISQLPatternEater).IsAssignableFrom(pattern[i]))
         {
-          ISQLPatternEater patternEater = ((object)pattern[i] as ISQLPatternEater);
+          ISQLPatternEater patternEater = System.Activator.CreateInstance(pattern[i]) as ISQLPatternEater;
           PatternEatResult patEater = patternEater.TryEat(Utilities.CopyListOfSQLEaters(sqlParts, i));
           if (!patEater.AteSomething)
           {
