@@ -120,13 +120,13 @@ namespace ExtendedMAPIWrapper
             if (!String.IsNullOrEmpty(to))
             {
                 // Trailing spaces and semicolons are trimmed here. The Cc and Bcc lists below are
-                // split without trimming.
+                // trimmed too, and their empty entries are dropped.
                 _arrTo = to.TrimEnd(new[] { ' ', ';' }).Split(new[] { ";" }, StringSplitOptions.None);
             }
 
             foreach (string _to in _arrTo)
             {
-                to = _to;
+                to = _to.Trim();
                 pAdrEntry = new ADRENTRY[1];
                 // First try to resolve the text as an address-book name. Recipient type 1 marks a
                 // To recipient.
@@ -158,13 +158,13 @@ namespace ExtendedMAPIWrapper
             }
             if ((cc != "") && (cc != null))
             {
-                string[] arrCc = cc.Split(new[] { ";" }, StringSplitOptions.None);
+                string[] arrCc = cc.TrimEnd(new[] { ' ', ';' }).Split(new[] { ";" }, StringSplitOptions.RemoveEmptyEntries);
 
 
 
                 foreach (string _cc in arrCc)
                 {
-                    cc = _cc;
+                    cc = _cc.Trim();
                     pAdrEntry = new ADRENTRY[1];
                     pAdrEntry[0] = new ADRENTRY((int)oneoff.NUM_RECIP_PROPS);
                     pAdrEntry[0].PropVals[(int)oneoff._DISPLAY_NAME] = new MapiTypes.MapiString(Tags.PR_DISPLAY_NAME, cc);
@@ -193,10 +193,10 @@ namespace ExtendedMAPIWrapper
             if ((bcc != "") && (bcc != null))
             {
                 
-                string[] arrBcc = bcc.Split(new[] { ";" }, StringSplitOptions.None);
+                string[] arrBcc = bcc.TrimEnd(new[] { ' ', ';' }).Split(new[] { ";" }, StringSplitOptions.RemoveEmptyEntries);
                 foreach (string _bcc in arrBcc)
                 {
-                    bcc = _bcc;
+                    bcc = _bcc.Trim();
                     pAdrEntry = new ADRENTRY[1];
                     pAdrEntry[0] = new ADRENTRY((int)oneoff.NUM_RECIP_PROPS);
                     pAdrEntry[0].PropVals[(int)oneoff._DISPLAY_NAME] = new MapiTypes.MapiString(Tags.PR_DISPLAY_NAME, bcc);
