@@ -374,9 +374,9 @@ namespace ExtendedMAPIWrapper
                 // which is why this entry is built with five values instead of four.
                 adrEntries[0].PropVals[(int)PropertyVals.NumRecipProps] = new MapiTypes.MapiBinary(Tags.PR_ENTRYID, eid.ab);
             }
-            // Each ModifyRecipients call here passes no flag for adding or replacing; it is given
-            // one entry at a time.
-            status = msg.ModifyRecipients(IMessage.FLAGS.UseEntryIDs, adrEntries);
+            // The entries are collected here and ModifyRecipients is called once at the end, with
+            // the whole list.
+            ArrayList allEntries = new ArrayList(adrEntries);
 
             string cc = emsg.Cc;
 
@@ -405,7 +405,7 @@ namespace ExtendedMAPIWrapper
                     adrEntries[0].PropVals[(int)PropertyVals.RecipientType] = new MapiTypes.MapiInt32(Tags.PR_RECIPIENT_TYPE, 2);
                     adrEntries[0].PropVals[(int)PropertyVals.NumRecipProps] = new MapiTypes.MapiBinary(Tags.PR_ENTRYID, eid.ab);
                 }
-                status = msg.ModifyRecipients(IMessage.FLAGS.UseEntryIDs, adrEntries);
+                allEntries.AddRange(adrEntries);
             }
 
             string bcc = emsg.Bcc;
@@ -435,8 +435,9 @@ namespace ExtendedMAPIWrapper
                     adrEntries1[0].PropVals[(int)PropertyVals.RecipientType] = new MapiTypes.MapiInt32(Tags.PR_RECIPIENT_TYPE, 3);
                     adrEntries1[0].PropVals[(int)PropertyVals.NumRecipProps] = new MapiTypes.MapiBinary(Tags.PR_ENTRYID, eid1.ab);
                 }
-                status = msg.ModifyRecipients(IMessage.FLAGS.UseEntryIDs, adrEntries1);
+                allEntries.AddRange(adrEntries1);
             }
+            status = msg.ModifyRecipients(IMessage.FLAGS.UseEntryIDs, (ADRENTRY[])allEntries.ToArray(typeof(ADRENTRY)));
         }
         private string[][] NormalizeAddressEnties(ENTRYID[] eids, IAddrBook ab)
         {
@@ -708,25 +709,29 @@ namespace ExtendedMAPIWrapper
                         #region process attached files
                         status = attach.OpenProperty(Tags.PR_ATTACH_DATA_BIN, IStream.IID, 0, IMAPIProp.FLAGS.None, out iunknown);
                         stream = (IStream)iunknown;
-                        // The buffer is sized from PR_ATTACH_SIZE, which is index 1 because of the
-                        // order in proptags above.
-                        uint size = (uint)((MapiTypes.MapiInt32)mvals[1]).Value;
-                        int read = 0;
-                        byte[] buffer = new byte[size];
-                        stream.Read(buffer, size, out read);
-                        // Stream.Read may return fewer bytes than requested, so only the bytes
-                        // actually read are kept.
-                        byte[] bufferToRead = new byte[read];
-                        Array.Copy(buffer, bufferToRead, read);
-                        // The path is empty because the content is carried in memory rather than
-                        // as a file.
-                        EmailAttachment eAttachment = new EmailAttachment(mvals[0].ToString(), "", bufferToRead);
-                        responseEmail.Attachments.Add(eAttachment);
+                        if (stream != null)
+                        {
+                            // The buffer is sized from PR_ATTACH_SIZE, which is index 1 because of the
+                            // order in proptags above.
+                            uint size = (uint)((MapiTypes.MapiInt32)mvals[1]).Value;
+                            int read = 0;
+                            byte[] buffer = new byte[size];
+                            stream.Read(buffer, size, out read);
+                            // Stream.Read may return fewer bytes than requested, so only the bytes
+                            // actually read are kept.
+                            byte[] bufferToRead = new byte[read];
+                            Array.Copy(buffer, bufferToRead, read);
+                            // The path is empty because the content is carried in memory rather than
+                            // as a file.
+                            EmailAttachment eAttachment = new EmailAttachment(mvals[0].ToString(), "", bufferToRead);
+                            responseEmail.Attachments.Add(eAttachment);
+                        }
                         if (stream != null)
                         {
                             stream.Dispose();
                         }
-                        iunknown.Dispose();
+                        if (iunknown != null)
+                            iunknown.Dispose();
                         #endregion
 
                         if (attach != null)
