@@ -364,7 +364,7 @@ namespace ExtendedMAPIWrapper
                         if (resolved[1] != null && resolved[1].Length > 0)
                             entries.Add(resolved);
 
-                        MapiObject.Dispose();
+                        if (MapiObject != null) MapiObject.Dispose();
                         MapiObject = null;
                     }
                 }
@@ -388,9 +388,8 @@ namespace ExtendedMAPIWrapper
                 throw new Exception("Error: MAPI not connected!");
 
             Error error;
-            // Fixed profile name; it is deleted only at the end of a successful run, so an
-            // exception part way through leaves it behind and the next CreateProfile with the same
-            // name can fail.
+            // Fixed profile name; it is deleted when the method finishes, whether the run
+            // succeeds or throws part way through.
             string sProfileName = "TemporaryProfileToAccessPstFile";
 
             IProfAdmin profAdmin;
@@ -402,189 +401,205 @@ namespace ExtendedMAPIWrapper
             if (error != Error.SUCCESS)
                 throw new Exception("Error: " + error);
 
-            IMsgServiceAdmin msgAdmin;
-            error = profAdmin.AdminServices(sProfileName, null, _Handle, 0, out msgAdmin);
-            if (error != Error.SUCCESS)
-                throw new Exception("Error: " + error);
-
-            error = msgAdmin.CreateMsgService("MSPST MS", sProfileName, _Handle, __MAPI33__INTERNALS__.MsgServiceAdmin.FLAGS.UI_ALLOWED);
-            if (error != Error.SUCCESS)
-                throw new Exception("Error: " + error);
-            IMAPITable iMAPITableMessageStore;
-            error = msgAdmin.GetMsgServiceTable(0, out iMAPITableMessageStore);
-            if (error != Error.SUCCESS)
-                throw new Exception("Error: " + error);
-
-            Tags[] tags = { Tags.ServiceUID, Tags.DisplayName };
-            MapiTypes.Value[,] values;
-
-            iMAPITableMessageStore.SetColumns(tags, 0);
-            // Only the first service row is read; the profile was just created with a single PST
-            // service, so that row is assumed to be it.
-            error = iMAPITableMessageStore.QueryRows(1, 0, out values);
-            if (error != Error.SUCCESS)
-                throw new Exception("Error: " + error);
-            iMAPITableMessageStore.Dispose();
-
-            // The service UID binary becomes the Guid that identifies which service
-            // ConfigureMsgService updates with the file path.
-            Guid MessageServiceProviderUID = new Guid(((MapiTypes.MapiBinary)values[0, 0]).Value);
-
-            MapiTypes.Value[] theStuff = new MapiTypes.Value[1];
-            theStuff[0] = new MapiTypes.MapiString(Tags.PstPath, _Filename);
-            MAPI.TYPE t;
-
-            msgAdmin.ConfigureMsgService(MessageServiceProviderUID, _Handle, __MAPI33__INTERNALS__.MsgServiceAdmin.FLAGS.UI_ALLOWED, theStuff);
-            msgAdmin.Dispose();
-
-            error = session.GetMsgStoresTable(0, out iMAPITableMessageStore);
-            if (error != Error.SUCCESS)
-                throw new Exception("Error: " + error);
-
-            Tags[] tags2 = { Tags.EntryId, Tags.DisplayName };
-
-            tags = tags2;
-
-            iMAPITableMessageStore.SetColumns(tags, 0);
-            // The first store row in the session's store table is taken as the archive file's
-            // store.
-            error = iMAPITableMessageStore.QueryRows(1, 0, out values);
-
-            if (error != Error.SUCCESS)
-                throw new Exception("Error: " + error);
-
-            iMAPITableMessageStore.Dispose();
-
-            ENTRYID entry = null;
-            if (values[0, 0].GetType() == typeof(MapiTypes.MapiBinary))
-                entry = new ENTRYID(((MapiTypes.MapiBinary)values[0, 0]).Value);
-
-            string name = "";
-            if (values[0, 1].GetType() == typeof(MapiTypes.MapiString))
-                name = ((MapiTypes.MapiString)values[0, 1]).Value;
-
-            if (name.Length == 0 || entry == null)
-                throw new Exception("Error getting PST props!");
-
-            IMsgStore msgStore;
-            error = session.OpenMsgStore(_Handle, entry, Guid.Empty, 0, out msgStore);
-
-            if (error != Error.SUCCESS)
-                throw new Exception("Error: " + error);
-
-
-            // The top of the personal folder tree is looked up here so its child folders can be
-            // searched for the inbox by name.
-            tags = new Tags[] { Tags.IpmsubtreeEID };
-            MapiTypes.Value[] newVals = new MapiTypes.Value[] { new MapiTypes.MapiBinary(Tags.IpmsubtreeEID, new byte[0]) };
-
-            error = msgStore.GetProps(tags, 0, out newVals);
-            if (error != Error.SUCCESS)
-                throw new Exception("Error: " + error);
-
-            ENTRYID ee = new ENTRYID(((MapiTypes.MapiBinary)newVals[0]).Value);
-
-            IUnknown u = null;
-            error = msgStore.OpenEntry(ee, Guid.Empty, 0, out t, out u);
-
-            if (error != Error.SUCCESS)
-                throw new Exception("Error: " + error);
-
-            if (t != MAPI.TYPE.FOLDER)
-                throw new Exception("Error: Wrong type");
-            if (u == null)
-                throw new Exception("Error: Expected folder is NULL");
-
-            IMAPIFolder o = (IMAPIFolder)u;
-            IUnknown propBag = null;
-
-            error = o.OpenProperty(
-                Tags.ContainerHierarchy,	// property
-                IMAPITable.IID,				// interface
-                0,							// level
-                0,							// flags
-                out propBag);				// pointer to prop
-
-            if (error != Error.SUCCESS)
-                throw new Exception("Error: " + error);
-
-            if (propBag == null)
-                throw new Exception("Error: Expected table is NULL");
-
-            IMAPITable o2 = (IMAPITable)propBag;
-
-            tags = new Tags[] { Tags.EntryId, Tags.DisplayName, Tags.Subfolders };
-            error = o2.SetColumns(tags, 0);
-            if (error != Error.SUCCESS)
-                throw new Exception("Error: " + error);
-
-            // At most 50 subfolders are read, so an inbox beyond that is not found.
-            error = o2.QueryRows(50, 0, out values);
-            if (error != Error.SUCCESS)
-                throw new Exception("Error: " + error);
-
-            u.Dispose();
-            o.Dispose();
-            propBag.Dispose();
-            o2.Dispose();
-
-            #region open inb
-            ENTRYID inbox = null;
-
-            for (int i = 0; i <= values.GetUpperBound(0); i++)
+            IMAPISession pstSession = null;
+            try
             {
-                string n = ((MapiTypes.MapiString)values[i, 1]).Value;
+                IMsgServiceAdmin msgAdmin;
+                error = profAdmin.AdminServices(sProfileName, null, _Handle, 0, out msgAdmin);
+                if (error != Error.SUCCESS)
+                    throw new Exception("Error: " + error);
 
-                // The inbox is matched by a fixed display name compared in lower case, so stores
-                // whose inbox has a different name throw here.
-                if (n.ToLower().Equals("posteingang"))
+                error = msgAdmin.CreateMsgService("MSPST MS", sProfileName, _Handle, __MAPI33__INTERNALS__.MsgServiceAdmin.FLAGS.UI_ALLOWED);
+                if (error != Error.SUCCESS)
+                    throw new Exception("Error: " + error);
+                IMAPITable iMAPITableMessageStore;
+                error = msgAdmin.GetMsgServiceTable(0, out iMAPITableMessageStore);
+                if (error != Error.SUCCESS)
+                    throw new Exception("Error: " + error);
+
+                Tags[] tags = { Tags.ServiceUID, Tags.DisplayName };
+                MapiTypes.Value[,] values;
+
+                iMAPITableMessageStore.SetColumns(tags, 0);
+                // Only the first service row is read; the profile was just created with a single PST
+                // service, so that row is assumed to be it.
+                error = iMAPITableMessageStore.QueryRows(1, 0, out values);
+                if (error != Error.SUCCESS)
+                    throw new Exception("Error: " + error);
+                iMAPITableMessageStore.Dispose();
+
+                // The service UID binary becomes the Guid that identifies which service
+                // ConfigureMsgService updates with the file path.
+                Guid MessageServiceProviderUID = new Guid(((MapiTypes.MapiBinary)values[0, 0]).Value);
+
+                MapiTypes.Value[] theStuff = new MapiTypes.Value[1];
+                theStuff[0] = new MapiTypes.MapiString(Tags.PstPath, _Filename);
+                MAPI.TYPE t;
+
+                msgAdmin.ConfigureMsgService(MessageServiceProviderUID, _Handle, __MAPI33__INTERNALS__.MsgServiceAdmin.FLAGS.UI_ALLOWED, theStuff);
+                msgAdmin.Dispose();
+
+                error = MAPI.LogonEx(_Handle, sProfileName, null, MAPI.FLAGS.EXTENDED | MAPI.FLAGS.NO_MAIL, out pstSession);
+                if (error != Error.SUCCESS)
+                    throw new Exception("Error: " + error);
+
+                error = pstSession.GetMsgStoresTable(0, out iMAPITableMessageStore);
+                if (error != Error.SUCCESS)
+                    throw new Exception("Error: " + error);
+
+                Tags[] tags2 = { Tags.EntryId, Tags.DisplayName };
+
+                tags = tags2;
+
+                iMAPITableMessageStore.SetColumns(tags, 0);
+                // The first store row in the temporary profile's store table is taken as the archive
+                // file's store.
+                error = iMAPITableMessageStore.QueryRows(1, 0, out values);
+
+                if (error != Error.SUCCESS)
+                    throw new Exception("Error: " + error);
+
+                iMAPITableMessageStore.Dispose();
+
+                ENTRYID entry = null;
+                if (values[0, 0].GetType() == typeof(MapiTypes.MapiBinary))
+                    entry = new ENTRYID(((MapiTypes.MapiBinary)values[0, 0]).Value);
+
+                string name = "";
+                if (values[0, 1].GetType() == typeof(MapiTypes.MapiString))
+                    name = ((MapiTypes.MapiString)values[0, 1]).Value;
+
+                if (name.Length == 0 || entry == null)
+                    throw new Exception("Error getting PST props!");
+
+                IMsgStore msgStore;
+                error = pstSession.OpenMsgStore(_Handle, entry, Guid.Empty, 0, out msgStore);
+
+                if (error != Error.SUCCESS)
+                    throw new Exception("Error: " + error);
+
+
+                // The top of the personal folder tree is looked up here so its child folders can be
+                // searched for the inbox by name.
+                tags = new Tags[] { Tags.IpmsubtreeEID };
+                MapiTypes.Value[] newVals = new MapiTypes.Value[] { new MapiTypes.MapiBinary(Tags.IpmsubtreeEID, new byte[0]) };
+
+                error = msgStore.GetProps(tags, 0, out newVals);
+                if (error != Error.SUCCESS)
+                    throw new Exception("Error: " + error);
+
+                ENTRYID ee = new ENTRYID(((MapiTypes.MapiBinary)newVals[0]).Value);
+
+                IUnknown u = null;
+                error = msgStore.OpenEntry(ee, Guid.Empty, 0, out t, out u);
+
+                if (error != Error.SUCCESS)
+                    throw new Exception("Error: " + error);
+
+                if (t != MAPI.TYPE.FOLDER)
+                    throw new Exception("Error: Wrong type");
+                if (u == null)
+                    throw new Exception("Error: Expected folder is NULL");
+
+                IMAPIFolder o = (IMAPIFolder)u;
+                IUnknown propBag = null;
+
+                error = o.OpenProperty(
+                    Tags.ContainerHierarchy,	// property
+                    IMAPITable.IID,				// interface
+                    0,							// level
+                    0,							// flags
+                    out propBag);				// pointer to prop
+
+                if (error != Error.SUCCESS)
+                    throw new Exception("Error: " + error);
+
+                if (propBag == null)
+                    throw new Exception("Error: Expected table is NULL");
+
+                IMAPITable o2 = (IMAPITable)propBag;
+
+                tags = new Tags[] { Tags.EntryId, Tags.DisplayName, Tags.Subfolders };
+                error = o2.SetColumns(tags, 0);
+                if (error != Error.SUCCESS)
+                    throw new Exception("Error: " + error);
+
+                // At most 50 subfolders are read, so an inbox beyond that is not found.
+                error = o2.QueryRows(50, 0, out values);
+                if (error != Error.SUCCESS)
+                    throw new Exception("Error: " + error);
+
+                u.Dispose();
+                o.Dispose();
+                propBag.Dispose();
+                o2.Dispose();
+
+                #region open inb
+                ENTRYID inbox = null;
+
+                for (int i = 0; i <= values.GetUpperBound(0); i++)
                 {
-                    inbox = new ENTRYID(((MapiTypes.MapiBinary)values[i, 0]).Value);
-                    break;
+                    string n = ((MapiTypes.MapiString)values[i, 1]).Value;
+
+                    // The inbox is matched by a fixed display name compared in lower case, so stores
+                    // whose inbox has a different name throw here.
+                    if (n.ToLower().Equals("posteingang"))
+                    {
+                        inbox = new ENTRYID(((MapiTypes.MapiBinary)values[i, 0]).Value);
+                        break;
+                    }
                 }
+                if (inbox == null)
+                    throw new Exception("Error: Couldn't find inbox folder!");
+
+                error = msgStore.OpenEntry(inbox, Guid.Empty, 0, out t, out u);
+                if (error != Error.SUCCESS)
+                    throw new Exception("Error: " + error);
+                if (t != MAPI.TYPE.FOLDER)
+                    throw new Exception("Error: Wrong type");
+                if (u == null)
+                    throw new Exception("Error: Expected folder is NULL");
+
+                o = (IMAPIFolder)u;
+
+                error = o.GetContentsTable(0, out o2);
+                if (error != Error.SUCCESS)
+                    throw new Exception("Error: " + error);
+
+                tags = new Tags[] { Tags.SenderName, Tags.Subject };
+                error = o2.SetColumns(tags, 0);
+
+                // Only the first 50 messages are listed.
+                error = o2.QueryRows(50, 0, out values);
+                if (error != Error.SUCCESS)
+                    throw new Exception("Error: " + error);
+
+                u.Dispose();
+                o.Dispose();
+                o2.Dispose();
+
+                msgStore.Dispose();
+                #endregion
+                string mail = "";
+                for (int i = 0; i <= values.GetUpperBound(0); i++)
+                {
+                    // Each line reads: Msg from "sender": subject, followed by CRLF. A message without
+                    // a string sender or subject throws on the cast.
+                    mail += string.Format("Msg from \"{0}\": {1}\r\n", ((MapiTypes.MapiString)values[i, 0]).Value, ((MapiTypes.MapiString)values[i, 1]).Value);
+                }
+
+                return mail;
             }
-            if (inbox == null)
-                throw new Exception("Error: Couldn't find inbox folder!");
-
-            error = msgStore.OpenEntry(inbox, Guid.Empty, 0, out t, out u);
-            if (error != Error.SUCCESS)
-                throw new Exception("Error: " + error);
-            if (t != MAPI.TYPE.FOLDER)
-                throw new Exception("Error: Wrong type");
-            if (u == null)
-                throw new Exception("Error: Expected folder is NULL");
-
-            o = (IMAPIFolder)u;
-
-            error = o.GetContentsTable(0, out o2);
-            if (error != Error.SUCCESS)
-                throw new Exception("Error: " + error);
-
-            tags = new Tags[] { Tags.SenderName, Tags.Subject };
-            error = o2.SetColumns(tags, 0);
-
-            // Only the first 50 messages are listed.
-            error = o2.QueryRows(50, 0, out values);
-            if (error != Error.SUCCESS)
-                throw new Exception("Error: " + error);
-
-            u.Dispose();
-            o.Dispose();
-            o2.Dispose();
-
-            msgStore.Dispose();
-            #endregion
-            string mail = "";
-            for (int i = 0; i <= values.GetUpperBound(0); i++)
+            finally
             {
-                // Each line reads: Msg from "sender": subject, followed by CRLF. A message without
-                // a string sender or subject throws on the cast.
-                mail += string.Format("Msg from \"{0}\": {1}\r\n", ((MapiTypes.MapiString)values[i, 0]).Value, ((MapiTypes.MapiString)values[i, 1]).Value);
+                if (pstSession != null)
+                {
+                    pstSession.Logoff(IntPtr.Zero, 0);
+                    pstSession.Dispose();
+                }
+                profAdmin.DeleteProfile(sProfileName, 0);
+                profAdmin.Dispose();
             }
-
-            profAdmin.DeleteProfile(sProfileName, 0);
-            profAdmin.Dispose();
-            return mail;
         }
 
         public void SendEmail(string from, string to, string subject, string body, string attachments, bool attachByVal, string MAPIProfileName)
