@@ -548,7 +548,7 @@ namespace Sage.BI.Data.MemoryDB
         }
 
         /// <summary>
-        /// Runs every query that has at least one JOIN, with or without GROUP BY. For each query
+        /// Runs every query that has at least one JOIN or a GROUP BY. For each query
         /// table it keeps a list of row numbers, and all these lists stay the same length, so
         /// position i across every table's list is one joined row. A row number of -1 means that a
         /// LEFT JOIN found no match for that table in that row.
@@ -709,6 +709,11 @@ namespace Sage.BI.Data.MemoryDB
                             break;
                         }
                         var val = ((ITableInternals)this._dw.GetTable(q.Key)).GetColumnValueAt(q.Value, quickIndexResult[q.Key][K]);
+                        if (val == null)
+                        {
+                            lookupcolumnvalues.Clear();
+                            break;
+                        }
                         lookupcolumnvalues.Add(val.ToString());
                         
                     }
@@ -969,13 +974,13 @@ namespace Sage.BI.Data.MemoryDB
        
 
         /// <summary>
-        /// Join queries use the join path. Otherwise there is a single-table SUM path, taken only
+        /// Join and GROUP BY queries use the join path. Otherwise there is a single-table SUM path, taken only
         /// when the query is exactly one column and that column is a SUM, and a plain row path for
         /// everything else.
         /// </summary>
         public IResultSet Execute()
         {            
-            if (this._JOINTableNames.Count > 0)
+            if (this._JOINTableNames.Count > 0 || this._GROUPBYcolumnNames.Count > 0)
             {
                 var res = this.ExecuteJOINMultipleWithGROUPBY();
                 return res;
