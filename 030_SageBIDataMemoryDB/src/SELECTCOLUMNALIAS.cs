@@ -11,6 +11,7 @@ namespace Sage.BI.Data.MemoryDB
 
         public ISELECTCOLUMN COLUMN(string columnName)
         {
+            _select.AddColumnTableName("");
             _select.AddColumn(columnName, SELECT.AggregateTypes.NONE);
 
             ISELECTCOLUMN result = new MemoryDB.SELECTCOLUMN(_select);
