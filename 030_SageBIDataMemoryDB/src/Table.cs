@@ -345,7 +345,11 @@ namespace Sage.BI.Data.MemoryDB
                 cursors.Add(new int[] { filterColumnValues[i].Length, 0 });
             }
 
-            bool cursorLooped = false;
+            bool cursorLooped = cursors.Count == 0;
+            if (cursorLooped)
+            {
+                trowNumbers.AddRange(Enumerable.Range(0, _rowcount));
+            }
             while (!cursorLooped)
             {
                 #region filter tree
