@@ -23,6 +23,7 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
 
         #region Variables
         private NamedPipeClientStream _pipeClient;
+        private int _serverProcessID;
        
         private Exception _error;
         #endregion
@@ -54,6 +55,7 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
         {
 
             // The pipe name must match the server's exactly, including the process ID suffix.
+            _serverProcessID = processID;
             _pipeClient = new NamedPipeClientStream("RDASERVER_0bf6a1a8-6a88-4653-ab43-01fc8f248c93_" + processID);
         }
 
@@ -65,6 +67,7 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
         {
             try
             {
+                SetupClient(_serverProcessID);
                 _pipeClient.Connect(TIMEOUT);
                 error = null;
                 return true;
@@ -107,8 +110,8 @@ namespace Sage.BI.ExcelFunctions.RDAtoRDBridge
             Response response = Protocol.GetResponse(_pipeClient);
             string xResultSet = response.Data;
 
-            // The pipe is closed after each call, so an instance serves one request; a later call
-            // on the same instance works on a closed stream.
+            // The pipe is closed after each call; the next call on the same instance opens a new
+            // stream in ConnectPipe.
             _pipeClient.Close();
 
             if (response.ResponseType == Response.ResponseTypes.FAIL)
