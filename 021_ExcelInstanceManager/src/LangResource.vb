@@ -22,7 +22,7 @@ Friend Class LangResource
         If lObjLang IsNot Nothing Then
             Dim lObj As Object
             ' Late-bound call by name, so this assembly needs no reference to the host's type.
-            lObj = lObjLang.GetType().InvokeMember("GetResValue", BindingFlags.InvokeMethod, Nothing, lObjLang, New Object() {key, defaultValue}).ToString()
+            lObj = lObjLang.GetType().InvokeMember("GetResValue", BindingFlags.InvokeMethod, Nothing, lObjLang, New Object() {key, defaultValue})
             If lObj IsNot Nothing Then
                 Return lObj.ToString()
             End If

@@ -15,7 +15,7 @@ Friend Class LangResource
             Dim result As Object
             ' Late-bound call, so the shared object only needs a public GetResValue method taking
             ' a key and a default.
-            result = globalResource.GetType().InvokeMember("GetResValue", BindingFlags.InvokeMethod, Nothing, globalResource, New Object() {key, defaultValue}).ToString()
+            result = globalResource.GetType().InvokeMember("GetResValue", BindingFlags.InvokeMethod, Nothing, globalResource, New Object() {key, defaultValue})
             If result IsNot Nothing Then
                 Return result.ToString()
             End If

@@ -17,7 +17,7 @@ namespace Evdavia.NET.ReportingTrees
                 object resValue;
                 // The call is made by reflection, so the provider only needs a public
                 // GetResValue(string, string) method and no shared type.
-                if ((resValue = resAccessor.GetType().InvokeMember("GetResValue", System.Reflection.BindingFlags.InvokeMethod, null, resAccessor, new object[] { key, defaultValue }).ToString()) != null)
+                if ((resValue = resAccessor.GetType().InvokeMember("GetResValue", System.Reflection.BindingFlags.InvokeMethod, null, resAccessor, new object[] { key, defaultValue })) != null)
                 {
                     return resValue.ToString();
                 }
