@@ -36,6 +36,9 @@ namespace EvdaviaNET.Tests
                 Assert.Equal(2, done);
                 Assert.Equal("template", File.ReadAllText(Path.Combine(RepoPath, "Templates", "out.xlsx")));
                 Assert.Equal(new[] { "Sales" }, Names(Repo.Folders));
+                // A restore from a missing folder fails before the repository is emptied.
+                Assert.Throws<System.Exception>(() => repo.Restore(Path.Combine(RepoPath + "_none", "repo.cab").Replace('/', '\\')));
+                Assert.True(File.Exists(Path.Combine(RepoPath, "Templates", "out.xlsx")));
 
                 string copied = null;
                 App.RepositoryCopied += (from, to) => copied = to;

@@ -37,6 +37,7 @@ namespace EvdaviaNET.Tests
 
             Repo.ChangeRequestStatus(id, eRequestStatus.Running);
             Assert.Empty(Repo.PendingRequests);
+            Assert.Equal(id, ((Request)Repo.RunningRequests().Cast<Request>().Single()).InstanceID);
             Assert.Equal(1, Repo.BusyRequestCount());
             Assert.Empty(Repo.HangingRequestsOrTerminationRequested(60));
             Repo.TerminateRequest(id, "stop");

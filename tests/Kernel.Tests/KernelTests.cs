@@ -56,6 +56,16 @@ namespace Kernel.Tests
             Assert.Equal(2, reloaded.RepositoriesCollection.Count);
             Assert.Equal("templates", reloaded.Repositories[1].TemplatesPath);
             Assert.Equal(Repository.RepositoryType.SQL, reloaded.Repositories[1].Type);
+
+            // A damaged file fails to load, and the managers made after it still read the file.
+            File.WriteAllText(Path.Combine(shared, "BXDATA", "BXRepositories.xml"), "<broken");
+            BICore damaged = new BICore();
+            damaged.EntryPassword = KernelPassword;
+            Assert.ThrowsAny<Exception>(() => damaged.Product(BICore.ProductTypes.RaltazaIntelligence).RepositoryManager);
+            manager.Save();
+            BICore repaired = new BICore();
+            repaired.EntryPassword = KernelPassword;
+            Assert.Equal(2, repaired.Product(BICore.ProductTypes.RaltazaIntelligence).RepositoryManager.Repositories.Length);
         }
     }
 }

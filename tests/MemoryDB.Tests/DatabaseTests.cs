@@ -67,6 +67,9 @@ namespace MemoryDB.Tests
 
             var total = db.SELECT.SUM("Amount").FROM("Balances").WHERE.COLUMN("Acc").EQUALSTO("1000").Execute();
             Assert.Equal(15.0, total.Rows.Single().Values[0]);
+            Assert.Equal(42.5, db.SELECT.SUM("Amount").FROM("Balances").Execute().Rows.Single().Values[0]);
+            var byAcc = db.SELECT.COLUMN("Acc").SUM("Amount").FROM("Balances").GROUPBY.COLUMN("Acc").Execute();
+            Assert.Equal(new[] { new object[] { "1000", 15.0 }, new object[] { "2000", 20.0 }, new object[] { "3000", 7.5 } }, Rows(byAcc));
 
             var grouped = db.SELECT.COLUMN("Accounts", "Company").SUM("Balances", "Amount").FROM("Accounts")
                 .INNERJOIN("Balances").ON.COLUMN("Accounts", "Acc").EQUALSTO.COLUMN("Balances", "Acc")

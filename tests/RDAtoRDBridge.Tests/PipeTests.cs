@@ -21,7 +21,7 @@ namespace RDAtoRDBridge.Tests
             var loop = new Thread(() =>
             {
                 // As 031's IPCServer: one request and one response per connection, errors answered as FAIL.
-                for (int i = 0; i < 2; i++)
+                for (int i = 0; i < 3; i++)
                 {
                     server.WaitForConnection();
                     byte[] rc;
@@ -48,6 +48,8 @@ namespace RDAtoRDBridge.Tests
             Assert.Equal(Request.RequestTypes.ExecuteXMLQuery, seen.RequestType);
             Assert.Equal(query, seen.Data);
             Assert.Equal(new object[] { "1000", null }, result.Rows[0].Values);
+            // The same client serves a second request on a new connection.
+            Assert.NotNull(client.ExecuteXMLQuery(query));
 
             // A header with a negative length is refused by the server side.
             using (var raw = new NamedPipeClientStream("RDASERVER_0bf6a1a8-6a88-4653-ab43-01fc8f248c93_" + Process.GetCurrentProcess().Id))

@@ -31,6 +31,7 @@ public class ReportingTreeTests
     [InlineData("4???", "5100", false)]
     [InlineData("41*", "4100-10", true)]
     [InlineData("41*", "4200", false)]
+    [InlineData("41_*", "41_10", true)]
     [InlineData("4*1*", "4*1*", true)]
     [InlineData("4*1*", "4010", false)]
     [InlineData("41* OR 5?00", "5200", true)]

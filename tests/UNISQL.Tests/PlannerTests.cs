@@ -27,6 +27,8 @@ public class PlannerTests
             "CloseRoundBracket", "AS", "UNKOWNWord", "FROM", "UNKOWNWord", "UNKOWNWord", "WHERE", "UNKOWNWord", "Period", "UNKOWNWord", "Comparator", "ACCESSDateLiteral",
             "GROUP", "BY", "UNKOWNWord", "Period", "UNKOWNWord" }, Kinds(tokens));
         Assert.Equal("#2024-01-31#", tokens.First(t => t.GetType().Name == "ACCESSDateLiteral").AtePortion);
+        // One-letter aliases are words of their own, also at the end of the text.
+        Assert.Equal(new[] { "SELECT", "UNKOWNWord", "Period", "UNKOWNWord", "FROM", "UNKOWNWord", "UNKOWNWord" }, Kinds(new TokenScanner2().Parse("SELECT o.Amount FROM Orders o")));
 
         // The older scanner finds the same kinds of token, function names only before "(".
         var old = new TokenScanner().Parse("SELECT UCASE(Name), 'It''s' FROM Customers WHERE Code IN ('C1', 'C2')");
@@ -69,9 +71,21 @@ public class PlannerTests
         // Access date literals stay as they are for the database, and become ODBC escapes for the worker.
         SELECTQuery d = SQLExecuter.Parse("SELECT od.OrderNo FROM Orders od WHERE od.Placed >= #2024-01-31#");
         Assert.EndsWith("#2024-01-31#", SQLExecuter.Render(d, null, false));
+        SELECTQuery monthFirst = SQLExecuter.Parse("SELECT od.OrderNo FROM Orders od WHERE od.Placed >= #01/02/2024#");
+        var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
         Utilities.CurrentSQLExecutionContext = Utilities.SQLExecutionContext.WorkerDB;
-        try { Assert.EndsWith("{ts '2024-01-31 00:00:00'}", SQLExecuter.Render(d, null, false)); }
-        finally { Utilities.CurrentSQLExecutionContext = Utilities.SQLExecutionContext.Native; }
+        try
+        {
+            Assert.EndsWith("{ts '2024-01-31 00:00:00'}", SQLExecuter.Render(d, null, false));
+            // Access reads #01/02/2024# month first, also where the machine's culture puts the day first.
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("en-GB");
+            Assert.EndsWith("{ts '2024-01-02 00:00:00'}", SQLExecuter.Render(monthFirst, null, false));
+        }
+        finally
+        {
+            Utilities.CurrentSQLExecutionContext = Utilities.SQLExecutionContext.Native;
+            System.Threading.Thread.CurrentThread.CurrentCulture = culture;
+        }
     }
 
     [Fact]
