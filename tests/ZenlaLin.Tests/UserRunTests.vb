@@ -52,7 +52,7 @@ Public Class DocumentConnector
     End Property
 End Class
 
-''' <summary>The jobs a user met when running the add-in under the host (issue 19).</summary>
+''' <summary>The jobs a user met when running the add-in under the host.</summary>
 Partial Public Class ZenlaLinTests
 
     <Fact>
