@@ -39,6 +39,13 @@ namespace Evdavia.NET
             // This static switch is shared by every WorkbookPublisher call that follows. It
             // defaults to values only and is changed by the directive's formula setting.
             Evdavia.NET.ExcelPublishingUtilities.WorkbookPublisher.ChangeFormulaeToValues = true;
+            if (_directive.FileDetails.Formulas != null)
+            {
+                if (_directive.FileDetails.Formulas.fileFormulas == eFileFormulas.eIncludeFormulas)
+                    WorkbookPublisher.ChangeFormulaeToValues = false;
+                else
+                    WorkbookPublisher.ChangeFormulaeToValues = true;
+            }
             var stream = new byte[1000000];
             string FileExtension = ".tmp";
             List<object> excelList = new List<object>();
@@ -54,13 +61,6 @@ namespace Evdavia.NET
             // always take the per-sheet branch, even when separate documents are off.
             if (!this._directive.FileDetails.DistributeSeparateDocs && (_directive.FileDetails.Format.fileFormat == eFileFormat.eXLSX || _directive.FileDetails.Format.fileFormat == eFileFormat.eXLSM || _directive.FileDetails.Format.fileFormat == eFileFormat.eXLS || _directive.FileDetails.Format.fileFormat == eFileFormat.eMHT))
             {
-                if (_directive.FileDetails.Formulas != null)
-                {
-                    if (_directive.FileDetails.Formulas.fileFormulas == eFileFormulas.eIncludeFormulas)
-                        WorkbookPublisher.ChangeFormulaeToValues = false;
-                    else
-                        WorkbookPublisher.ChangeFormulaeToValues = true;
-                }
 
                 switch (_directive.FileDetails.Format.fileFormat)
                 {
@@ -100,8 +100,6 @@ namespace Evdavia.NET
             }
             else
             {
-                if (_directive.FileDetails.Formulas != null)
-                    WorkbookPublisher.ChangeFormulaeToValues = _directive.FileDetails.Formulas.fileFormulas != eFileFormulas.eIncludeFormulas;
                 foreach (Worksheet worksheet in this._ExcelWorkSheets)
                 {
                     // Hidden sheets are skipped, so hidden sheets produce no file.

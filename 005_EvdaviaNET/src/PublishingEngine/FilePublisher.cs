@@ -26,6 +26,15 @@ namespace Evdavia.NET.PublishingEngine {
 			// A static flag shared by WorkbookPublisher. It is reset to true on each call, so a
 			// formula setting from an earlier directive does not carry over.
 			WorkbookPublisher.ChangeFormulaeToValues = true;
+			// When no formula setting is given, the default of converting formulas to
+			// values stays in place.
+			if (this._directive.FileDetails.Formulas != null) {
+				if (this._directive.FileDetails.Formulas.fileFormulas == Evdavia.NET.Publishing.Interfaces.eFileFormulas.eIncludeFormulas) {
+					WorkbookPublisher.ChangeFormulaeToValues = false;
+				} else {
+					WorkbookPublisher.ChangeFormulaeToValues = true;
+				}
+			}
 			byte[] stream = new byte[1000000];
 			string ext = ".tmp";
 			string distributedFile = "";
@@ -37,16 +46,6 @@ namespace Evdavia.NET.PublishingEngine {
 						|| (this._directive.FileDetails.Format.fileFormat == Evdavia.NET.Publishing.Interfaces.eFileFormat.eXLSM)
 						|| (this._directive.FileDetails.Format.fileFormat == Evdavia.NET.Publishing.Interfaces.eFileFormat.eXLS)
 						|| (this._directive.FileDetails.Format.fileFormat == Evdavia.NET.Publishing.Interfaces.eFileFormat.eMHT)) {
-
-					// When no formula setting is given, the default of converting formulas to
-					// values stays in place.
-					if (this._directive.FileDetails.Formulas != null) {
-						if (this._directive.FileDetails.Formulas.fileFormulas == Evdavia.NET.Publishing.Interfaces.eFileFormulas.eIncludeFormulas) {
-							WorkbookPublisher.ChangeFormulaeToValues = false;
-						} else {
-							WorkbookPublisher.ChangeFormulaeToValues = true;
-						}
-					}
 
 					List<object> worksheets = new List<object>();
 					// Casts each item to Excel.Worksheet, so the list must hold only worksheets or
@@ -80,10 +79,6 @@ namespace Evdavia.NET.PublishingEngine {
 					publishedFiles.Add(distributedFile);
 					return publishedFiles;
 				}
-			}
-
-			if (this._directive.FileDetails.Formulas != null) {
-				WorkbookPublisher.ChangeFormulaeToValues = this._directive.FileDetails.Formulas.fileFormulas != Evdavia.NET.Publishing.Interfaces.eFileFormulas.eIncludeFormulas;
 			}
 
 			// Hidden sheets are skipped and produce no file. A format not matched below would
