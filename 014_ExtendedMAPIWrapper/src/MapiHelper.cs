@@ -1,5 +1,6 @@
 using System;
 using System.Collections;
+using System.Collections.Generic;
 using System.IO;
 using MAPI33;
 
@@ -376,7 +377,7 @@ namespace ExtendedMAPIWrapper
             }
             // The entries are collected here and ModifyRecipients is called once at the end, with
             // the whole list.
-            ArrayList allEntries = new ArrayList(adrEntries);
+            List<ADRENTRY> allEntries = new List<ADRENTRY>(adrEntries);
 
             string cc = emsg.Cc;
 
@@ -437,7 +438,7 @@ namespace ExtendedMAPIWrapper
                 }
                 allEntries.AddRange(adrEntries1);
             }
-            status = msg.ModifyRecipients(IMessage.FLAGS.UseEntryIDs, (ADRENTRY[])allEntries.ToArray(typeof(ADRENTRY)));
+            status = msg.ModifyRecipients(IMessage.FLAGS.UseEntryIDs, allEntries.ToArray());
         }
         private string[][] NormalizeAddressEnties(ENTRYID[] eids, IAddrBook ab)
         {
