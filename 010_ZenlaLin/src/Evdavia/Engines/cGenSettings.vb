@@ -11,7 +11,7 @@ Public Class cGenSettings
     Private gBlnInitStarted As Boolean
 
     ''' <summary>
-    ''' Replacing the collection raises no PropertyChanged, so bound views keep the old one.
+    ''' Replacing the collection raises PropertyChanged, so bound views pick up the new one.
     ''' </summary>
     Public Property GridData As ObservableCollection(Of String)
         Get
@@ -19,6 +19,7 @@ Public Class cGenSettings
         End Get
         Set(value As ObservableCollection(Of String))
             Me.gStrFieldOne = value
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("GridData"))
         End Set
     End Property
 
