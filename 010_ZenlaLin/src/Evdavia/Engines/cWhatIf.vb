@@ -69,8 +69,8 @@ Public Class cWhatIf
     Public Function InitEngine() As Boolean
         Dim bRtn As Boolean = True
         Try
-            ' Any exception from loading is shown in a message box, and the result then stays
-            ' True. False means only that the analyzer could not be built from the active sheet.
+            ' Any exception from loading is shown in a message box, and the result is then
+            ' False. False also means that the analyzer could not be built from the active sheet.
             Dim oTempXls As Object
             oTempXls = GetExcelApplication("")
 
@@ -99,6 +99,7 @@ Public Class cWhatIf
 
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Init What IF Error")
+            bRtn = False
         End Try
         Return bRtn
     End Function
