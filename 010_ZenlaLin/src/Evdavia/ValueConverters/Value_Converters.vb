@@ -277,7 +277,7 @@ Namespace Evdavia.ValueConverters
         Public Function Convert(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
             ' The comparison is made as text, so both "" and Nothing give 0.33. Any other text
             ' gives 0 and the element becomes invisible.
-            Return IIf(value = "", 0.33, 0)
+            Return IIf(value = "", 0.33, 0.0)
         End Function
 
         Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack
