@@ -67,14 +67,14 @@ Namespace Evdavia.ValueConverters
             Dim col1 As System.Windows.Media.Color = brighti1
             Dim col2 As System.Windows.Media.Color = brighti1
             Dim col3 As System.Windows.Media.Color = brightest1
-            ' Every stop uses the Dark shade, because col1 and col2 hold the same value, so the
-            ' brush shows that one shade.
-            Dim gs0 As New GradientStop(col1, 0)
+            ' The stops run from the base colour through the Dark shade (col1 and col2 hold the
+            ' same value) to the DarkDark shade.
+            Dim gs0 As New GradientStop(col0, 0)
             Dim gs1 As New GradientStop(col1, 0.3)
             Dim gs2 As New GradientStop(col2, 0.5)
             ' An offset of 1.2 lies past the end of the gradient axis. WPF accepts offsets outside
             ' 0 to 1.
-            Dim gs3 As New GradientStop(col2, 1.2)
+            Dim gs3 As New GradientStop(col3, 1.2)
             Dim gsc As New GradientStopCollection
             gsc.Add(gs0)
             gsc.Add(gs1)
