@@ -504,6 +504,7 @@ Partial Public Class EvdaviaRibbon
             Dim objfrmScrollableMsgBox As frmScrollableMsgBox
             objfrmScrollableMsgBox = New frmScrollableMsgBox(GetResValue("SEND_COMPLETE", "Send Complete"), strPublishingErrors, GetResValue("ZENLALIN_RIBBON_SENDNOWCOMPLETE_OK", "OK"), GetResValue("ZENLALIN_RIBBON_SENDNOWCOMPLETE_CANCEL", "Cancel"), GetResValue("SEND_COMPLETED_AND_FOLLOWING_ERRORS", "The send completed and the following errors occurred during sending"), "", True)
             objfrmScrollableMsgBox.ShowDialog()
+            objfrmScrollableMsgBox.Dispose()
         End If
     End Sub
 
