@@ -122,6 +122,9 @@ Public Class PropertySetter
             If value.Length = 1 Then
                 value = UCase(value)
             End If
+            If FilterValues Is Nothing Then
+                FilterValues = New Collections.ObjectModel.Collection(Of String)
+            End If
             FilterValues.Add(value)
             lstValues.Items.Add(value)
             RaiseEvent ValuesChanged(FilterValues)
