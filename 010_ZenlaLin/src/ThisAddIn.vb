@@ -435,8 +435,8 @@ Partial Public Class ThisAddIn
                         ThemePath = lstStrFiles(0)
                         ThemeBasePath = Path
                         ThemeLoaded = True
+                        Dim fs As FileStream = Nothing
                         Try
-                            Dim fs As FileStream
                             fs = New FileStream(ThemePath, FileMode.Open, FileAccess.Read)
 
                             Dim RD As System.Windows.ResourceDictionary
@@ -505,6 +505,8 @@ Partial Public Class ThisAddIn
 
                         Catch ex As Exception
 
+                        Finally
+                            If fs IsNot Nothing Then fs.Close()
                         End Try
 
                         blnIsThemeFound = True
