@@ -83,6 +83,7 @@ Partial Public Class WhatIf
     Private Sub btnClose_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
         Dim lSb As Storyboard
         lSb = Resources("OutroMe")
+        RemoveHandler lSb.Completed, AddressOf OutroMe_Completed
         AddHandler lSb.Completed, AddressOf OutroMe_Completed
         lSb.Begin(Me)
     End Sub
