@@ -95,6 +95,8 @@ Partial Public Class WizardDialogCopyName
                     reportList.CopyReport(gStrReportFilename, sName).SaveToWorkbook(theApp.ActiveWorkbook)
                     UpdateRibbonMenus()
                 End If
+            Else
+                Exit Sub
             End If
 
             theApp = Nothing
