@@ -88,6 +88,7 @@ Partial Public Class WizardDialogNewName : Inherits System.Windows.Controls.User
                     stry6.Begin(Me)
 
                     Dim objDataColumn As StaticColumn
+                    cbColumns.Items.Clear()
                     For Each objDataColumn In gObjCS.DataColumns
                         cbColumns.Items.Add(objDataColumn.Name)
                     Next
