@@ -761,7 +761,7 @@ Public Class WizardFormulaBuilder
     Dim KeyString As String = e.Key.ToString
 
     If KeyString.Length = 2 Then
-      If KeyString.Substring(0, 1) = "D" And IsNumeric(KeyString.Substring(1, 1)) Then
+      If KeyString.Substring(0, 1) = "D" And IsNumeric(KeyString.Substring(1, 1)) And (Keyboard.Modifiers And ModifierKeys.Shift) = 0 Then
         'D0, D1, D2, D3...
         Valid = True
       End If
@@ -791,6 +791,7 @@ Public Class WizardFormulaBuilder
   Private Sub btnAddValue_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles btnAddValue.Click
 
     Dim value As String = txtValue.Text
+    If String.IsNullOrEmpty(value) Then Exit Sub
 
     'Add Panel
     Dim tb As New Windows.Controls.Primitives.ToggleButton
