@@ -40,8 +40,7 @@ Public Class WizardFormulaBuilderMetro
     Private gBlnPercentage As Boolean
     Private gBlnVariance As Boolean
     ''' <summary>
-    ''' Seeded from second + minute, so the seed only ranges from 0 to 118. Separate instances can
-    ''' draw the same sequence.
+    ''' Seeded from a new Guid, so separate instances draw different sequences.
     ''' </summary>
     Private gRndRandom As Random
 
@@ -75,7 +74,7 @@ Public Class WizardFormulaBuilderMetro
                 Me.mcMain.RemoveDefaultTheme()
             End If
 
-            gRndRandom = New Random(DateAndTime.TimeOfDay.Second + DateAndTime.TimeOfDay.Minute)
+            gRndRandom = New Random(Guid.NewGuid().GetHashCode())
 
         Catch ex As Exception
             AppErrorHandler(ex.Message, "FormulaBuilderNew")
