@@ -146,7 +146,7 @@ Public Class WizardLoad : Inherits System.Windows.Controls.UserControl : Impleme
     ' The blocker (ZIndex 1) covers the list so nothing else can be clicked. The question control
     ' (ZIndex 2) sits above it and stays clickable.
     rectBlockerMessage.Visibility = Windows.Visibility.Visible
-    Dim da As New DoubleAnimation(100, TimeSpan.FromSeconds(1))
+    Dim da As New DoubleAnimation(1, TimeSpan.FromSeconds(1))
     qcMain.BeginAnimation(UIElement.OpacityProperty, da)
   End Sub
 
