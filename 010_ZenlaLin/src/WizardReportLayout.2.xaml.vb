@@ -12,6 +12,8 @@ Partial Public Class WizardReportLayout
     Inherits System.Windows.Controls.UserControl
     Implements iMenuChild
 
+    Private Shared ReadOnly objSpacerRandom As New Random
+
 #Region "Reporting Methods"
 
 #Region "Panel Routines"
@@ -147,7 +149,7 @@ Partial Public Class WizardReportLayout
         ddShadow.Opacity = 0.8
         ddShadow.ShadowDepth = 4
 
-        Dim objRandomControl As New Random
+        Dim objRandomControl As Random = objSpacerRandom
         Dim ddpCreated As New DragDockPanel
         ' The random number is appended so that several spacers on one host do not all carry
         ' the same name.
@@ -182,7 +184,7 @@ Partial Public Class WizardReportLayout
                                   ByVal Text As String)
 
         ' Only one branch below runs, so Next is drawn once per call.
-        Dim objRandomControl As New Random
+        Dim objRandomControl As Random = objSpacerRandom
 
         Dim fgForeground As Object = rootParent.Resources("ReportLayoutSelectionStandardForeground")
 
