@@ -54,11 +54,11 @@ Partial Public Class WizardReportLayout
                     End Select
                 End If
             Else    'switch is off, show everything normal
-                ' When switching back, only "DataColumn" and "RowGroup" panels get a style set;
+                ' When switching back, only "DataColumn", "LeftColumn" and "RowGroup" panels get a style set;
                 ' panels with other tags keep their current style.
                 If Not IsSpacer Then
                     Select Case CStr(ddPanel.Tag)
-                        Case "DataColumn"
+                        Case "DataColumn", "LeftColumn"
                             ddPanel.Style = Resources("DragDockPanelStyleColumnsCollapsed")
                         Case "RowGroup"
                             ddPanel.Style = Resources("DragDockPanelStyleColumnsCollapsedRows")
@@ -575,6 +575,8 @@ Partial Public Class WizardReportLayout
             If Globals.ThisAddIn.mainWizard IsNot Nothing Then
                 Call AppErrorHandler(ex.Message, "LoadRowItem")
             End If
+            Dim d As TheDelegate = New TheDelegate(AddressOf LoadRowsComplete)
+            ddcvHostRows.Dispatcher.BeginInvoke(d, DispatcherPriority.ApplicationIdle)
         End Try
 
     End Sub
