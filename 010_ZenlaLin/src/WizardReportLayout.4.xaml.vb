@@ -383,12 +383,16 @@ Partial Public Class WizardReportLayout
                 If objApplication IsNot Nothing Then
                     If Not DataSource.SaveLayout(Silent) Then bRVal = False
                     objApplication = Nothing
+                Else
+                    bRVal = False
                 End If
 
                 Me.Cursor = System.Windows.Input.Cursors.Arrow
 
             Catch ex As Exception
                 AppErrorHandler(ex.Message, "DoSaveLayout2")
+                bRVal = False
+                Me.Cursor = System.Windows.Input.Cursors.Arrow
             Finally
                 ' Dropping the reference and forcing a full collection lets the runtime release
                 ' the COM wrapper for Excel now, rather than keeping Excel referenced until some
