@@ -82,7 +82,7 @@ Partial Public Class WizardReportLayout
                 Select Case CStr(ddp.Tag)
                     Case "RowGroup", "RowGroupCustom"
                         ddp.Margin = thkRowPanelMargin
-                    Case "DataColumn", "CalcColumn"
+                    Case "DataColumn", "CalcColumn", "LeftColumn"
                         ddp.Margin = thkColumnPanelMargin
                 End Select
 
