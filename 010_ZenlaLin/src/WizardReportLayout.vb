@@ -562,6 +562,7 @@ Partial Public Class WizardReportLayout
         For Each item In List.Items
             Dim itemName As String
             Dim tbtn = GetToggleButton(item, List)
+            If IsNothing(tbtn) Then Continue For
             itemName = CType(tbtn.Content(), String)
             If itemName.ToLower = PanelHeader.ToLower Then
                 tbtn.Tag = PanelName
@@ -574,18 +575,19 @@ Partial Public Class WizardReportLayout
         Try
             ' Tag Nothing means no tree is chosen. If the dialog is cancelled, nothing changes.
             If btnSelectReportingTree.Tag = Nothing Then
-                Dim frmSelect As New frmInputSelect(GetTrees(GetReportingTreesPath()), GetResValue("SELECT_A_REPORTING_TREE_WIZARDREPORTLAYOUT_BTNSELECTREPORTINGTREE_CLICK", "Select a Reporting Tree"))
-                frmSelect.ShowDialog()
+                Using frmSelect As New frmInputSelect(GetTrees(GetReportingTreesPath()), GetResValue("SELECT_A_REPORTING_TREE_WIZARDREPORTLAYOUT_BTNSELECTREPORTINGTREE_CLICK", "Select a Reporting Tree"))
+                    frmSelect.ShowDialog()
 
-                If frmSelect.DialogResult = System.Windows.Forms.DialogResult.OK Then
-                    ReportingTreeField = frmSelect.InputValue
+                    If frmSelect.DialogResult = System.Windows.Forms.DialogResult.OK Then
+                        ReportingTreeField = frmSelect.InputValue
 
-                    tbReportingTreeDesc.Text = ReportingTreeField
-                    tbReportingTreeDesc.ToolTip = ReportingTreeField
+                        tbReportingTreeDesc.Text = ReportingTreeField
+                        tbReportingTreeDesc.ToolTip = ReportingTreeField
 
-                    btnSelectReportingTree.Content = GetResValue("CLEAR_PROPERTYSETTER", "Clear")
-                    btnSelectReportingTree.Tag = "X"
-                End If
+                        btnSelectReportingTree.Content = GetResValue("CLEAR_PROPERTYSETTER", "Clear")
+                        btnSelectReportingTree.Tag = "X"
+                    End If
+                End Using
             Else
                 ReportingTreeField = ""
 
