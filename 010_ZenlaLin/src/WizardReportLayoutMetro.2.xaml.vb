@@ -598,6 +598,16 @@ Partial Public Class WizardReportLayoutMetro
             If Not Globals.ThisAddIn.mainWizardMetro Is Nothing Then
                 modCommon.AppErrorHandler(ex.Message, "LoadRowItem")
             End If
+            ' Move past the row that failed and carry on with the next one, or complete.
+            gIntRowItemDelegateCounter = gIntRowItemDelegateCounter + 1
+            Dim NextDispatcher As TheDelegate
+            If gIntRowItemDelegateCounter >= DataSource.Rows.Count Then
+                NextDispatcher = AddressOf LoadRowsComplete
+                ddcvHostRows.Dispatcher.BeginInvoke(NextDispatcher, DispatcherPriority.ApplicationIdle)
+            Else
+                NextDispatcher = AddressOf LoadRowItem
+                ddcvHostRows.Dispatcher.BeginInvoke(NextDispatcher, DispatcherPriority.Background)
+            End If
         End Try
 
     End Sub
