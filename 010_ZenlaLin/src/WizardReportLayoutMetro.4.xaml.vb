@@ -103,6 +103,8 @@ Partial Public Class WizardReportLayoutMetro
                 End If
             End If
         Catch ex As Exception
+            bRetVal = False
+            Cursor = Cursors.Arrow
             AppErrorHandler(ex.Message, "DoSaveLayout1")
         End Try
         If bRetVal Then
@@ -118,9 +120,13 @@ Partial Public Class WizardReportLayoutMetro
                 If Not (obj Is Nothing) Then
                     If Not DataSource.SaveLayout(Silent) Then bRetVal = False
                     obj = Nothing
+                Else
+                    bRetVal = False
                 End If
                 Cursor = Cursors.Arrow
             Catch ex As Exception
+                bRetVal = False
+                Cursor = Cursors.Arrow
                 AppErrorHandler(ex.Message, "DoSaveLayout2")
             Finally
                 ' The reference is dropped, then a full collection runs and the code waits for
