@@ -362,7 +362,7 @@ Partial Public Class WizardReportLayoutMetro
                 Select Case CStr(ddp.Tag)
                     Case "RowGroup", "RowGroupCustom"
                         ddp.Margin = thkRowPanelMargin
-                    Case "DataColumn", "CalcColumn"
+                    Case "DataColumn", "CalcColumn", "LeftColumn"
                         ddp.Margin = thkColumnPanelMargin
                 End Select
             End If
@@ -408,9 +408,9 @@ Partial Public Class WizardReportLayoutMetro
             'because we need to know which position the marker was in.
             Dim strMarker As String = ddColName.Name
             ' This is true only when the name ends in "12". The marker is the name without those
-            ' two characters, so "Region12" gives "Region". Names shorter than two characters make
-            ' Substring throw.
-            If strMarker.Substring(strMarker.Length - 2).Contains("12") Then
+            ' two characters, so "Region12" gives "Region". Names shorter than two characters do
+            ' not match.
+            If strMarker.EndsWith("12") Then
                 Dim StrMarkerShort As String = strMarker.Substring(0, strMarker.Length - 2)
                 gLstGroupMarkers.Add(StrMarkerShort)
             ElseIf strMarker.Contains("_12_") Then
