@@ -582,6 +582,8 @@ Partial Public Class WizardReportLayoutMetro
 
         Catch ex As Exception
             modCommon.AppErrorHandler(ex.Message)
+        Finally
+            gBlnRemovingFilter = False
         End Try
 
     End Sub
