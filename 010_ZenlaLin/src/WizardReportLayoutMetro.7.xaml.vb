@@ -72,7 +72,7 @@ Partial Public Class WizardReportLayoutMetro
         Dim strListBox As String = Panel.Tag  'identifies the type and listbox associated with the tag, this tag also links with an identical tag for appearance on the menu.
 
         If strName.Contains("ddPanelSp___Spacer") Then
-            Me.ddcHost.RemovePanel(strName)
+            Me.ddcvHostRows.RemovePanel(strName)
             Exit Sub
         End If
 
@@ -494,7 +494,7 @@ Partial Public Class WizardReportLayoutMetro
             If Not SelectedRowSet Is Nothing Then
 
                 ' Only a Yes answer deletes; any other answer leaves the row set unchanged.
-                If MsgBox(String.Format(GetResValue("ZENLALIN_DELETEROWSET_MESSAGE", "Deleting a Row Set will affect existing layouts that use the Row Sets. Are you sure you want to delete {0} Row Set?"), SelectedRowSet.Name), MsgBoxStyle.YesNo + MsgBoxStyle.Critical + MsgBoxStyle.Question, GetResValue("ZENLALIN_DELETEROWSET", "Delete Row Set")) = MsgBoxResult.Yes Then
+                If MsgBox(String.Format(GetResValue("ZENLALIN_DELETEROWSET_MESSAGE", "Deleting a Row Set will affect existing layouts that use the Row Sets. Are you sure you want to delete {0} Row Set?"), SelectedRowSet.Name), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, GetResValue("ZENLALIN_DELETEROWSET", "Delete Row Set")) = MsgBoxResult.Yes Then
                     Dim rowsetMan As New RowSetManager(Globals.ThisAddIn.Application.ActiveWorkbook)
                     rowsetMan.DeleteRowSet(SelectedRowSet.Name, True)
                     ShowRowSetManager()
@@ -513,6 +513,9 @@ Partial Public Class WizardReportLayoutMetro
     Private Sub manageRSRename_Click(sender As Object, e As EventArgs)
         Try
             Dim ManageRSUI = DirectCast(Me.gridRowSets.Children(0), Global.Evdavia.NET.WpfUi.Publishing.ucManageRowSets)
+            If ManageRSUI.SelectedRowSet Is Nothing Then
+                Exit Sub
+            End If
             Dim inputStringForm As New frmInputStringMetro(GetResValue("ZENLALIN_ENTER_NEWROWSETNAME", "Enter New Row Set Name"), ManageRSUI.SelectedRowSet.Name)
             inputStringForm.ShowDialog()
             If inputStringForm.DialogResult = Forms.DialogResult.OK Then
