@@ -85,7 +85,7 @@ Public Class fmWizardMetro
                 ' AbortRetryIgnore (2) plus OkCancel (1) adds up to style 3, which is
                 ' Yes/No/Cancel, so the user can also cancel closing. With MustClose only Yes and
                 ' No are offered.
-                dlgResult = MsgBox(GetResValue("SAVE_CHANGES_FMWIZARD_FORMCLOSING_2", "Would you like to save your layout changes?"), MsgBoxStyle.AbortRetryIgnore + MsgBoxStyle.OkCancel + MsgBoxStyle.Question, GetResValue("SAVE_CHANGES_FMWIZARD_FORMCLOSING_2", "Save Changes"))
+                dlgResult = MsgBox(GetResValue("SAVE_CHANGES_FMWIZARD_FORMCLOSING_2", "Would you like to save your layout changes?"), MsgBoxStyle.AbortRetryIgnore + MsgBoxStyle.OkCancel + MsgBoxStyle.Question, GetResValue("SAVE_CHANGES_FMWIZARD_FORMCLOSING_1", "Save Changes"))
             End If
             ' A failed save returns False and keeps the form open. Cancel, or any result other
             ' than Yes or No, also keeps it open.
