@@ -4,12 +4,15 @@ Imports System.ComponentModel
 
 Public Class frmDataTableListSelector
 
+    Private mDescription As String
+
     Public Sub New(ByVal checkBoxes As Boolean, ByVal dt As DataTable, ByVal selectedIndexes As List(Of Integer), ByVal Description As String)
 
         ' This call is required by the Windows Form Designer.
         InitializeComponent()
         ' Construction errors are reported through AppErrorHandler and the form is still created.
         Try
+            mDescription = Description
             Me.Text = Description
             inputString.CheckBoxes = checkBoxes
 
@@ -38,7 +41,9 @@ Public Class frmDataTableListSelector
 
     Private Sub frmDataTableListSelector_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
-            Me.Text = GetResValue("ZENLALIN_DATALISTSELECTFORM_TITLE", "Select Value")
+            If String.IsNullOrEmpty(mDescription) Then
+                Me.Text = GetResValue("ZENLALIN_DATALISTSELECTFORM_TITLE", "Select Value")
+            End If
 
             AddHandler inputString.btnOK.Click, AddressOf btnOK_Click
             AddHandler inputString.btnCancel.Click, AddressOf btnCancel_Click
