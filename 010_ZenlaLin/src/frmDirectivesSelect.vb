@@ -74,8 +74,10 @@ Public Class frmDirectivesSelect
                     _DistributionDirectives = _DistributionDirectives & ParentItem.Name & ";"
                 End If
             Next
-            _DistributionDirectives = _DistributionDirectives.Trim()
-            _DistributionDirectives = _DistributionDirectives.Remove(_DistributionDirectives.Length - 1, 1) 'remove trailing semicolon
+            _DistributionDirectives = If(_DistributionDirectives, "").Trim()
+            If _DistributionDirectives.Length > 0 Then
+                _DistributionDirectives = _DistributionDirectives.Remove(_DistributionDirectives.Length - 1, 1) 'remove trailing semicolon
+            End If
         End If
 
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
