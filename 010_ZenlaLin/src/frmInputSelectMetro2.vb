@@ -106,15 +106,23 @@ Public Class frmInputSelectMetro2
         ' A negative or out-of-range index leaves the grid without a preselected row.
         If _selectedindex >= 0 AndAlso _selectedindex < inputString.dataGrid1.Items.Count Then
             ' ContainerFromIndex returns Nothing for a row that has no generated container yet,
-            ' and then nothing is selected.
+            ' so the row is first scrolled into view to have its container generated.
             Dim row As System.Windows.Controls.DataGridRow = DirectCast(inputString.dataGrid1.ItemContainerGenerator.ContainerFromIndex(_selectedindex), System.Windows.Controls.DataGridRow)
+            If row Is Nothing Then
+                inputString.dataGrid1.ScrollIntoView(inputString.dataGrid1.Items(_selectedindex))
+                inputString.dataGrid1.UpdateLayout()
+                row = DirectCast(inputString.dataGrid1.ItemContainerGenerator.ContainerFromIndex(_selectedindex), System.Windows.Controls.DataGridRow)
+            End If
 
             If row IsNot Nothing Then
                 ' Row 0 is cleared and the target scrolled into view only when the target is not
                 ' the first row.
                 If _selectedindex > 0 Then
-                    DirectCast(inputString.dataGrid1.ItemContainerGenerator.ContainerFromIndex(0), System.Windows.Controls.DataGridRow).IsSelected = False
-                    DirectCast(inputString.dataGrid1.ItemContainerGenerator.ContainerFromIndex(0), System.Windows.Controls.DataGridRow).UpdateLayout()
+                    Dim firstRow As System.Windows.Controls.DataGridRow = DirectCast(inputString.dataGrid1.ItemContainerGenerator.ContainerFromIndex(0), System.Windows.Controls.DataGridRow)
+                    If firstRow IsNot Nothing Then
+                        firstRow.IsSelected = False
+                        firstRow.UpdateLayout()
+                    End If
                     inputString.dataGrid1.ScrollIntoView(inputString.dataGrid1.Items(_selectedindex))
                 End If
                 ' Clearing first makes sure IsSelected actually changes, so the selection change
