@@ -94,30 +94,31 @@ Public Class frmManageDistributionDirectives
     Private Sub ucAdd_Click(ByVal sender As Object, ByVal e As EventArgs)
         Try
 
-            Dim frmGetName As New frmInputString(GetResValue("DIST_INTR_NAME_FRMMANAGEDISTRIBUTIONDIRECTIVES_UCADD_CLICK", "Enter Distribution Instruction Name"), "")
-            frmGetName.ShowDialog()
+            Using frmGetName As New frmInputString(GetResValue("DIST_INTR_NAME_FRMMANAGEDISTRIBUTIONDIRECTIVES_UCADD_CLICK", "Enter Distribution Instruction Name"), "")
+                frmGetName.ShowDialog()
 
 
-            If frmGetName.DialogResult = System.Windows.Forms.DialogResult.OK Then
+                If frmGetName.DialogResult = System.Windows.Forms.DialogResult.OK Then
 
-                Dim newInstruction As String = frmGetName.InputValue
+                    Dim newInstruction As String = frmGetName.InputValue
 
-                'SIR 27 & 25 do not allow to make file names with illegal chars.
-                If Global.Evdavia.NET.ReportingTrees.SupportingFunctions.ContainsIllegalFileNameChars2(newInstruction) = True Then
-                    AppErrorHandler(String.Format(GetResValue("FILE_ILLGL_CHR_FRMMANAGEDISTRIBUTIONDIRECTIVES_UCADD_CLICK", "The filename {0} contains illegal characters"), newInstruction))
-                    Exit Sub
+                    'SIR 27 & 25 do not allow to make file names with illegal chars.
+                    If Global.Evdavia.NET.ReportingTrees.SupportingFunctions.ContainsIllegalFileNameChars2(newInstruction) = True Then
+                        AppErrorHandler(String.Format(GetResValue("FILE_ILLGL_CHR_FRMMANAGEDISTRIBUTIONDIRECTIVES_UCADD_CLICK", "The filename {0} contains illegal characters"), newInstruction))
+                        Exit Sub
+                    End If
+
+
+                    ' Hiding and pumping messages removes the dialog from screen before the
+                    ' configuration UI opens. The form is closed first, so the configuration call
+                    ' still runs after Close.
+                    Me.Hide()
+                    System.Windows.Forms.Application.DoEvents()
+                    Me.Close()
+                    UserConfigurePublishingDirective(GetPublishingDirectivePath() & newInstruction, True)
+
                 End If
-
-
-                ' Hiding and pumping messages removes the dialog from screen before the
-                ' configuration UI opens. The form is closed first, so the configuration call
-                ' still runs after Close.
-                Me.Hide()
-                System.Windows.Forms.Application.DoEvents()
-                Me.Close()
-                UserConfigurePublishingDirective(GetPublishingDirectivePath() & newInstruction, True)
-
-            End If
+            End Using
 
         Catch ex As Exception
             AppErrorHandler(ex.Message)
@@ -145,7 +146,7 @@ Public Class frmManageDistributionDirectives
         Try
             Dim selectedItem As Global.Evdavia.NET.WpfUi.Publishing.DistMeta = ucManageDistDirectives.SelectedDirective
             If Not selectedItem Is Nothing Then
-                If MsgBox(GetResValue("SURE_DLT_DIST_INSTR_FRMMANAGEDISTRIBUTIONDIRECTIVES_UCDELETE_CLICK", "Are you sure you want to delete this Distribution Instruction?"), MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, GetResValue("DLT_DIST_INSTR_FRMMANAGEDISTRIBUTIONDIRECTIVES_UCDELETE_CLICK", "Delete Distribution Instruction")) = MsgBoxResult.Yes Then
+                If MsgBox(GetResValue("SURE_DLT_DIST_INSTR_FRMMANAGEDISTRIBUTIONDIRECTIVES_UCDELETE_CLICK", "Are you sure you want to delete this Distribution Instruction?"), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, GetResValue("DLT_DIST_INSTR_FRMMANAGEDISTRIBUTIONDIRECTIVES_UCDELETE_CLICK", "Delete Distribution Instruction")) = MsgBoxResult.Yes Then
                     Dim pubDirManager As Global.Evdavia.NET.Publishing.PublishingDirectivesManager = New Global.Evdavia.NET.Publishing.PublishingDirectivesManager(GetPublishingDirectivePath())
                     ' The file is deleted first, then references to its name are removed from
                     ' reporting trees and from the workbook, and then the list is rebuilt.
@@ -165,30 +166,31 @@ Public Class frmManageDistributionDirectives
 
             Dim selectedItem As Global.Evdavia.NET.WpfUi.Publishing.DistMeta = ucManageDistDirectives.SelectedDirective
             If selectedItem Is Nothing Then Exit Sub
-            Dim frmGetName As New frmInputString(GetResValue("NEW_INTR_NAME_FRMMANAGEDISTRIBUTIONDIRECTIVES_UCRENAME_CLICK", "Enter new instruction name"), selectedItem.Name)
-            frmGetName.ShowDialog()
+            Using frmGetName As New frmInputString(GetResValue("NEW_INTR_NAME_FRMMANAGEDISTRIBUTIONDIRECTIVES_UCRENAME_CLICK", "Enter new instruction name"), selectedItem.Name)
+                frmGetName.ShowDialog()
 
 
-            If frmGetName.DialogResult = System.Windows.Forms.DialogResult.OK Then
-                If Not selectedItem Is Nothing Then
-                    Dim oldName = selectedItem.Name
+                If frmGetName.DialogResult = System.Windows.Forms.DialogResult.OK Then
+                    If Not selectedItem Is Nothing Then
+                        Dim oldName = selectedItem.Name
 
-                    Dim pubDirManager As Global.Evdavia.NET.Publishing.PublishingDirectivesManager = New Global.Evdavia.NET.Publishing.PublishingDirectivesManager(GetPublishingDirectivePath())
+                        Dim pubDirManager As Global.Evdavia.NET.Publishing.PublishingDirectivesManager = New Global.Evdavia.NET.Publishing.PublishingDirectivesManager(GetPublishingDirectivePath())
 
-                    ' The new name is checked before RenameDirective, so a rejected name leaves
-                    ' the file untouched.
-                    Dim newInstructionName As String = frmGetName.InputValue
-                    'SIR 27 & 25 do not allow to make file names with illegal chars.
-                    If Global.Evdavia.NET.ReportingTrees.SupportingFunctions.ContainsIllegalFileNameChars2(newInstructionName) = True Then
-                        AppErrorHandler(String.Format(GetResValue("FILE_ILLGL_CHR_FRMMANAGEDISTRIBUTIONDIRECTIVES_UCRENAME_CLICK", "The filename {0} contains illegal characters"), newInstructionName))
-                        Exit Sub
+                        ' The new name is checked before RenameDirective, so a rejected name leaves
+                        ' the file untouched.
+                        Dim newInstructionName As String = frmGetName.InputValue
+                        'SIR 27 & 25 do not allow to make file names with illegal chars.
+                        If Global.Evdavia.NET.ReportingTrees.SupportingFunctions.ContainsIllegalFileNameChars2(newInstructionName) = True Then
+                            AppErrorHandler(String.Format(GetResValue("FILE_ILLGL_CHR_FRMMANAGEDISTRIBUTIONDIRECTIVES_UCRENAME_CLICK", "The filename {0} contains illegal characters"), newInstructionName))
+                            Exit Sub
+                        End If
+                        pubDirManager.RenameDirective(selectedItem.Name, newInstructionName)
+
+                        RemoveLinksFromWorkbook(selectedItem.Name)
+                        SetUpucManageDistDirectives()
                     End If
-                    pubDirManager.RenameDirective(selectedItem.Name, newInstructionName)
-
-                    RemoveLinksFromWorkbook(selectedItem.Name)
-                    SetUpucManageDistDirectives()
                 End If
-            End If
+            End Using
 
         Catch ex As Exception
             AppErrorHandler(ex.Message)
