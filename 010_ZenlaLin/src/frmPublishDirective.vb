@@ -256,7 +256,6 @@ Public Class frmPublishDirective
             rangeSel.ReleaseForm()
             rangeSel.Dispose()
             rangeSel = Nothing
-            Me.Visible = True
             ' SelectionMade may arrive off the UI thread, so showing the form runs through Invoke.
             Me.Invoke(New ShowFormThreadSafe(AddressOf ShowForm))
             'We now update the rtwt with an image to represent this.
