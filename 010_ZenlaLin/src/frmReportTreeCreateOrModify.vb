@@ -137,10 +137,12 @@ Public Class frmReportTreeCreateOrModify
         End Get
         Set(value As Boolean)
             mblnOnlyAllowSelect = value
-            radCreateNew.Visible = False
+            radCreateNew.Visible = Not value
             radEditExisting.Visible = True
-            radEditExisting.Checked = True
-            cboReportTrees.Visible = True
+            If value Then
+                radEditExisting.Checked = True
+                cboReportTrees.Visible = True
+            End If
         End Set
     End Property
 End Class
