@@ -164,8 +164,7 @@ Public Class frmTreeConfigWPF
             If Not opts Is Nothing Then
                 sNotExist = ""
                 strOptions = ""
-                ' Starts from the raw e(5) text, so the removals below depend on entries being
-                ' separated by "; ".
+                ' Starts from the raw e(5) text, so the entries that stay keep their spacing.
                 strOptions = e(5)
                 For Each strAddDirective In opts
                     If Not DoesDirectiveExist(strAddDirective) Then
@@ -177,13 +176,7 @@ Public Class frmTreeConfigWPF
                         End If
                         ' Removing "B" from "A; B; C" gives "A; C". Removing "A" from "A; B" gives
                         ' "B".
-                        strOptions = strOptions.Replace(strAddDirective & "; ", "")
-                        strOptions = strOptions.Replace("; " & strAddDirective, "")
-                        ' When the removed directive was the only entry, neither pattern matched,
-                        ' so the bare name is cleared as well.
-                        If strOptions.Trim.Length = strAddDirective.Trim.Length Then
-                            strOptions = strOptions.Replace(strAddDirective, "")
-                        End If
+                        strOptions = String.Join(";", Array.FindAll(strOptions.Split(CChar(";")), Function(s As String) s.Trim <> strAddDirective)).Trim
                     End If
                 Next
                 If sNotExist <> "" Then
