@@ -65,8 +65,7 @@ Public Class frmTreeSelectWPF
         ePublishDirective = 2
     End Enum
     ''' <summary>
-    ''' Load enumerates ExistingItems, so callers should pass an array. An empty array gives an
-    ''' empty list.
+    ''' Load lists ExistingItems. Nothing or an empty array gives an empty list.
     ''' </summary>
     Public Sub New(Optional ByVal SelectExistingCaption As String = "", Optional ByVal ExistingItems() As String = Nothing)
         InitializeComponent()
@@ -99,7 +98,7 @@ Public Class frmTreeSelectWPF
         If _SelectExistingCaption.Length > 0 Then
             reportingTreeSelect.radEditExisting.Content = _SelectExistingCaption
         End If
-        Dim existingItems() As String = _existingItems
+        Dim existingItems() As String = If(_existingItems, New String() {})
 
         Dim cbItems As System.Windows.Controls.ComboBoxItem
 
