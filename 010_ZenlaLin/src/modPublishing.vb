@@ -206,7 +206,9 @@ Public Module modPublishing
                         GetResValue("IGNORE_ERRORS_CONTINUE_MODPUBLISHING_VALIDATEDISTRIBUTIONINSTRUCTIONS", "Would you like to ignore the above errors and continue sending or cancel the entire distribution?"), _
                         False)
                 ' Cancel or closing the dialog returns False and stops the distribution.
-                Return CBool(cResults.ShowDialog() = Windows.Forms.DialogResult.OK)
+                Dim dlgResult As Windows.Forms.DialogResult = cResults.ShowDialog()
+                cResults.Dispose()
+                Return CBool(dlgResult = Windows.Forms.DialogResult.OK)
             End If
         Catch ex As Exception
             Throw
@@ -293,8 +295,8 @@ Public Module modPublishing
                         pdls = New KeyValuePair(Of PublishingDirective, List(Of Object))(pd, New List(Of Object))
                         DirectiveToSheetList.Add(pdls)
                     Else
-                        ' Add the worksheet to the last entry in the DirectiveToSheetList
-                        pdls = DirectiveToSheetList(DirectiveToSheetList.Count - 1)
+                        ' Add the worksheet to the matching entry in the DirectiveToSheetList
+                        pdls = DirectiveToSheetList.Find(Function(entry) entry.Key Is pd)
                     End If
 
                     Dim workSheet As Excel.Worksheet = Nothing
@@ -490,7 +492,7 @@ Public Module modPublishing
                             Application.DoEvents()
                         Loop
 
-                        If (AppDomain.CurrentDomain.GetData("ExecuteReportCancelled") = True) Then
+                        If (AppDomain.CurrentDomain.GetData("PublishingCancelled") = True) Then
                             Exit For
                         End If
                     End If
