@@ -100,14 +100,16 @@ Module modReportingTrees
             Dim TreeName As String = .SelectedTree
             .Dispose()
             If Result = DialogResult.OK Then
-                With New frmSelectReportTreeItems(TreeName)
-                    .ShowDialog()
-                    If .DialogResult = DialogResult.OK Then
-                        Return .UserSelections
-                    Else
-                        Return Nothing
-                    End If
-                End With
+                Using dlg As New frmSelectReportTreeItems(TreeName)
+                    With dlg
+                        .ShowDialog()
+                        If .DialogResult = DialogResult.OK Then
+                            Return .UserSelections
+                        Else
+                            Return Nothing
+                        End If
+                    End With
+                End Using
             End If
         End With
 
@@ -118,14 +120,16 @@ Module modReportingTrees
     ''' </summary>
     Public Function GetUserSelectedReportTreeItems(ByVal Treename As String) As ArrayList
 
-        With New frmSelectReportingTrees(Treename)
-            .ShowDialog()
-            If .DialogResult = DialogResult.OK Then
-                Return .UserSelections
-            Else
-                Return Nothing
-            End If
-        End With
+        Using dlg As New frmSelectReportingTrees(Treename)
+            With dlg
+                .ShowDialog()
+                If .DialogResult = DialogResult.OK Then
+                    Return .UserSelections
+                Else
+                    Return Nothing
+                End If
+            End With
+        End Using
 
     End Function
 
@@ -136,14 +140,16 @@ Module modReportingTrees
     Public Function GetUserSelectedReportTreeUnit(ByVal TreenameOnly As String) As Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity
 
         Dim Unit2Return As Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity = GetReportingTreeManager().GetExistingReportingTree(TreenameOnly)
-        With New frmSelectReportingTreeUnit(Unit2Return)
-            .ShowDialog()
-            If .DialogResult = DialogResult.OK Then
-                Return .SelectedReportTreeUnit
-            Else
-                Return Nothing
-            End If
-        End With
+        Using dlg As New frmSelectReportingTreeUnit(Unit2Return)
+            With dlg
+                .ShowDialog()
+                If .DialogResult = DialogResult.OK Then
+                    Return .SelectedReportTreeUnit
+                Else
+                    Return Nothing
+                End If
+            End With
+        End Using
 
     End Function
 
