@@ -172,6 +172,7 @@ Module modResource
                                 _resourceList.Add(u)
 
                             Next
+                            bSuccess = True
                         End If
                     End If
 
@@ -182,6 +183,7 @@ Module modResource
                         If IsArray(s) Then
                             Dim i As Integer
                             Dim j As Integer
+                            If Not bSuccess Then _resourceList.Clear()
                             For i = LBound(s, 1) To UBound(s, 1)
                                 Dim u As New ResourceItem
                                 For j = LBound(s, 2) To UBound(s, 2)
@@ -197,6 +199,7 @@ Module modResource
                                 _resourceList.Add(u)
 
                             Next
+                            bSuccess = True
                         End If
                     End If
 
@@ -251,6 +254,7 @@ Module modResource
                         _resourceListLocal.Add(u)
 
                     Next
+                    bSuccess = True
                 End If
             End If
 
