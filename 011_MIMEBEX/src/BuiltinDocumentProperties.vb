@@ -15,7 +15,9 @@ Public Class BuiltinDocumentProperties
         mobjOXMLDoc = OXMLDoc
         ' The core part is parsed only once here. Later changes live only in this XDocument until
         ' Save writes it back.
-        mxdocCore = XDocument.Load(New System.IO.StreamReader(mobjOXMLDoc.CoreFilePropertiesPart.GetStream))
+        Using coreReader As New System.IO.StreamReader(mobjOXMLDoc.CoreFilePropertiesPart.GetStream)
+            mxdocCore = XDocument.Load(coreReader)
+        End Using
     End Sub
 
     Friend ReadOnly Property XDoc() As XDocument
@@ -72,6 +74,10 @@ Public Class BuiltinDocumentProperties
         localElementName = Mid(elementTagName, InStr(elementTagName, ":") + 1)
         Dim foundElement As XElement
         foundElement = XDoc.Root.Descendants.Where(Function(x) x.Name.LocalName = localElementName).FirstOrDefault
+        If foundElement Is Nothing Then
+            foundElement = New XElement(XDoc.Root.GetNamespaceOfPrefix(Left(elementTagName, InStr(elementTagName, ":") - 1)).GetName(localElementName))
+            XDoc.Root.Add(foundElement)
+        End If
         foundElement.Value = value
         ' Reads the stored text back, so the property then holds what the element actually
         ' contains.
@@ -81,7 +87,9 @@ Public Class BuiltinDocumentProperties
     Friend Sub Save()
         ' FileMode.Create replaces the part's content with the whole XDocument, not only the
         ' changed elements.
-        XDoc.Save(New System.IO.StreamWriter(mobjOXMLDoc.CoreFilePropertiesPart.GetStream(IO.FileMode.Create, IO.FileAccess.Write)))
+        Using coreWriter As New System.IO.StreamWriter(mobjOXMLDoc.CoreFilePropertiesPart.GetStream(IO.FileMode.Create, IO.FileAccess.Write))
+            XDoc.Save(coreWriter)
+        End Using
     End Sub
 
 End Class
