@@ -125,7 +125,9 @@ Public Class ExcelOpenXML
                 newFileName &= ".xlsx"
         End Select
 
-        Rename(workbookFileName, newFileName)
+        If Not String.Equals(workbookFileName, newFileName, StringComparison.OrdinalIgnoreCase) Then
+            Rename(workbookFileName, newFileName)
+        End If
 
 
         Return newFileName
