@@ -144,7 +144,9 @@ Public Class Worksheet
             If mxdocSheet Is Nothing Then
                 ' The sheet part is parsed on first use and cached. All later reads and writes
                 ' work on this copy until Save writes it back.
-                mxdocSheet = XDocument.Load(New StreamReader(mobjWB.OXMLDocument.WorkbookPart.GetPartById(mstrSheetRelID).GetStream))
+                Using sr As New StreamReader(mobjWB.OXMLDocument.WorkbookPart.GetPartById(mstrSheetRelID).GetStream)
+                    mxdocSheet = XDocument.Load(sr)
+                End Using
 
             End If
             Return mxdocSheet
@@ -232,7 +234,7 @@ Public Class Worksheet
                             Select(Function(node) New With {.node = node, .iCellNr = GetIntFromColumnName(GetAlphaPart(node.Attribute(nm_CellAttribute).Value))}).
                             Where(Function(e) e.node.Attribute(nm_CellAttribute).Value = strCellID).FirstOrDefault
         If Not xValCell Is Nothing Then
-            objVal = xValCell.node.Value
+            objVal = If(xValCell.node.Element(ns.GetName("v")) IsNot Nothing, xValCell.node.Element(ns.GetName("v")).Value, xValCell.node.Value)
             ' t="s" means the cell value is a zero-based index into the shared string table. A
             ' value of "2" picks the third si element, and that index must lie within the table.
             ' Other t values (b, str, inlineStr) return the node's text as read, so booleans come
@@ -248,7 +250,7 @@ Public Class Worksheet
                 If CDbl(xValCell.node.Attribute(nm_CellStyleAttr).Value) = mobjWB.DateNumFmtId Then
                     ' The stored number is an OLE Automation serial, and its fractional part is
                     ' the time of day.
-                    objVal = Date.FromOADate(CDbl(objVal))
+                    objVal = Date.FromOADate(Convert.ToDouble(objVal, System.Globalization.CultureInfo.InvariantCulture))
                 End If
             End If
         End If
@@ -369,7 +371,7 @@ Public Class Worksheet
             Case TypeCode.DateTime
                 Dim ndte As Date = CDate(val)
                 Dim odte As Double = ndte.ToOADate
-                val = odte.ToString
+                val = odte.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 cellTextValue = New XElement(nm_Cell)
                 cellTextValue.Add(New XAttribute(nm_CellName, GetColumnNameFromInt(colIndex) & rowNum))  'add r attribute to row
 
@@ -386,7 +388,7 @@ Public Class Worksheet
                 cellTextValue.Add(New XAttribute(nm_CellName, GetColumnNameFromInt(colIndex) & rowNum))  'add r attribute to row
 
                 cellTextValue.Add(New XAttribute(nm_XMLAttribute, ns))
-                cellTextValue.Add(New XElement(nm_CellValue, val.ToString))
+                cellTextValue.Add(New XElement(nm_CellValue, Convert.ToString(val, System.Globalization.CultureInfo.InvariantCulture)))
                 readyCell = cellTextValue
         End Select
         Return readyCell
@@ -517,6 +519,7 @@ Public Class Worksheet
             End If
             xValCell.node.Remove()
         End If
+        If value Is Nothing Then Return
 
         Dim xValue As XElement = GetCorrectXLColumnElement(value, colNr, rowNr)
         If strStyleAttr IsNot Nothing Then
