@@ -118,7 +118,7 @@ Friend Function ReplaceParameterVariablesWithValues(ByVal text As String) As Str
 	' "@@PARAMETERVALUE:Year@@" into "10". String.Replace matches the name
 	' case-sensitively.
 	For Each prm As Parameter In Parameters
-		retVal = retVal.Replace("@@PARAMETERVALUE:" & prm.Name & "@@", If(prm.Values.Count = 0, "", prm.Values(0)))
+		retVal = retVal.Replace("@@PARAMETERVALUE:" & prm.Name & "@@", If(prm.Values.Count = 0, "", System.Security.SecurityElement.Escape(prm.Values(0))))
 	Next
 
 	Return retVal
