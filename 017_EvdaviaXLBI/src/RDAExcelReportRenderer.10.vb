@@ -118,7 +118,7 @@ Partial Public Class RDAExcelReportRenderer
         If String.IsNullOrEmpty(mobjReportDef.DefaultMeasureColsNumberFormat) Then
             ' Positives are padded to line up with negatives, negatives are red in parentheses,
             ' and zeros show as " - ".
-            objDataBlockStyle.Format = "#,##0.00_);[Red](#,##0.00); "" - ""_);_)"
+            objDataBlockStyle.Format = "#,##0.00_);[Red](#,##0.00); "" - ""_);@_)"
         Else
             objDataBlockStyle.Format = mobjReportDef.DefaultMeasureColsNumberFormat
         End If
