@@ -124,9 +124,9 @@ Partial Public Class RDAExcelReportRenderer
                             Dim strAccountAttributeName As String = lstParams(1)
                             Dim strParamValue As String = GetParamValue(strParamName)
                             ' The row falls back to the account attribute only when it is a detail
-                            ' row and the param value is Nothing. An empty-string param value
-                            ' still counts as set, so it resolves to the param cell.
-                            If Not blnCurrentRowIsDetailRow OrElse strParamValue IsNot Nothing OrElse Not String.IsNullOrEmpty(strParamValue) Then
+                            ' row and the param value is Nothing or an empty string. Any other
+                            ' param value resolves to the param cell.
+                            If Not blnCurrentRowIsDetailRow OrElse Not String.IsNullOrEmpty(strParamValue) Then
                                 'resolve to param ref
                                 Dim strParamR1C1 As String = GetParamR1C1(strParamName)
                                 sb.Append(strParamR1C1)
