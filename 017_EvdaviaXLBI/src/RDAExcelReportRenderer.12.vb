@@ -127,13 +127,9 @@ Partial Public Class RDAExcelReportRenderer
 
                 End If
 
-                If .Hidden Then
-                    mobjSheetTarget.Columns(.ColumnNumber).ColumnWidth = 0
-                End If
-
                 ' A width of -1 only sets 12 on columns at or right of the first measure column.
                 ' Other columns keep their current width.
-                If .Width = 0 Then
+                If .Hidden Or .Width = 0 Then
                     mobjSheetTarget.Columns(.ColumnNumber).ColumnWidth = 0
                 ElseIf .Width > 0 Then
                     mobjSheetTarget.Columns(.ColumnNumber).ColumnWidth = .Width
