@@ -31,7 +31,7 @@ Partial Public Class RDAExcelReportRenderer
 
         'begin to populate the report
         '----------------------------
-        Dim lngPivotTableBaseRow As Long = UsedRows + 8 + 2
+        Dim lngPivotTableBaseRow As Long
 
         Dim lngLastUsedRow As Long
 
@@ -62,6 +62,7 @@ Partial Public Class RDAExcelReportRenderer
         PageFieldRow = lngInitialHeadingRow
         HeadingRow += intCount
         DataStartRow += intCount
+        lngPivotTableBaseRow = UsedRows + 8 + 2
 
         'write the page field caption
         mobjSheetTarget.Cells(lngInitialHeadingRow + 1, mobjRenderCols.FirstVisibleColumn.ColumnNumber + 1).Value = mobjReportDef.PageField.Name()
@@ -151,6 +152,7 @@ Partial Public Class RDAExcelReportRenderer
             DataStartRow += lngStartRow
             ColumnValuesStartRow += lngStartRow
             HorizontalGroupByColumnValuesRow += lngStartRow
+            lngInitialHeadingRow += lngStartRow
         End If
 
 
