@@ -62,7 +62,7 @@ Partial Public Class RDAExcelReportRenderer
                                     If CType(col.NativeColumnSetColumn, CalcColumn).CustomDefaultNumberFormat Like "*%*" Then
                                         Dim fxCalc As String = col.ValueCalc
                                         Dim nf As String = col.CustomNumberFormat
-                                        fxCalc = "IFERROR(" & fxCalc & ", 0)"
+                                        fxCalc = "IFERROR(" & If(Left(fxCalc, 1) = "=", Mid(fxCalc, 2), fxCalc) & ", 0)"
                                         For Each c2 As RDARenderColumn In mobjRenderCols.ColumnList
                                             If c2 Is col Then
                                             ElseIf c2.NativeColumnSetColumn Is Nothing Then
@@ -74,7 +74,7 @@ Partial Public Class RDAExcelReportRenderer
                                                 fxCalc = fxCalc.Replace(c2.NativeColumnSetColumn.Name & col.GroupSuffix, "RC" & c2.ColumnNumber)
                                             End If
                                         Next
-                                        fxCalc = IIf(Left(col.ValueCalc, 1) <> "=", "=", "") & fxCalc
+                                        fxCalc = "=" & fxCalc
                                         ' Written on the group's start row, the same row as the
                                         ' subtotals its references point at.
                                         Dim xlCell As String = modExcel.GetXLCol(col.ColumnNumber) & objCurrentInnerRGC.StartRow
