@@ -112,6 +112,12 @@ Partial Public Class RDAExcelReportRenderer
                                         Exit For
                                     End If
                                 Next
+                                For Each addedRow As RowSetRowBase In listAddToGroupOrder
+                                    If addedRow.ID = (CType(rowObj, RowSetRowBase)).ID Then
+                                        addToGroup = True
+                                        Exit For
+                                    End If
+                                Next
                                 If addToGroup = False Then
                                     listAddToGroupOrder.Add(CType(rowObj, RowSetRowBase))
                                     changedGroupBy = False
@@ -283,10 +289,13 @@ Partial Public Class RDAExcelReportRenderer
         ' Each step appends a line of the form "MethodName -> elapsed", with the elapsed time
         ' written after the step finishes.
         mstrSteps &= vbNewLine & x.Method.Name & " -> "
-        x.Invoke()
-        If turnOffScreenUpdate Then
-            mobjWB.Application.ScreenUpdating = appval
-        End If
+        Try
+            x.Invoke()
+        Finally
+            If turnOffScreenUpdate Then
+                mobjWB.Application.ScreenUpdating = appval
+            End If
+        End Try
         sw.Stop()
         ' Ticks add up over all steps run by this renderer.
         mlngTotalTicks += sw.Elapsed.Ticks
