@@ -642,10 +642,13 @@ Public Class Launcher
     ''' <remarks></remarks>
     Public Function LaunchSecurityManager(ByVal BypassSecurityAdmiPassword As Boolean, ByVal AllowAddUsers As Boolean, ByVal AllowChangePasswords As Boolean, ByVal AppCode As String) As Integer
         ' AppCode is swapped in for this one call, and the -APP switch reads it. It is put
-        ' back to "BICORE" only when the inner call returns normally.
+        ' back to "BICORE" when the inner call returns or throws.
         Me.AppCode = AppCode
-        LaunchSecurityManager = LaunchSecurityManager(BypassSecurityAdmiPassword, AllowAddUsers, AllowChangePasswords)
-        Me.AppCode = "BICORE"
+        Try
+            LaunchSecurityManager = LaunchSecurityManager(BypassSecurityAdmiPassword, AllowAddUsers, AllowChangePasswords)
+        Finally
+            Me.AppCode = "BICORE"
+        End Try
     End Function
 
     ''' <summary>
@@ -744,7 +747,7 @@ Public Class Launcher
     ''' <remarks></remarks>
     Public Function LaunchSecurityManager(ByVal BypassSecurityAdmiPassword As Boolean, ByVal AllowAddUsers As Boolean) As Integer
 
-        LaunchSecurityManager(BypassSecurityAdmiPassword, AllowAddUsers, False)
+        Return LaunchSecurityManager(BypassSecurityAdmiPassword, AllowAddUsers, False)
 
     End Function
 
@@ -835,9 +838,8 @@ Public Class Launcher
 
         Assertions.RequestAssertions(_ConnectionString(), RequestID)
 
-        ' The fourth positional argument is ShowCommand, so this launch always shows the
-        ' command in an input box first.
-        Return ShellBIModule("-RQ" & RequestID.ToString, False, True, True)
+        ' No ShowCommand is passed, so the command is shown only in shell debug mode.
+        Return ShellBIModule("-RQ" & RequestID.ToString, False, True)
 
     End Function
 
