@@ -146,7 +146,7 @@ Public Class fmMain
                     GC.Collect()
                     Call RefreshExcelProcesses(False)
                 Catch ex As Exception
-                    'Do nothing.
+                    Call HandleError(ex.Message)
                 End Try
             End If
         End If
