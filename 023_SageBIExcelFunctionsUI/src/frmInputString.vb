@@ -51,9 +51,9 @@ Partial Friend Class frmInputString
         End If
 
         ' Example: a 100-character trees path plus a 170-character name gives 270, over 260, so it
-        ' is rejected. A path of more than 248 characters is rejected whatever the name. The
+        ' is rejected. A path of 248 characters or more is rejected whatever the name. The
         ' untrimmed text length is counted.
-        If (mobjController.ReportingTreesPath.Length + inputString.txtInput.Text.Length > 260) Or mobjController.ReportingTreesPath.Length > 248 Then
+        If (mobjController.ReportingTreesPath.Length + inputString.txtInput.Text.Length >= 260) Or mobjController.ReportingTreesPath.Length >= 248 Then
             AppInfoMessage(GetResValue("THE_SPECIFIED_PATH_FRMINPUTSTRING_BTNOK_CLICK", "The specified path, file name or both are too long. The fully qualified file name must be less than 260 characters, and the directory name must be less than 248 characters."), GetResValue("FILE_NAME_TOO_LONG_FRMINPUTSTRING_BTNOK_CLICK", "File Name too long"))
             Exit Sub
         End If
