@@ -33,7 +33,7 @@ Friend Class frmTreeConfigWPF
         ' "North.TRE" is left whole.
         Dim strFName As String = modReportingManagement.GetFileNameFromPath(TreeFileName).Replace(".tre", "")
 
-        ' Load later replaces the whole caption with the resource text.
+        ' Load later rebuilds the caption from the resource text and the tree file name.
         Me.Text = Me.Text & " - " & strFName
 
         mstrTreeFileName = TreeFileName
@@ -56,7 +56,7 @@ Friend Class frmTreeConfigWPF
 
     Private Sub frmTreeConfigWPF_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        Me.Text = modLangResource.GetResValue("EDIT_REPORTING_TREE_FRMTREECONFIGWPF_LOAD", "Edit Reporting Tree")
+        Me.Text = modLangResource.GetResValue("EDIT_REPORTING_TREE_FRMTREECONFIGWPF_LOAD", "Edit Reporting Tree") & " - " & modReportingManagement.GetFileNameFromPath(mstrTreeFileName).Replace(".tre", "")
 
 
         Me.BringFormToFront()
@@ -320,14 +320,10 @@ Friend Class frmTreeConfigWPF
                         Else
                             strInfoMsg = strInfoMsg & vbNewLine & "- " & strCurDirective
                         End If
-                        ' The "; "-joined text loses the entry from either side. For example,
+                        ' The "; "-joined text loses the whole matching entry. For example,
                         ' removing "B" from "A; B; C" gives "A; C". When only the entry itself
                         ' remains, it is cleared to "".
-                        curList = curList.Replace(strCurDirective & "; ", "")
-                        curList = curList.Replace("; " & strCurDirective, "")
-                        If curList.Trim.Length = strCurDirective.Trim.Length Then
-                            curList = curList.Replace(strCurDirective, "")
-                        End If
+                        curList = RemoveDirectiveFromList(curList, strCurDirective)
 
                     End If
 
@@ -350,6 +346,7 @@ Friend Class frmTreeConfigWPF
             If frmIC.ShowDialog = Windows.Forms.DialogResult.OK Then
                 Me.mucReportingTree.UpdateDistributionListCell(CType(e(6), Integer), frmIC.GetDirectivesToUse)
             End If
+            frmIC.Dispose()
 
 
         Else
@@ -360,6 +357,22 @@ Friend Class frmTreeConfigWPF
 
     End Sub
 
+    Private Function RemoveDirectiveFromList(ByVal List As String, ByVal Directive As String) As String
+
+        Dim strResult As String = ""
+        For Each strEntry As String In List.Split(";"c)
+            If strEntry.Trim <> "" AndAlso strEntry.Trim <> Directive.Trim Then
+                If strResult = "" Then
+                    strResult = strEntry.Trim
+                Else
+                    strResult = strResult & "; " & strEntry.Trim
+                End If
+            End If
+        Next
+        Return strResult
+
+    End Function
+
     Private Sub frmTreeConfigWPF_HelpRequested(ByVal sender As Object, ByVal hlpevent As System.Windows.Forms.HelpEventArgs) Handles Me.HelpRequested
 
         'Launch help
@@ -368,8 +381,8 @@ Friend Class frmTreeConfigWPF
     End Sub
 
     ''' <summary>
-    ''' Prompts unless Save or Close set the flag. Yes saves, and a save error is reported but the
-    ''' form still closes. No discards. Cancel or dismissing the box keeps the form open.
+    ''' Prompts unless Save or Close set the flag. Yes saves, and a save error is reported and the
+    ''' form stays open. No discards. Cancel or dismissing the box keeps the form open.
     ''' </summary>
     Private Sub frmTreeConfigWPF_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
@@ -392,6 +405,7 @@ Friend Class frmTreeConfigWPF
                         Me.mucReportingTree.SaveTree()
                     Catch ex As Exception
                         AppErrorHandler(ex.Message)
+                        blnClose = False
                     End Try
 
 
