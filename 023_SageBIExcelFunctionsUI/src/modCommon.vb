@@ -32,7 +32,11 @@ Module modCommon
         Return New Drawing.Font(font.FontFamily, CSng(font.Size - 0.5), FontStyle.Regular, GraphicsUnit.Point)
     End Function
     Public Sub ucErrorHandler(ByVal message As String)
-        System.IO.File.AppendAllText("c:\debug_rtui.txt", message & vbNewLine)
+        Try
+            System.IO.File.AppendAllText("c:\debug_rtui.txt", message & vbNewLine)
+        Catch ex As IOException
+        Catch ex As UnauthorizedAccessException
+        End Try
         MessageBox.Show(message, GetResValue("WINUIREPTREE_ERRMSG_UNEXPECTEDERR", "An unexpected error has occurred"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
     End Sub
     ''' <summary>
