@@ -425,7 +425,7 @@ Module modReportingManagement
         For i As Long = 0 To ObjectList.Count - 1
 
             'remove the path from the file list
-            ObjectList(i) = ObjectList(i).Replace(NewObLocation, "")
+            If NewObLocation <> "" Then ObjectList(i) = ObjectList(i).Replace(NewObLocation, "")
         Next
 
         'get a user selection for existing or new object
@@ -467,12 +467,12 @@ Module modReportingManagement
             If rptTreeEnt.DistributionDirective.ToLower.Contains(dirtveName.ToLower) Then
 
                 ' Escape makes dots and other pattern characters in the name match literally.
-                If Text.RegularExpressions.Regex.IsMatch(rptTreeEnt.DistributionDirective, "; " & Text.RegularExpressions.Regex.Escape(dirtveName), Text.RegularExpressions.RegexOptions.IgnoreCase) Then
-                    rptTreeEnt.DistributionDirective = Text.RegularExpressions.Regex.Replace(rptTreeEnt.DistributionDirective, "; " & Text.RegularExpressions.Regex.Escape(dirtveName), "", Text.RegularExpressions.RegexOptions.IgnoreCase).Trim
-                ElseIf Text.RegularExpressions.Regex.IsMatch(rptTreeEnt.DistributionDirective, Text.RegularExpressions.Regex.Escape(dirtveName) & ";", Text.RegularExpressions.RegexOptions.IgnoreCase) Then
-                    rptTreeEnt.DistributionDirective = Text.RegularExpressions.Regex.Replace(rptTreeEnt.DistributionDirective, Text.RegularExpressions.Regex.Escape(dirtveName) & ";", "", Text.RegularExpressions.RegexOptions.IgnoreCase).Trim
+                If Text.RegularExpressions.Regex.IsMatch(rptTreeEnt.DistributionDirective, "; " & Text.RegularExpressions.Regex.Escape(dirtveName) & "(?=\s*(;|$))", Text.RegularExpressions.RegexOptions.IgnoreCase) Then
+                    rptTreeEnt.DistributionDirective = Text.RegularExpressions.Regex.Replace(rptTreeEnt.DistributionDirective, "; " & Text.RegularExpressions.Regex.Escape(dirtveName) & "(?=\s*(;|$))", "", Text.RegularExpressions.RegexOptions.IgnoreCase).Trim
+                ElseIf Text.RegularExpressions.Regex.IsMatch(rptTreeEnt.DistributionDirective, "(?<=(^|;)\s*)" & Text.RegularExpressions.Regex.Escape(dirtveName) & ";", Text.RegularExpressions.RegexOptions.IgnoreCase) Then
+                    rptTreeEnt.DistributionDirective = Text.RegularExpressions.Regex.Replace(rptTreeEnt.DistributionDirective, "(?<=(^|;)\s*)" & Text.RegularExpressions.Regex.Escape(dirtveName) & ";", "", Text.RegularExpressions.RegexOptions.IgnoreCase).Trim
                 Else
-                    rptTreeEnt.DistributionDirective = Text.RegularExpressions.Regex.Replace(rptTreeEnt.DistributionDirective, Text.RegularExpressions.Regex.Escape(dirtveName), "", Text.RegularExpressions.RegexOptions.IgnoreCase).Trim
+                    rptTreeEnt.DistributionDirective = Text.RegularExpressions.Regex.Replace(rptTreeEnt.DistributionDirective, "(?<=(^|;)\s*)" & Text.RegularExpressions.Regex.Escape(dirtveName) & "(?=\s*(;|$))", "", Text.RegularExpressions.RegexOptions.IgnoreCase).Trim
 
                 End If
             End If
