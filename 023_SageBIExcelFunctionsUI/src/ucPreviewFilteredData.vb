@@ -92,9 +92,9 @@ Friend Class ucPreviewFilteredData
 
             grdPreview.DataSource = bind
 
-            grdPreview.Columns(0).HeaderText = GetResValue("WINUIREPTREE_PREVIEW_ACCOUNTNUMBER", "Company")
-            grdPreview.Columns(1).HeaderText = GetResValue("WINUIREPTREE_PREVIEW_ACCOUNTDESC", "Account Number")
-            grdPreview.Columns(2).HeaderText = GetResValue("WINUIREPTREE_PREVIEW_COMPANY", "Account Description")
+            grdPreview.Columns(0).HeaderText = GetResValue("WINUIREPTREE_PREVIEW_COMPANY", "Company")
+            grdPreview.Columns(1).HeaderText = GetResValue("WINUIREPTREE_PREVIEW_ACCOUNTNUMBER", "Account Number")
+            grdPreview.Columns(2).HeaderText = GetResValue("WINUIREPTREE_PREVIEW_ACCOUNTDESC", "Account Description")
         Else
             Entity.SimpleFilterValue = Entity.CompanyCode
 
@@ -166,7 +166,7 @@ Friend Class ucPreviewFilteredData
                     ' the grid autosizes.
                     col.AutoSizeMode = DataGridViewAutoSizeColumnMode.AllCells
                     col.Resizable = DataGridViewTriState.True
-                Case GetResValue("WINUIREPTREE_PREVIEW_COMPANY", "CompanyName")
+                Case GetResValue("WINUIREPTREE_PREVIEW_COMPANY", "Company")
                     col.Width = TotalAvailableWidth * 0.32
                 Case Else
                     col.Width = RequiredWidth
