@@ -75,10 +75,12 @@ Public Class WorkbookPublisher
 
         workSheet.Application.Calculation = xlCalculationManual
 
+        Dim theWB As Object = Nothing
+
         Try
             workSheet.Copy()
 
-            Dim theWB = workSheet.Application.ActiveWorkBook
+            theWB = workSheet.Application.ActiveWorkBook
 
             Dim FileName As String = Path.GetTempPath() + Guid.NewGuid().ToString() + ".pdf"
 
@@ -97,7 +99,13 @@ Public Class WorkbookPublisher
             File.Delete(FileName)
             Return memoryStream.ToArray()
         Catch ex As Exception
-
+            If theWB IsNot Nothing Then
+                Try
+                    theWB.Saved = True
+                    theWB.Close(SaveChanges:=False)
+                Catch
+                End Try
+            End If
             Throw
         Finally
             workSheet.Application.Calculation = originalWorkBookCalculation
@@ -158,7 +166,7 @@ Public Class WorkbookPublisher
                 Next
             End If
 
-            Dim FileName As String = Path.GetTempPath() + Guid.NewGuid().ToString() + ".xls"
+            Dim FileName As String = Path.GetTempPath() + Guid.NewGuid().ToString() + If(fileFormat = xlOpenXMLWorkbook, ".xlsx", If(fileFormat = xlWebArchive, ".mht", ".xls"))
 
             ' Alerts are off so SaveAs does not stop on a prompt.
             wb.Application.DisplayAlerts = False
@@ -177,6 +185,7 @@ Public Class WorkbookPublisher
         Catch ex As Exception
             Throw ex
         Finally
+            firstWorkSheet.Application.DisplayAlerts = originalDisplayAlerts
             firstWorkSheet.Application.Calculation = originalWorkBookCalculation
         End Try
     End Function
