@@ -29,7 +29,7 @@ Public Class frmRangeSelector
         Set(ByVal value As Boolean)
             Dim oExtender As Object
             mblnLocked = value
-            oExtender.Locked = mblnLocked
+            If oExtender IsNot Nothing Then oExtender.Locked = mblnLocked
         End Set
     End Property
 
@@ -142,12 +142,13 @@ Public Class frmRangeSelector
             mstrRangeAddressFriendly = modExcelProcs.GetTypedRangeAddress(Target, meRangeSelectType, mblnDisplayFriendlyNames)
 
             If mstrSheetName > "" Then
-                mblnContainsSpaces = (InStr(mstrSheetName, " ") > 0)
+                mblnContainsSpaces = (mstrSheetName Like "*[!A-Za-z0-9_]*")
 
-                ' Only a space triggers quoting. For example, "My Sheet" and A1 become 'My
+                ' Any character other than a letter, digit or underscore triggers quoting, with
+                ' apostrophes doubled. For example, "My Sheet" and A1 become 'My
                 ' Sheet'!A1, while "Data" and A1 become Data!A1.
-                mstrRangeAddress = IIf(mblnContainsSpaces, "'" & mstrSheetName & "'", mstrSheetName) & "!" & mstrRangeAddress
-                mstrRangeAddressFriendly = IIf(mblnContainsSpaces, "'" & mstrSheetName & "'", mstrSheetName) & "!" & mstrRangeAddressFriendly
+                mstrRangeAddress = IIf(mblnContainsSpaces, "'" & Replace(mstrSheetName, "'", "''") & "'", mstrSheetName) & "!" & mstrRangeAddress
+                mstrRangeAddressFriendly = IIf(mblnContainsSpaces, "'" & Replace(mstrSheetName, "'", "''") & "'", mstrSheetName) & "!" & mstrRangeAddressFriendly
             End If
 
             ' Tag is set before Text because changing Text raises TextChanged and then Changed.
