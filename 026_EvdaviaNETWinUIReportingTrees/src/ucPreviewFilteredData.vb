@@ -74,9 +74,9 @@ Public Class ucPreviewFilteredData
         ' translations.
         grdPreview.Rows.Clear()
         grdPreview.Columns.Clear()
-        grdPreview.Columns.Add(_info.ColumnToSimpleFilterForValue, GetResValue("WINUIREPTREE_PREVIEW_ACCOUNTNUMBER", "Company")) '"Company")
-        grdPreview.Columns.Add(_info.ColumnToApplyMatchRuleTo, GetResValue("WINUIREPTREE_PREVIEW_ACCOUNTDESC", "Account Number")) '"Account Number")
-        grdPreview.Columns.Add(_info.ColumnToDescribeAccount, GetResValue("WINUIREPTREE_PREVIEW_COMPANY", "Account Description")) '"Account Description")
+        grdPreview.Columns.Add(_info.ColumnToSimpleFilterForValue, GetResValue("WINUIREPTREE_PREVIEW_COMPANY", "Company")) '"Company")
+        grdPreview.Columns.Add(_info.ColumnToApplyMatchRuleTo, GetResValue("WINUIREPTREE_PREVIEW_ACCOUNTNUMBER", "Account Number")) '"Account Number")
+        grdPreview.Columns.Add(_info.ColumnToDescribeAccount, GetResValue("WINUIREPTREE_PREVIEW_ACCOUNTDESC", "Account Description")) '"Account Description")
         If Entity IsNot Nothing Then
 
 
