@@ -53,12 +53,12 @@ Public Class CCountry
         Get
             If mobjCurrency Is Nothing Then
                 Dim objCurrnecy As New CSAASCountryCurrency
-                mobjCurrency = New CSAASCurrencyMaster
                 Dim objFilter As CDataEntityFilter
                 objFilter = objCurrnecy.GetNewFilter
                 objFilter.AddExpression(Nothing, New CDataEntityProperty("FKCountryID"), New CDEExprOperator(CDEExprOperator.Types.equal), ID)
                 ' As with SiteCurrency, only the first country currency row counts.
                 objCurrnecy = CType(objCurrnecy.GetListOf(objFilter)(0), CSAASCountryCurrency)
+                mobjCurrency = New CSAASCurrencyMaster
                 mobjCurrency.GetByID(objCurrnecy.FKCurrencyMasterID)
             End If
             Return mobjCurrency
