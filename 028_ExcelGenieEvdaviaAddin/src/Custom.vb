@@ -514,6 +514,7 @@ Partial Public Class Custom
         Dim COLTOUSE As Long
         Dim ExcelGenieAccountCategoriesSheet As Object
         Dim UnmappedMsg As String = ""
+        Dim frmMAPI As frmMAPDATA = Nothing
 
         Dim oldCulture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
         Try
@@ -642,7 +643,6 @@ Partial Public Class Custom
             ' Translated texts must keep {0} and contain no other braces, or String.Format throws.
             UnmappedMsg = String.Format(UnmappedMsg, NewColumnMappedName)
 
-            Dim frmMAPI As frmMAPDATA
             ' The two branches differ only in resource keys (the suffix 2), so their translations
             ' can differ while the default texts are the same.
             If UseCustomisedLabels Then
@@ -827,6 +827,10 @@ Partial Public Class Custom
             ' Culture is restored on every path, including the cancel return.
             Thread.CurrentThread.CurrentCulture = oldCulture
             ExcelGenieAccountCategoriesSheet = Nothing
+            If frmMAPI IsNot Nothing Then
+                frmMAPI.Dispose()
+                frmMAPI = Nothing
+            End If
         End Try
 
     End Function
