@@ -391,7 +391,7 @@ Public Class frmMAPDATA
     Private Sub ShowMappingToolHelp()
         Dim strHelpFile As String
         strHelpFile = mstrHelpFilePath + "\evdavia.chm"
-        ' If evdavia.chm is not in mstrHelpFilePath, an exception is thrown instead of showing
+        ' If evdavia.chm is not in mstrHelpFilePath, a message is shown instead of showing
         ' help.
         If IO.File.Exists(strHelpFile) Then
             Dim helpTopic As String
@@ -409,7 +409,7 @@ Public Class frmMAPDATA
 
             Help.ShowHelp(Me, strHelpFile, HelpNavigator.Topic, helpTopic)
         Else
-            Throw New Exception(String.Format(LangResource.GetResValue("EXCELGENIEEVDAVIAADDIN_FRMMAPDATA_HELP_FILE_NOT_EXISTS", "The help file {0} does not exist."), strHelpFile))
+            MessageBox.Show(String.Format(LangResource.GetResValue("EXCELGENIEEVDAVIAADDIN_FRMMAPDATA_HELP_FILE_NOT_EXISTS", "The help file {0} does not exist."), strHelpFile), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
     End Sub
 
