@@ -60,7 +60,7 @@ Friend Class AccNrFullOrPartial
     End If
 
     ' There is no match when the first character is not an account character.
-    If mintTokenEnd = -1 Then
+    If mintTokenEnd < mintTokenStart Then
       instanceifmatch = Nothing
       toadvancebyiffound = 0
       Return False
