@@ -42,14 +42,16 @@ Friend Class AccSetDetailCell
         MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, _
             dataGridViewCellStyle)
 
-        ' The flag lives on the control, so the handler is attached only once per control
-        ' instance. Adding it each time editing starts would raise Browse several times for a
-        ' single click.
+        ' The control is shared by the cells of the column, so the handler of the cell that
+        ' edited last is removed before this cell's handler is attached. Adding it each time
+        ' editing starts without removing would raise Browse several times for a single click.
         Dim ctl As AccSetDetailControl = CType(DataGridView.EditingControl(), AccSetDetailControl)
-        If ctl.BrowseHandlerSet = False Then
-            AddHandler ctl.Browse, AddressOf HandleAccSetDetailControlBrowse
-            ctl.BrowseHandlerSet = True
+        If ctl.BrowseCell IsNot Nothing Then
+            RemoveHandler ctl.Browse, AddressOf ctl.BrowseCell.HandleAccSetDetailControlBrowse
         End If
+        AddHandler ctl.Browse, AddressOf HandleAccSetDetailControlBrowse
+        ctl.BrowseCell = Me
+        ctl.BrowseHandlerSet = True
         ' An empty cell opens the editor with the default new-row value, an empty string.
         If Value Is Nothing Then
             ctl.Value = CStr(DefaultNewRowValue)
@@ -92,7 +94,9 @@ Friend Class AccSetDetailCell
     ''' </summary>
     Protected Overrides Function SetValue(ByVal rowIndex As Integer, ByVal value As Object) As Boolean
         If DataGridView IsNot Nothing Then
-            If DataGridView.EditingControl IsNot Nothing Then
+            If DataGridView.EditingControl IsNot Nothing AndAlso _
+                DataGridView.CurrentCellAddress.X = ColumnIndex AndAlso _
+                DataGridView.CurrentCellAddress.Y = rowIndex Then
                 Dim ctl As AccSetDetailControl = CType(DataGridView.EditingControl, AccSetDetailControl)
                 ctl.Value = CStr(value)
             End If
@@ -113,6 +117,7 @@ Friend Class AccSetDetailControl
     Private valueIsChanged As Boolean = False
     Private rowIndexNum As Integer
     Private mblnBrowseHandlerSet As Boolean
+    Friend BrowseCell As AccSetDetailCell
 
     Public Sub New()
 
@@ -141,7 +146,7 @@ Friend Class AccSetDetailControl
         mbtnBrowse.Width = Me.Width - mtxtText.Width
         mbtnBrowse.Left = mtxtText.Width
         mbtnBrowse.Image = My.Resources.IMG_GLACCOUNTSET_GLLINKITEM_BROWSE
-        mtxtText.Anchor = CType(AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
+        mbtnBrowse.Anchor = CType(AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
     End Sub
 
     Private WithEvents mtxtText As System.Windows.Forms.TextBox
