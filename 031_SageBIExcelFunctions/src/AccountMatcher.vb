@@ -393,13 +393,13 @@ Friend Class AccountMatcher
         'Replace each letter with its case insensitive ascii code
         For Each chh In _caseinsensitivealphabetrankhash.Keys
             fromPatternA = fromPatternA.Replace(chh.ToString, _
-                        If(_caseinsensitivealphabetrankhash(chh) < 10, "0", "") &
+                        "0" &
                         _asciicharscaseinsensitivehash(chh).ToString)
             toPatternA = toPatternA.Replace(chh.ToString, _
-                        If(_caseinsensitivealphabetrankhash(chh) < 10, "0", "") &
+                        "0" &
                         _asciicharscaseinsensitivehash(chh).ToString)
             fromcheck = fromcheck.Replace(chh.ToString, _
-                        If(_caseinsensitivealphabetrankhash(chh) < 10, "0", "") &
+                        "0" &
                         _asciicharscaseinsensitivehash(chh).ToString)
         Next chh
 
