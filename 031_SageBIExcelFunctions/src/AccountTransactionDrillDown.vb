@@ -166,8 +166,8 @@ Public Class AccountTransactionDrillDownViaIntelligence
 
         Catch ex As Exception
             ' Every failure, including the no-data error, leaves as a DrillDownException. The
-            ' wrapper takes ex's inner exception, not ex itself.
-            Throw New DrillDownException(ex.Message, ex.InnerException)
+            ' wrapper takes ex itself as its inner exception.
+            Throw New DrillDownException(ex.Message, ex)
         Finally
             _excelApp.DisplayAlerts = previousDisplayAlert
             If oRs IsNot Nothing Then
