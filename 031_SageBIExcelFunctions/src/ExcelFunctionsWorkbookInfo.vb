@@ -467,7 +467,7 @@ Friend Class ExcelFunctionsWorkbookInfo
                ' Only direct children of the root element are searched. The first system:String
                ' whose x:Key is UseReportingTrees (any case) decides: True only for inner text
                ' "TRUE" in any case, and False for empty text.
-               For Each curNode As XmlNode In skinXaml.ChildNodes(0).ChildNodes
+               For Each curNode As XmlNode In skinXaml.DocumentElement.ChildNodes
                   If Not curNode.Name Is Nothing Then
                      ' The match is on the qualified name, so the element must use the system
                      ' prefix and the attribute the x prefix.
