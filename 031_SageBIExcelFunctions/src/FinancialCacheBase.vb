@@ -5,7 +5,7 @@
 Friend MustInherit Class FinancialCacheBase(Of TKey, TValue)
 
 #Region " Private variables "
-	Private mhsetUsageQueue As New HashSet(Of TKey)
+	Private mhsetUsageQueue As New List(Of TKey)
 	Private mhsetProtectedKeys As New HashSet(Of TKey)
 	Private mdictCacheEntries As New Dictionary(Of TKey, TValue)
 #End Region
@@ -55,7 +55,7 @@ Friend MustInherit Class FinancialCacheBase(Of TKey, TValue)
 
 	''' <summary>
 	''' Returns False when no unpinned key remains. Removing the last unpinned key also replaces
-	''' the whole entry dictionary, pinned entries included, while their keys stay in
+	''' the entry dictionary with a fresh one that keeps the pinned entries, whose keys stay in
 	''' mhsetProtectedKeys.
 	''' </summary>
 	Friend Function ClearLRU() As Boolean
@@ -71,11 +71,12 @@ Friend MustInherit Class FinancialCacheBase(Of TKey, TValue)
 			If mhsetUsageQueue.Count = 0 Then
 				mhsetUsageQueue.Clear()
 				mhsetUsageQueue = Nothing
-				mhsetUsageQueue = New HashSet(Of TKey)
+				mhsetUsageQueue = New List(Of TKey)
 
+				Dim dictRemaining As New Dictionary(Of TKey, TValue)(mdictCacheEntries)
 				mdictCacheEntries.Clear()
 				mdictCacheEntries = Nothing
-				mdictCacheEntries = New Dictionary(Of TKey, TValue)
+				mdictCacheEntries = dictRemaining
 			End If
 
 		End If
@@ -101,7 +102,7 @@ Friend MustInherit Class FinancialCacheBase(Of TKey, TValue)
 		If mhsetUsageQueue.Count > 0 Then
 			mhsetUsageQueue.Clear()
 			mhsetUsageQueue = Nothing
-			mhsetUsageQueue = New HashSet(Of TKey)
+			mhsetUsageQueue = New List(Of TKey)
 		End If
 
 	End Sub
@@ -133,7 +134,7 @@ Friend MustInherit Class FinancialCacheBase(Of TKey, TValue)
 		If mhsetUsageQueue.Count > 0 Then
 			mhsetUsageQueue.Clear()
 			mhsetUsageQueue = Nothing
-			mhsetUsageQueue = New HashSet(Of TKey)
+			mhsetUsageQueue = New List(Of TKey)
 		End If
 
 		For Each itmKey In mhsetProtectedKeys
@@ -162,7 +163,9 @@ Friend MustInherit Class FinancialCacheBase(Of TKey, TValue)
 	Friend Sub RemoveDeletionProtections()
 
 		For Each itmKey In mhsetProtectedKeys
-			mhsetUsageQueue.Add(itmKey)
+			If Not mhsetUsageQueue.Contains(itmKey) Then
+				mhsetUsageQueue.Add(itmKey)
+			End If
 		Next
 		mhsetProtectedKeys.Clear()
 
