@@ -320,7 +320,7 @@ Public MustInherit Class FinancialReportingBase
                 'First get all SageBIExcelFunctions defined in our Excel Function assembly
                 Dim assemblies = AppDomain.CurrentDomain.GetAssemblies()
                 For Each ass In assemblies
-                    Dim UDFClassTypes As Type() = ass.GetTypes
+                    Dim UDFClassTypes As Type() = GetLoadableTypes(ass)
                     For Each UDFClassType In UDFClassTypes
                         If UDFClassType.BaseType Is Nothing OrElse Not UDFClassType.BaseType Is GetType(FinancialReportingBase) Then
                             Continue For
@@ -344,6 +344,14 @@ Public MustInherit Class FinancialReportingBase
         End Get
     End Property
 
+    Private Shared Function GetLoadableTypes(ass As Reflection.Assembly) As Type()
+        Try
+            Return ass.GetTypes
+        Catch ex As Reflection.ReflectionTypeLoadException
+            Return ex.Types.Where(Function(t) t IsNot Nothing).ToArray
+        End Try
+    End Function
+
     Private Shared mlstDrillDownToTransactionsFunctions As List(Of String)
     Friend Shared ReadOnly Property DrillDownToTransactionsFunctions As List(Of String)
         Get
@@ -353,7 +361,7 @@ Public MustInherit Class FinancialReportingBase
                 'First get all SageBIExcelFunctions defined in our Excel Function assembly
                 Dim assemblies = AppDomain.CurrentDomain.GetAssemblies()
                 For Each ass In assemblies
-                    Dim UDFClassTypes As Type() = ass.GetTypes
+                    Dim UDFClassTypes As Type() = GetLoadableTypes(ass)
                     For Each UDFClassType In UDFClassTypes
                         If UDFClassType.BaseType Is Nothing OrElse Not UDFClassType.BaseType Is GetType(FinancialReportingBase) Then
                             Continue For
@@ -814,7 +822,7 @@ Public MustInherit Class FinancialReportingBase
                     Continue For
                 End If
                 If upperFormula.IndexOf(GLYearFunction.ToUpper & "(") >= 0 Then
-                    upperFormula = Replace(upperFormula, GLYearFunction.ToUpper, "", 1, 1)
+                    upperFormula = Replace(upperFormula, GLYearFunction.ToUpper & "(", "(", 1, 1)
                     supportedAccFunctionsCount += 1
                     blnFound = True
                     Exit For
@@ -855,7 +863,7 @@ Public MustInherit Class FinancialReportingBase
                     Continue For
                 End If
                 If upperFormula.IndexOf(GLTransactionsFunction.ToUpper & "(") >= 0 Then
-                    upperFormula = Replace(upperFormula, GLTransactionsFunction.ToUpper, "", 1, 1)
+                    upperFormula = Replace(upperFormula, GLTransactionsFunction.ToUpper & "(", "(", 1, 1)
                     supportedAccFunctionsCount += 1
                     blnFound = True
                     Exit For
