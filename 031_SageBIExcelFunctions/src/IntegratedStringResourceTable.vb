@@ -48,7 +48,7 @@ Public Class IntegratedStringResourceTable
                 resourceString = resourceString.Replace("\r", ControlChars.Cr)
                 'Replace placeholders with real values... %1->value1, %2->value2
                 If Not replacePlaceHoldersWithValues Is Nothing Then
-                    For placeHolder As Integer = 0 To replacePlaceHoldersWithValues.Length - 1
+                    For placeHolder As Integer = replacePlaceHoldersWithValues.Length - 1 To 0 Step -1
                         resourceString = resourceString.Replace("%" & (placeHolder + 1), replacePlaceHoldersWithValues(placeHolder))
                     Next
                 End If
