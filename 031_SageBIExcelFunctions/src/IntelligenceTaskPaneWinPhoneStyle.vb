@@ -454,8 +454,6 @@ Friend Class IntelligenceTaskPaneWinPhoneStyle
     ''' </summary>
     Private Sub ShowEllipsis()
 
-        _activeview = ActiveViews.Layouts
-
         lblListsTab.ForeColor = _tabinactivecolor
         lblFunctionsTab.ForeColor = _tabinactivecolor
         lblReportingTreesTab.ForeColor = _tabinactivecolor
@@ -494,7 +492,7 @@ Friend Class IntelligenceTaskPaneWinPhoneStyle
             End If
 
             e.DrawBackground()
-            e.Graphics.DrawString(lbEllipsisListBox.Items(e.Index), e.Font, New SolidBrush(Color.Gray), e.Bounds, StringFormat.GenericDefault)
+            e.Graphics.DrawString(lbEllipsisListBox.Items(e.Index), e.Font, Brushes.Gray, e.Bounds, StringFormat.GenericDefault)
 
             e.DrawFocusRectangle()
 
@@ -1079,6 +1077,7 @@ Friend Class IntelligenceTaskPaneWinPhoneStyle
 
         For Each treeview As IntelligenceReportingTreeViewClassic In treeviews
             Me.Controls.Remove(treeview)
+            treeview.Dispose()
         Next
 
         _activeview = ActiveViews.Trees
