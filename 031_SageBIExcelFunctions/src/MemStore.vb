@@ -881,6 +881,11 @@ Friend Class MemStore
             ' dimension arrays are read once and shared by every pivot value.
             objMeasureRVArr.Clear()
             For Each strColumnName As String In lstColumnNamesToMap
+                If String.IsNullOrEmpty(strColumnName) Then
+                    ' No source column for this pivot value, so an all-blank column keeps the measures aligned.
+                    objMeasureRVArr.Add(DirectCast(Array.CreateInstance(GetType(Object), {intLastRowIndex, 1}, {1, 1}), Object(,)))
+                    Continue For
+                End If
                 'get raw data
                 If blnIsRawData Then
                     Dim iColIndex As Integer
@@ -1315,6 +1320,10 @@ Friend Class MemStore
 
             'Check if data exists for all tables to be loaded
 
+            If mobjRDAConfig Is Nothing Then
+                mobjRDAConfig = GetConfigFromCallingRDAFunction()
+            End If
+
             SetupMemDBFromDWDataModel()
 
             ' Validation runs after the tables are created. Any validation exception lands in
@@ -1453,12 +1462,12 @@ Friend Class MemStore
     End Sub
 
     ''' <summary>
-    ''' Is64BitOperatingSystem reports the operating system, not the process. Any 64-bit OS
+    ''' Is64BitProcess reports the process, not the operating system. Only a 64-bit process
     ''' therefore gets the 64-bit message.
     ''' </summary>
     Public Sub Database_AboveThresholdWarningEventHandler()
         Dim blnCancelExceptionBubble As Boolean = False
-        If Environment.Is64BitOperatingSystem Then
+        If Environment.Is64BitProcess Then
             RaiseEvent LoadWarning(StringResourceTable.GetStringByResourceID("WARNING_LARGE_DATA_64BIT", ""))
         Else
             '2.5 GB on a 32-bit machine - above this MAY cause an out of memory error
