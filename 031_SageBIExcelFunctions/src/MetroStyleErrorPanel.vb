@@ -71,8 +71,8 @@ Friend Class MetroStyleErrorPanel
 #Region "Methods"
 
     ''' <summary>
-    ''' Grows 10 pixels every 25 ms and moves Top up by the same amount. The last partial step only
-    ''' sets Height; from 0 to 132 that is 13 full steps, then one step to 132.
+    ''' Grows 10 pixels every 25 ms and moves Top up by the same amount. The last partial step grows
+    ''' and moves Top by the remainder; from 0 to 132 that is 13 full steps, then one step to 132.
     ''' </summary>
     Public Sub SlideIn()
         If SlideState = SlideStates.SlidedIn Then
@@ -83,6 +83,7 @@ Friend Class MetroStyleErrorPanel
 
         Do While Me.Height < OrigHeight
             If Me.Height + 10 > OrigHeight Then
+                Me.Top -= OrigHeight - Me.Height
                 Me.Height = OrigHeight
             Else
                 Me.Height += 10
