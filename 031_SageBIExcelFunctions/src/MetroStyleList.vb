@@ -67,9 +67,13 @@ Friend Class MetroStyleList
         RepositionRowsToScroller()
     End Sub
     Public Sub ClearRows()
+        For Each r As MetroStyleListItem In mlstRows
+            r.Dispose()
+        Next
         pnlContainer.Controls.Clear()
         mlstRows.Clear()
         mintNextTop = 0
+        VerticalScrollBar1.Top = 0
         pnlScrollBar.Visible = False
     End Sub
 
@@ -195,13 +199,13 @@ Friend Class MetroStyleList
     ''' <summary>
     ''' Dragging lasts from a press in pnlScrollBar until MouseUp clears the flag.
     ''' </summary>
-    Private Sub VerticalScrollBar1_MouseDown(sender As Object, e As MouseEventArgs) Handles pnlScrollBar.MouseDown
+    Private Sub VerticalScrollBar1_MouseDown(sender As Object, e As MouseEventArgs) Handles pnlScrollBar.MouseDown, VerticalScrollBar1.MouseDown
         mblnDragScroller = True
     End Sub
 
-    Private Sub VerticalScrollBar1_MouseMove(sender As Object, e As MouseEventArgs) Handles pnlScrollBar.MouseMove
+    Private Sub VerticalScrollBar1_MouseMove(sender As Object, e As MouseEventArgs) Handles pnlScrollBar.MouseMove, VerticalScrollBar1.MouseMove
         If mblnDragScroller Then
-            Dim scrollerBarTopPointInRelationToMe As Point = pnlScrollBar.PointToClient(VerticalScrollBar1.PointToScreen(e.Location))
+            Dim scrollerBarTopPointInRelationToMe As Point = pnlScrollBar.PointToClient(DirectCast(sender, Control).PointToScreen(e.Location))
             If scrollerBarTopPointInRelationToMe.Y >= 0 And scrollerBarTopPointInRelationToMe.Y + VerticalScrollBar1.Height <= Me.pnlScrollBar.Height Then
                 VerticalScrollBar1.Top = scrollerBarTopPointInRelationToMe.Y
             ElseIf scrollerBarTopPointInRelationToMe.Y < 0 Then
@@ -213,7 +217,7 @@ Friend Class MetroStyleList
         End If
     End Sub
 
-    Private Sub VerticalScrollBar1_MouseUp(sender As Object, e As MouseEventArgs) Handles pnlScrollBar.MouseUp
+    Private Sub VerticalScrollBar1_MouseUp(sender As Object, e As MouseEventArgs) Handles pnlScrollBar.MouseUp, VerticalScrollBar1.MouseUp
         mblnDragScroller = False
     End Sub
 
