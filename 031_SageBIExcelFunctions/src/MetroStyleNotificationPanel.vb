@@ -28,6 +28,7 @@ Friend Class MetroStyleNotificationPanel
     ''' Starts at 0, which is neither state, so the first SlideIn or SlideOut always runs.
     ''' </summary>
     Private _SlideState As SlideStates
+    Private mblnSlidingOut As Boolean = False
 
     Private Sub HideTheCaret()
         ' Hide the text input caret
@@ -119,6 +120,7 @@ Friend Class MetroStyleNotificationPanel
             Do While Me.Height < OrigHeight
                 ' Slide me in by 10 pixels
                 If Me.Height + 10 > OrigHeight Then
+                    Me.Top = Me.Top - (OrigHeight - Me.Height)
                     Me.Height = OrigHeight
                 Else
                     Me.Height = Me.Height + 10
@@ -140,7 +142,8 @@ Friend Class MetroStyleNotificationPanel
     ''' With noDoEvents the panel collapses in one pass, without pausing or pumping messages.
     ''' </summary>
     Public Sub SlideOut(Optional ByVal noDoEvents As Boolean = False)
-        If SlideState <> SlideStates.SlidedOut Then
+        If SlideState <> SlideStates.SlidedOut AndAlso Not mblnSlidingOut Then
+            mblnSlidingOut = True
 
             ' Recorded so SlideIn can restore the panel to this height.
             OrigHeight = Me.Height
@@ -165,6 +168,7 @@ Friend Class MetroStyleNotificationPanel
             Loop
 
             SlideState = SlideStates.SlidedOut
+            mblnSlidingOut = False
         End If
 
 
@@ -196,12 +200,16 @@ Friend Class MetroStyleNotificationPanel
 
     Private Sub pbX_MouseEnter(sender As Object, e As EventArgs) Handles pbX.MouseEnter
         ' Set this to the darker X
+        Dim imgOld As Image = pbX.Image
         pbX.Image = My.Resources.greyX
+        If imgOld IsNot Nothing Then imgOld.Dispose()
     End Sub
 
     Private Sub pbX_MouseLeave(sender As Object, e As EventArgs) Handles pbX.MouseLeave
         ' Set this to the lighter X
+        Dim imgOld As Image = pbX.Image
         pbX.Image = My.Resources.lightGreyX
+        If imgOld IsNot Nothing Then imgOld.Dispose()
     End Sub
 
 End Class
