@@ -189,6 +189,7 @@ Friend Class MetroStyleTreeNode
     Private mblnMouseDown As Boolean
     Private mblnDragging As Boolean
     Private mMouseDownLocation As Point
+    Private mblnForwardingMouseUp As Boolean
 
     Public Sub itm_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         mblnMouseDown = True
@@ -198,11 +199,13 @@ Friend Class MetroStyleTreeNode
     End Sub
 
     Public Sub itm_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-        ' A left release raises Click only when no drag started since the press; this also makes
-        ' clicks on the label and icons raise the node's Click.
-        If e.Button = MouseButtons.Left AndAlso (Not mblnDragging) Then
+        ' A left release raises Click only when no drag started since the press; this makes
+        ' clicks on the label and icons raise the node's Click (the control raises its own Click
+        ' for its background).
+        If e.Button = MouseButtons.Left AndAlso (Not mblnDragging) AndAlso mblnForwardingMouseUp Then
             Me.OnClick(e)
         End If
+        mblnMouseDown = False
     End Sub
 
     Public Sub itm_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
@@ -236,7 +239,12 @@ Friend Class MetroStyleTreeNode
     End Sub
 
     Public Sub lbl_MouseUp(sender As Object, e As MouseEventArgs)
-        Me.OnMouseUp(e)
+        mblnForwardingMouseUp = True
+        Try
+            Me.OnMouseUp(e)
+        Finally
+            mblnForwardingMouseUp = False
+        End Try
     End Sub
 
     ' Hover 
