@@ -122,6 +122,7 @@ Friend Class Parser
         ' The child call returns the last token it consumed, and the loop resumes after it.
         intLastTokenIndex = BuildExpressionTreeNodes(childNode.Nodes, tokens, intCurrentTokenIndex + 1)
         intCurrentTokenIndex = intLastTokenIndex
+        blnBracket = False
         nodes.Add(childNode)
 
       ElseIf TypeOf tokens(intCurrentTokenIndex) Is AccLinkBase Then
@@ -154,7 +155,7 @@ Friend Class Parser
         nodes.Add(accountLinkLeafNode)
 
       ElseIf TypeOf (tokens(intCurrentTokenIndex)) Is CRB Then
-        ' A ")" ends this level only when no "(" was opened in this same call.
+        ' A ")" ends this level only when no "(" opened in this same call is still open.
         If blnBracket = False Then
           Exit For
         End If
@@ -188,7 +189,7 @@ Friend Class Parser
     Next
 
     ' Strip outer brackets such as (1000:1234) where everything is nested with entire sentence bounded by brackets
-    If tokenspruned.Count > 1 AndAlso TypeOf tokenspruned(0) Is ORB AndAlso TypeOf tokenspruned(tokenspruned.Count - 1) Is CRB Then
+    If tokenspruned.Count > 1 AndAlso TypeOf tokenspruned(0) Is ORB AndAlso TypeOf tokenspruned(tokenspruned.Count - 1) Is CRB AndAlso OuterBracketsMatch(tokenspruned) Then
       tokenspruned.RemoveAt(0)
       tokenspruned.RemoveAt(tokenspruned.Count - 1)
     End If
@@ -201,6 +202,16 @@ Friend Class Parser
     ' This ByRef assignment hands the pruned list back to the caller.
     tokens = tokenspruned
   End Sub
+
+  Private Function OuterBracketsMatch(ByVal tokens As List(Of IToken)) As Boolean
+    Dim depth As Integer = 0
+    For i As Integer = 0 To tokens.Count - 2
+      If TypeOf tokens(i) Is ORB Then depth += 1
+      If TypeOf tokens(i) Is CRB Then depth -= 1
+      If depth = 0 Then Return False
+    Next
+    Return True
+  End Function
 
   Private Function AccountSetsValid(ByVal tokens As List(Of IToken)) As Boolean
     For Each tk As IToken In tokens
