@@ -325,6 +325,9 @@ Friend Class ReportingTreeUnitMatcher
                                                                 ByVal accountNumber As String, _
                                                                 ByVal companyCode As String) As Boolean
         Dim unit As ReportTreeEntity = GetReportTreeUnitByPath(fullUnitPath)
+        If unit Is Nothing Then
+            Throw New Exception(StringResourceTable.GetStringByResourceID("ERR_REPORT_TREEUNITPATH_INVALID_PATH", {fullUnitPath}))
+        End If
         Return IsAccountMatchForReportingUnit(unit, accountNumber, companyCode)
     End Function
 
