@@ -204,6 +204,7 @@ Friend Class SDKInfo
         Const METABASE_PROVIDER As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source={0};Jet OLEDB:Database Password=<metabase-password>"
         Dim metabaseConnString As String = String.Format(METABASE_PROVIDER, Me.MetadataPath & "evdavia.svd")
 
+        If mobjADODBFactory IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(mobjADODBFactory) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(mobjADODBFactory)
         mobjADODBFactory = CreateObject("PLADOWrapper.CADOFactory")
         With mobjADODBFactory
 
@@ -215,138 +216,142 @@ Friend Class SDKInfo
             Catch ex As Exception
                 Throw New Exception(StringResourceTable.GetStringByResourceID("ERR_DRILL_COULDNT_CONNECT_TO_METABASE", ex.Message), ex)
             End Try
-            'Read the drilldown report definition from the metabase
-            Dim sql As String
-            sql = "select id, name from report where name = '" + drillDownReportName.Replace("'", "''") + "'"
-            Dim rs As Object = cn.execute(sql)
-            If rs.EOF And rs.BOF Then
-                Throw New Exception(StringResourceTable.GetStringByResourceID("ERR_DRILL_COULDNT_LOCATE_DRILLDOWN_REPORT", drillDownReportName))
-            End If
-            Dim drillDownReportId As Long
-            drillDownReportId = rs.Fields("id").Value
-            sql = "select id, entity_id from report_entity where report_entity_type_id = 1 and report_id = " & drillDownReportId
-            rs = cn.execute(sql)
-            If rs.EOF And rs.BOF Then
-                Throw New Exception(StringResourceTable.GetStringByResourceID("ERR_DRILL_COULDNT_LOCATE_DRILLDOWN_REPORT_CONTAINER_LINK", drillDownReportName))
-            End If
-            Dim connid As Long
-            Dim containerId As Long
-            connid = rs.Fields("id").Value
-            containerId = rs.Fields("entity_id").Value
-            sql = "select [connection_info_id],[source] from [container] where id = " & containerId
-            rs = cn.execute(sql)
-            If rs.EOF And rs.BOF Then
-                Throw New Exception(StringResourceTable.GetStringByResourceID("ERR_DRILL_DRILLDOWN_REPORT_CONTAINER_DOESNT_EXIST", containerId, drillDownReportName))
-            End If
-            Dim SQLStatement As String
-            SQLStatement = rs.Fields("source").Value
-
-            Dim connectioninfoID As String
-            connectioninfoID = rs.Fields("connection_info_id").Value
-
-            Dim connectionStringformat As String
-            Dim connectiontypeID As String
-            connectionStringformat = ""
-            connectiontypeID = ""
-            sql = "select [connection_type].[id], [connection_type].[format] from [connection_info] INNER JOIN [connection_type] ON [connection_info].[connection_type_id] = [connection_type].[id] where [connection_info].[id] = " & connectioninfoID
-            rs = cn.execute(sql)
-
-            If rs.EOF And rs.BOF Then
-                Throw New Exception(StringResourceTable.GetStringByResourceID("ERR_DRILL_DRILLDOWN_REPORT_CONNECTION_DOESNT_EXIST", connectioninfoID, drillDownReportName))
-            End If
-
-            connectiontypeID = rs.Fields("id").Value
-            connectionStringformat = rs.Fields("format").Value
-
-            Dim connectionString As String
-            If Me.mblnUsesIntegratedDatabaseConnection Then
-                If DoesDBNamedRangesExistInWorkbook() Then
-                    connectionString = GetIntegratedConnectionStringFromWorkbook(connectionStringformat)
-                Else
-                    connectionString = GetIntegratedConnectionString()
+            Try
+                'Read the drilldown report definition from the metabase
+                Dim sql As String
+                sql = "select id, name from report where name = '" + drillDownReportName.Replace("'", "''") + "'"
+                Dim rs As Object = cn.execute(sql)
+                If rs.EOF And rs.BOF Then
+                    Throw New Exception(StringResourceTable.GetStringByResourceID("ERR_DRILL_COULDNT_LOCATE_DRILLDOWN_REPORT", drillDownReportName))
                 End If
+                Dim drillDownReportId As Long
+                drillDownReportId = rs.Fields("id").Value
+                sql = "select id, entity_id from report_entity where report_entity_type_id = 1 and report_id = " & drillDownReportId
+                rs = cn.execute(sql)
+                If rs.EOF And rs.BOF Then
+                    Throw New Exception(StringResourceTable.GetStringByResourceID("ERR_DRILL_COULDNT_LOCATE_DRILLDOWN_REPORT_CONTAINER_LINK", drillDownReportName))
+                End If
+                Dim connid As Long
+                Dim containerId As Long
+                connid = rs.Fields("id").Value
+                containerId = rs.Fields("entity_id").Value
+                sql = "select [connection_info_id],[source] from [container] where id = " & containerId
+                rs = cn.execute(sql)
+                If rs.EOF And rs.BOF Then
+                    Throw New Exception(StringResourceTable.GetStringByResourceID("ERR_DRILL_DRILLDOWN_REPORT_CONTAINER_DOESNT_EXIST", containerId, drillDownReportName))
+                End If
+                Dim SQLStatement As String
+                SQLStatement = rs.Fields("source").Value
 
-            Else
-                sql = "select [tenant].[code], [tenant].[name], [tenant_conn_cache].[db_server], [tenant_conn_cache].[db_catalog], [tenant_conn_cache].[db_uid], [tenant_conn_cache].[db_pswd] from [tenant] INNER JOIN [tenant_conn_cache] ON [tenant].[id] = [tenant_conn_cache].[tenant_id] WHERE [tenant_conn_cache].[conn_type_id] = " & connectiontypeID
+                Dim connectioninfoID As String
+                connectioninfoID = rs.Fields("connection_info_id").Value
+
+                Dim connectionStringformat As String
+                Dim connectiontypeID As String
+                connectionStringformat = ""
+                connectiontypeID = ""
+                sql = "select [connection_type].[id], [connection_type].[format] from [connection_info] INNER JOIN [connection_type] ON [connection_info].[connection_type_id] = [connection_type].[id] where [connection_info].[id] = " & connectioninfoID
                 rs = cn.execute(sql)
 
-                Dim server As String
-                Dim catalog As String
-                Dim UID As String
-                Dim PWD As String
-                server = ""
-                catalog = ""
-                UID = ""
-                PWD = ""
+                If rs.EOF And rs.BOF Then
+                    Throw New Exception(StringResourceTable.GetStringByResourceID("ERR_DRILL_DRILLDOWN_REPORT_CONNECTION_DOESNT_EXIST", connectioninfoID, drillDownReportName))
+                End If
 
-                Dim bMatchFound As Boolean = False
+                connectiontypeID = rs.Fields("id").Value
+                connectionStringformat = rs.Fields("format").Value
 
-                Do While Not rs.EOF
-                    If StringUtilities.SafeValToStringUpper(rs.Fields("code").Value) = StringUtilities.SafeValToStringUpper(GetRightTenantCode(tenantCode)) Then
-                        'matching tenant code
-                        If rs.Fields("db_server").Value IsNot System.DBNull.Value Then server = rs.Fields("db_server").Value
-                        If rs.Fields("db_catalog").Value IsNot System.DBNull.Value Then catalog = rs.Fields("db_catalog").Value
-                        If rs.Fields("db_uid").Value IsNot System.DBNull.Value Then UID = rs.Fields("db_uid").Value
-                        If rs.Fields("db_pswd").Value IsNot System.DBNull.Value Then PWD = rs.Fields("db_pswd").Value
-                        bMatchFound = True
+                Dim connectionString As String
+                If Me.mblnUsesIntegratedDatabaseConnection Then
+                    If DoesDBNamedRangesExistInWorkbook() Then
+                        connectionString = GetIntegratedConnectionStringFromWorkbook(connectionStringformat)
+                    Else
+                        connectionString = GetIntegratedConnectionString()
                     End If
-                    rs.MoveNext()
-                Loop
 
-                If Not bMatchFound Then
-                    Throw New Exception(StringResourceTable.GetStringByResourceID("ERR_DRILL_DRILLDOWN_TENANTCODE_DOESNT_EXIST_IN_TENANT_CACHE", tenantCode))
-                End If
-
-                Dim pwd2 As String
-                pwd2 = ""
-                'create instance of Blowfisher Encryptor and DecryptString in PWD
-                If Not String.IsNullOrEmpty(PWD) Then
-                    Dim encrypt As New clsBlowfish
-                    ' Decrypt the password with encrpyt/decrypt key
-                    pwd2 = encrypt.DecryptString(PWD, CACHE_PASSWORD_ENCRPYT_KEY, False)
                 Else
+                    sql = "select [tenant].[code], [tenant].[name], [tenant_conn_cache].[db_server], [tenant_conn_cache].[db_catalog], [tenant_conn_cache].[db_uid], [tenant_conn_cache].[db_pswd] from [tenant] INNER JOIN [tenant_conn_cache] ON [tenant].[id] = [tenant_conn_cache].[tenant_id] WHERE [tenant_conn_cache].[conn_type_id] = " & connectiontypeID
+                    rs = cn.execute(sql)
+
+                    Dim server As String
+                    Dim catalog As String
+                    Dim UID As String
+                    Dim PWD As String
+                    server = ""
+                    catalog = ""
+                    UID = ""
+                    PWD = ""
+
+                    Dim bMatchFound As Boolean = False
+
+                    Do While Not rs.EOF
+                        If StringUtilities.SafeValToStringUpper(rs.Fields("code").Value) = StringUtilities.SafeValToStringUpper(GetRightTenantCode(tenantCode)) Then
+                            'matching tenant code
+                            If rs.Fields("db_server").Value IsNot System.DBNull.Value Then server = rs.Fields("db_server").Value
+                            If rs.Fields("db_catalog").Value IsNot System.DBNull.Value Then catalog = rs.Fields("db_catalog").Value
+                            If rs.Fields("db_uid").Value IsNot System.DBNull.Value Then UID = rs.Fields("db_uid").Value
+                            If rs.Fields("db_pswd").Value IsNot System.DBNull.Value Then PWD = rs.Fields("db_pswd").Value
+                            bMatchFound = True
+                        End If
+                        rs.MoveNext()
+                    Loop
+
+                    If Not bMatchFound Then
+                        Throw New Exception(StringResourceTable.GetStringByResourceID("ERR_DRILL_DRILLDOWN_TENANTCODE_DOESNT_EXIST_IN_TENANT_CACHE", tenantCode))
+                    End If
+
+                    Dim pwd2 As String
                     pwd2 = ""
+                    'create instance of Blowfisher Encryptor and DecryptString in PWD
+                    If Not String.IsNullOrEmpty(PWD) Then
+                        Dim encrypt As New clsBlowfish
+                        ' Decrypt the password with encrpyt/decrypt key
+                        pwd2 = encrypt.DecryptString(PWD, CACHE_PASSWORD_ENCRPYT_KEY, False)
+                    Else
+                        pwd2 = ""
+                    End If
+
+                    connectionString = connectionStringformat.Replace("%SERVER%", server)
+                    connectionString = connectionString.Replace("%CAT%", catalog)
+                    connectionString = connectionString.Replace("%UID%", UID)
+                    connectionString = connectionString.Replace("%PWD%", pwd2)
+
                 End If
-
-                connectionString = connectionStringformat.Replace("%SERVER%", server)
-                connectionString = connectionString.Replace("%CAT%", catalog)
-                connectionString = connectionString.Replace("%UID%", UID)
-                connectionString = connectionString.Replace("%PWD%", pwd2)
-
-            End If
-            'Apply parameters to drilldown report query
-            Dim con As Object
-            Dim rdInternal As Object
+                'Apply parameters to drilldown report query
+                Dim con As Object
+                Dim rdInternal As Object
 
 
-            Dim cmd As Object 'ADOCommand
-            con = mobjADODBFactory.NewADODBConnection
-            rdInternal = mobjADODBFactory.NewADODBRecordset
+                Dim cmd As Object 'ADOCommand
+                con = mobjADODBFactory.NewADODBConnection
+                rdInternal = mobjADODBFactory.NewADODBRecordset
 
-            con.ConnectionString = connectionString
-            con.CommandTimeout = 300 'wait up to 5 minutes for commands
-            con.Open()
+                con.ConnectionString = connectionString
+                con.CommandTimeout = 300 'wait up to 5 minutes for commands
+                con.Open()
 
-            For Each p As TransactionDrillDownParameter In parameters
-                SQLStatement = SQLStatement.replace(p.Name, p.Value)
-            Next
+                For Each p As TransactionDrillDownParameter In parameters
+                    SQLStatement = SQLStatement.replace(p.Name, p.Value)
+                Next
 
-            cmd = mobjADODBFactory.NewADODBCommand()
-            With cmd
-                .ActiveConnection = con
-                .CommandTimeout = 300
-                .CommandText = SQLStatement
-                .CommandType = CommandTypeEnum.adCmdText
-            End With
+                cmd = mobjADODBFactory.NewADODBCommand()
+                With cmd
+                    .ActiveConnection = con
+                    .CommandTimeout = 300
+                    .CommandText = SQLStatement
+                    .CommandType = CommandTypeEnum.adCmdText
+                End With
 
-            With rdInternal
-                .ActiveConnection = con
-                .CursorLocation = CursorLocationEnum.adUseClient
-                .CursorType = CursorTypeEnum.adOpenStatic
-                .LockType = LockTypeEnum.adLockReadOnly
-                .Open(cmd, , , LockTypeEnum.adLockReadOnly)
-            End With
-            GetDrillDownDataFromDrillDownReport = rdInternal
+                With rdInternal
+                    .ActiveConnection = con
+                    .CursorLocation = CursorLocationEnum.adUseClient
+                    .CursorType = CursorTypeEnum.adOpenStatic
+                    .LockType = LockTypeEnum.adLockReadOnly
+                    .Open(cmd, , , LockTypeEnum.adLockReadOnly)
+                End With
+                GetDrillDownDataFromDrillDownReport = rdInternal
+            Finally
+                cn.Close()
+            End Try
         End With
     End Function
 
