@@ -16,10 +16,10 @@ Friend Class Scanner
     Dim listTokens As New List(Of IToken)
     Dim tk As IToken
     Dim intAdvanceAmount As Integer = 0
-    Dim achars() As Char = GLLink.ToCharArray()
-
     ' Empty input gives an empty token list.
     If String.IsNullOrEmpty(GLLink) Then Return listTokens
+
+    Dim achars() As Char = GLLink.ToCharArray()
 
     For i As Integer = 0 To achars.Length - 1
       tk = Tokens.GetIfMatch(i, achars, intAdvanceAmount)
