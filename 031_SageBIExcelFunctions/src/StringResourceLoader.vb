@@ -24,10 +24,10 @@ Friend Class StringResourceLoader
                 currentPart = ""
                 openQuotes = False
                 'Character is ", and it is  not in quotes. Begin a quote bracket
-            ElseIf currentPart = "" AndAlso csvLine(charactercount) = Chr(34) Then
+            ElseIf Not openQuotes AndAlso currentPart = "" AndAlso csvLine(charactercount) = Chr(34) Then
                 openQuotes = True
                 'if it is inside a bracket and it is quotes, check for escaped quotes
-            ElseIf Not currentPart = "" AndAlso csvLine(charactercount) = Chr(34) AndAlso _
+            ElseIf csvLine(charactercount) = Chr(34) AndAlso _
                 openQuotes AndAlso charactercount + 1 < csvLine.Length AndAlso csvLine(charactercount + 1) = Chr(34) Then
                 'found escaped quotes
                 currentPart &= Chr(34)
@@ -35,7 +35,7 @@ Friend Class StringResourceLoader
                 charactercount = charactercount + 1
                 Continue For
                 'If we are in open quotes and we find a quote not escaped, close the quotes
-            ElseIf Not currentPart = "" AndAlso csvLine(charactercount) = Chr(34) AndAlso _
+            ElseIf csvLine(charactercount) = Chr(34) AndAlso _
                 openQuotes AndAlso charactercount + 1 < csvLine.Length AndAlso Not csvLine(charactercount + 1) = Chr(34) Then
                 '!!! not quotes, complete the bracket and set currentBracket to blank
                 csvLineParts.Add(currentPart)
@@ -46,7 +46,7 @@ Friend Class StringResourceLoader
                 If charactercount + 1 < csvLine.Length AndAlso csvLine(charactercount + 1) = "," Then
                     charactercount = charactercount + 1
                 End If
-            ElseIf Not currentPart = "" AndAlso csvLine(charactercount) = Chr(34) AndAlso _
+            ElseIf csvLine(charactercount) = Chr(34) AndAlso _
                 openQuotes AndAlso charactercount + 1 = csvLine.Length Then
                 'close bracket at end of line
                 csvLineParts.Add(currentPart)
