@@ -1,3 +1,5 @@
+Imports System.Text.RegularExpressions
+
 ''' <summary>
 ''' Process-wide table shared by every caller. Keys are stored upper-cased, so lookups ignore
 ''' case.
@@ -39,9 +41,8 @@ Friend Class StringResourceTable
 
     Private Shared Sub Add(ByVal resourceID As String, ByVal value As String)
         If String.IsNullOrEmpty(resourceID) Then Return
-        ' Dictionary.Add throws on a repeated key, including keys that differ only in case,
-        ' and leaves the table partly loaded.
-        _stringtable.Add(GetKey(resourceID), value)
+        ' A repeated key, including keys that differ only in case, keeps the last value given.
+        _stringtable(GetKey(resourceID)) = value
     End Sub
 
 
@@ -58,12 +59,17 @@ Friend Class StringResourceTable
                 resourceString = resourceString.Replace("\r", ControlChars.Cr)
                 'Replace placeholders with real values... %1->value1, %2->value2
                 If Not replacePlaceHoldersWithValues Is Nothing Then
-                    For placeHolder As Integer = 0 To replacePlaceHoldersWithValues.Length - 1
-                        ' Values fill %1, %2... in order, e.g. "%1 of %2" with ("3","5") gives
-                        ' "3 of 5". "%1" also matches the start of "%10", and an inserted
-                        ' value containing "%2" is replaced on the next pass.
-                        resourceString = resourceString.Replace("%" & (placeHolder + 1), replacePlaceHoldersWithValues(placeHolder))
-                    Next
+                    ' Values fill %1, %2... in order, e.g. "%1 of %2" with ("3","5") gives
+                    ' "3 of 5". All placeholders are filled in one pass, so "%10" is read whole
+                    ' and inserted values are not scanned again.
+                    resourceString = Regex.Replace(resourceString, "%(\d+)",
+                        Function(m As Match)
+                            Dim index As Integer
+                            If Integer.TryParse(m.Groups(1).Value, index) AndAlso index >= 1 AndAlso index <= replacePlaceHoldersWithValues.Length Then
+                                Return replacePlaceHoldersWithValues(index - 1)
+                            End If
+                            Return m.Value
+                        End Function)
                 End If
             End If
         End If
