@@ -58,7 +58,7 @@ Friend Module StringUtilities
         Dim values As List(Of String) = Nothing
         If CSVDictionary Is Nothing Then CSVDictionary = New Dictionary(Of String, List(Of String))
         ' The cached list itself is returned, so callers must not modify it.
-        If CSVDictionary.TryGetValue(csvString, values) Then
+        If csvString IsNot Nothing AndAlso CSVDictionary.TryGetValue(csvString, values) Then
             Return values
         End If
 
