@@ -111,7 +111,7 @@ Partial Public Class ThisAddIn
         mdictLanguageMap.Add(msoLanguageIDFrenchSenegal, New KeyValuePair(Of String, String)("French as spoken in Senegal.", "fr"))
         mdictLanguageMap.Add(msoLanguageIDFrenchWestIndies, New KeyValuePair(Of String, String)("French as spoken in the West Indies.", "fr"))
         mdictLanguageMap.Add(msoLanguageIDFrenchZaire, New KeyValuePair(Of String, String)("French as spoken in Zaire.", "fr"))
-        mdictLanguageMap.Add(msoLanguageIDFrisianNetherlands, New KeyValuePair(Of String, String)("French as spoken in the Netherlands.", "fr"))
+        mdictLanguageMap.Add(msoLanguageIDFrisianNetherlands, New KeyValuePair(Of String, String)("Frisian as spoken in the Netherlands.", "fri"))
         mdictLanguageMap.Add(msoLanguageIDFulfulde, New KeyValuePair(Of String, String)("Fulfulde.", "fu"))
         mdictLanguageMap.Add(msoLanguageIDGaelicIreland, New KeyValuePair(Of String, String)("Gaelic as spoken in Ireland.", "gae"))
         mdictLanguageMap.Add(msoLanguageIDGaelicScotland, New KeyValuePair(Of String, String)("Gaelic as spoken in Scotland.", "gae"))
