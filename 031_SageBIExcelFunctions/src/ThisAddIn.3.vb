@@ -251,7 +251,7 @@ Partial Public Class ThisAddIn
                         If Not _app Is Nothing Then
                             If Not (_app.ActiveWorkbook Is Nothing) Then
                                 Dim th As System.Threading.Thread
-                                th = New System.Threading.Thread(AddressOf ActivateTaskPaneForMultiVersionConfig)
+                                th = New System.Threading.Thread(AddressOf BeginActivateTaskPaneForMultiVersionConfig)
                                 th.Start()
                             End If
                         End If
