@@ -77,17 +77,17 @@ Class XMLSELECTQueryProcessor
 
         ' Add Where clause if included
         If Not xmlQuery.WHEREConditions Is Nothing AndAlso xmlQuery.WHEREConditions.Length > 0 Then
-            ' When OnlyIfISNOTEMPTY is present, ONLYIF receives whether that text is nonempty. An
-            ' empty string, as opposed to Nothing, passes False.
+            ' When OnlyIfISNOTEMPTY is present, ONLYIF receives whether that text, with special
+            ' variables replaced, is nonempty. An empty string, as opposed to Nothing, passes False.
             If xmlQuery.WHEREConditions(0).OnlyIfISNOTEMPTY IsNot Nothing Then
-                eq = f.WHERE.ONLYIF(Not String.IsNullOrEmpty(xmlQuery.WHEREConditions(0).OnlyIfISNOTEMPTY)).COLUMN(xmlQuery.WHEREConditions(0).ColumnName).EQUALSTO(ReplaceSpecialVariablesWithValues(xmlQuery.WHEREConditions(0).Value, specialVariables, specialVariableValues))
+                eq = f.WHERE.ONLYIF(Not String.IsNullOrEmpty(CStr(ReplaceSpecialVariablesWithValues(xmlQuery.WHEREConditions(0).OnlyIfISNOTEMPTY, specialVariables, specialVariableValues)))).COLUMN(xmlQuery.WHEREConditions(0).ColumnName).EQUALSTO(ReplaceSpecialVariablesWithValues(xmlQuery.WHEREConditions(0).Value, specialVariables, specialVariableValues))
             Else
                 eq = f.WHERE.COLUMN(xmlQuery.WHEREConditions(0).ColumnName).EQUALSTO(ReplaceSpecialVariablesWithValues(xmlQuery.WHEREConditions(0).Value, specialVariables, specialVariableValues))
             End If
             ' Conditions are joined only with AND, and each one is an equality test.
             For i As Integer = 1 To xmlQuery.WHEREConditions.Length - 1
                 If xmlQuery.WHEREConditions(i).OnlyIfISNOTEMPTY IsNot Nothing Then
-                    eq = eq.AND.ONLYIF(Not String.IsNullOrEmpty(xmlQuery.WHEREConditions(i).OnlyIfISNOTEMPTY)).COLUMN(xmlQuery.WHEREConditions(i).ColumnName).EQUALSTO(ReplaceSpecialVariablesWithValues(xmlQuery.WHEREConditions(i).Value, specialVariables, specialVariableValues))
+                    eq = eq.AND.ONLYIF(Not String.IsNullOrEmpty(CStr(ReplaceSpecialVariablesWithValues(xmlQuery.WHEREConditions(i).OnlyIfISNOTEMPTY, specialVariables, specialVariableValues)))).COLUMN(xmlQuery.WHEREConditions(i).ColumnName).EQUALSTO(ReplaceSpecialVariablesWithValues(xmlQuery.WHEREConditions(i).Value, specialVariables, specialVariableValues))
                 Else
                     eq = eq.AND.COLUMN(xmlQuery.WHEREConditions(i).ColumnName).EQUALSTO(ReplaceSpecialVariablesWithValues(xmlQuery.WHEREConditions(i).Value, specialVariables, specialVariableValues))
                 End If
