@@ -29,6 +29,9 @@ Friend Class frmAccountSetEditor
     Private mlstMainAccounts As List(Of MainAccount)
     Private mlstAccounts As List(Of Account)
 
+    ''' <summary>The pickers' icon, made once: a handle that GetHicon makes is never freed.</summary>
+    Private Shared ReadOnly mobjPickerIcon As System.Drawing.Icon = System.Drawing.Icon.FromHandle(My.Resources.ICON_SELECT_ITEM.GetHicon)
+
     Friend Sub New(ByVal existingAccountSets As List(Of GLAccountSet), ByVal mainAccounts As List(Of MainAccount), ByVal accounts As List(Of Account))
 
         InitializeComponent()
@@ -198,7 +201,7 @@ Friend Class frmAccountSetEditor
         If (IsGridRowAccountSet(dgvwLinks.CurrentCell.RowIndex) = True) Then
 
             Dim accSetPicker As New frmAccountSetPicker(mlstAccountSets)
-            accSetPicker.Icon = System.Drawing.Icon.FromHandle(My.Resources.ICON_SELECT_ITEM.GetHicon)
+            accSetPicker.Icon = mobjPickerIcon
 
             accSetPicker.ShowDialog()
 
@@ -209,9 +212,10 @@ Friend Class frmAccountSetEditor
                 Me.dgvwLinks.CurrentCell.Value = accSetPicker.SelectedAccountSetName
                 RefreshGLLinkExpression()
             End If
+            accSetPicker.Dispose()
         Else
             Dim mainAccOrFullAccountPicker As New frmMainOrFullAccountPicker(mlstMainAccounts, mlstAccounts)
-            mainAccOrFullAccountPicker.Icon = System.Drawing.Icon.FromHandle(My.Resources.ICON_SELECT_ITEM.GetHicon)
+            mainAccOrFullAccountPicker.Icon = mobjPickerIcon
 
             mainAccOrFullAccountPicker.ShowDialog()
 
@@ -220,6 +224,7 @@ Friend Class frmAccountSetEditor
                 Me.dgvwLinks.CurrentCell.Value = mainAccOrFullAccountPicker.SelectedMainAccountOrFullAccountNumber
                 RefreshGLLinkExpression()
             End If
+            mainAccOrFullAccountPicker.Dispose()
         End If
 
     End Sub
@@ -335,10 +340,10 @@ Friend Class frmAccountSetEditor
         End If
 
         If (dgvwLinks.Rows(rowindex).Cells(ACCOUNTSET_YN_COLUMN).Value = ACCSET_YES) Then
-            dgvwLinks.Columns(TOACC_COLUMN).ReadOnly = True
+            dgvwLinks.Rows(rowindex).Cells(TOACC_COLUMN).ReadOnly = True
         Else
-            dgvwLinks.Columns(FROMACC_COLUMN).ReadOnly = False
-            dgvwLinks.Columns(TOACC_COLUMN).ReadOnly = False
+            dgvwLinks.Rows(rowindex).Cells(FROMACC_COLUMN).ReadOnly = False
+            dgvwLinks.Rows(rowindex).Cells(TOACC_COLUMN).ReadOnly = False
         End If
 
     End Sub
