@@ -38,10 +38,11 @@ Friend Module modPreBICoreRaltaza
         Try
             With My.Computer.Registry.LocalMachine
                 '64-Bit compiled applications do XYZ stuff in Wow6432Node
-                Dim HKLM_SharedData As Microsoft.Win32.RegistryKey = .OpenSubKey("SOFTWARE\RALTAZA International, Inc.\RALTAZA\Configuration")
-                If (HKLM_SharedData IsNot Nothing) Then
-                    returnValue = HKLM_SharedData.GetValue("SharedData")
-                End If
+                Using HKLM_SharedData As Microsoft.Win32.RegistryKey = .OpenSubKey("SOFTWARE\RALTAZA International, Inc.\RALTAZA\Configuration")
+                    If (HKLM_SharedData IsNot Nothing) Then
+                        returnValue = HKLM_SharedData.GetValue("SharedData")
+                    End If
+                End Using
             End With
             ' This read replaces whatever the OpenSubKey step above stored. It yields "" when the
             ' key or value is absent, and that empty result drives the not-found branch below.
