@@ -10,7 +10,7 @@ Public Class cBlank
     Private gStrFieldOne As New ObservableCollection(Of String)
     
     ''' <summary>
-    ''' Replacing the collection raises no PropertyChanged, so bound views keep the old one.
+    ''' Replacing the collection raises PropertyChanged, so bound views pick up the new one.
     ''' </summary>
     Public Property GridData As ObservableCollection(Of String)
         Get
@@ -18,6 +18,7 @@ Public Class cBlank
         End Get
         Set(value As ObservableCollection(Of String))
             Me.gStrFieldOne = value
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("GridData"))
         End Set
     End Property
 
