@@ -52,6 +52,7 @@ Partial Public Class WhatIf
     Private Sub WhatIf_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Dim lSb As Storyboard
         lSb = Resources("IntroMe")
+        RemoveHandler lSb.Completed, AddressOf IntroMe_Completed
         AddHandler lSb.Completed, AddressOf IntroMe_Completed
         lSb.Begin(Me)
         textBlock.Text = GetResValue("WHAT_IF_ANALYZER_WHATIF", "What-If-Analyzer")
