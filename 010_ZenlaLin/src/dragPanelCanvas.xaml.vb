@@ -29,6 +29,10 @@ Partial Public Class dragPanelCanvas
      ''' AddDragPanel.
      ''' </summary>
      Private Sub dragPanelCanvas_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+          RemoveHandler svCanvas.MouseMove, AddressOf svCanvas_MouseMove
+          RemoveHandler canvasDD.MouseMove, AddressOf canvasDD_MouseMove
+          RemoveHandler canvasDD.MouseLeftButtonUp, AddressOf canvasDD_MouseLeftButtonUp
+          RemoveHandler canvasDD.MouseLeave, AddressOf canvasDD_MouseLeave
           AddHandler svCanvas.MouseMove, AddressOf svCanvas_MouseMove
           AddHandler canvasDD.MouseMove, AddressOf canvasDD_MouseMove
           AddHandler canvasDD.MouseLeftButtonUp, AddressOf canvasDD_MouseLeftButtonUp
