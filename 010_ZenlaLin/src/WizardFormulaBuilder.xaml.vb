@@ -41,7 +41,7 @@ Public Class WizardFormulaBuilder
   Private gRndRandom As Random
 
   ''' <summary>
-  ''' The seed is the clock's seconds plus minutes, 0 to 118; at 10:25:40 it is 65.
+  ''' Seeded from a new Guid, so separate instances draw different sequences.
   ''' </summary>
   Public Sub New(ByRef rootParent As WizardHome)
 
@@ -58,7 +58,7 @@ Public Class WizardFormulaBuilder
       End If
 
       ' Random Init
-      gRndRandom = New Random(TimeOfDay.Second + TimeOfDay.Minute)
+      gRndRandom = New Random(Guid.NewGuid().GetHashCode())
 
     Catch ex As Exception
       modCommon.AppErrorHandler(ex.Message, "FormulaBuilderNew")
