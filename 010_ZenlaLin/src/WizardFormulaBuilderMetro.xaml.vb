@@ -602,7 +602,7 @@ Public Class WizardFormulaBuilderMetro
     End Sub
 
     ''' <summary>
-    ''' Only D0–D9, NumPad0–NumPad9, Decimal and OemPeriod pass. Every other key, including
+    ''' Only D0–D9 without Shift, NumPad0–NumPad9, Decimal and OemPeriod pass. Every other key, including
     ''' Backspace and Enter, is marked handled.
     ''' </summary>
     Private Sub txtValue_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles txtValue.KeyDown
@@ -610,7 +610,7 @@ Public Class WizardFormulaBuilderMetro
         Dim strKey As String = e.Key.ToString
         'http://msdn.microsoft.com/en-us/library/system.windows.input.key.aspx
         If strKey.Length = 2 Then
-            If strKey.Substring(0, 1) = "D" And IsNumeric(strKey.Substring(1, 1)) Then
+            If strKey.Substring(0, 1) = "D" And IsNumeric(strKey.Substring(1, 1)) And (Keyboard.Modifiers And ModifierKeys.Shift) = 0 Then
                 blnValid = True
             End If
         ElseIf strKey.Length = 7 Then
