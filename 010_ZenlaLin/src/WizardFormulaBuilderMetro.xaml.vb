@@ -634,10 +634,11 @@ Public Class WizardFormulaBuilderMetro
 
     ''' <summary>
     ''' The typed text becomes a function-style tile whose text is also its formula fragment. Empty
-    ''' text adds a tile that contributes "".
+    ''' text adds no tile.
     ''' </summary>
     Private Sub btnAddValue_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles btnAddValue.Click
         Dim strValue As String = Me.txtValue.Text
+        If String.IsNullOrEmpty(strValue) Then Exit Sub
         Dim ddp As New ToggleButton With {
             .Content = strValue
         }
