@@ -108,8 +108,7 @@ Partial Public Class WizardLoadMetro
         ' question is open.
         rectBlockerMessage.Visibility = Windows.Visibility.Visible
 
-        ' With a target of 100 over one second, opacity passes 1 after about 0.01 s.
-        Dim anim As New DoubleAnimation(100, TimeSpan.FromSeconds(1))
+        Dim anim As New DoubleAnimation(1, TimeSpan.FromSeconds(1))
         qcMain.BeginAnimation(System.Windows.UIElement.OpacityProperty, anim)
     End Sub
 
