@@ -127,10 +127,10 @@ Partial Public Class WizardReportLayout
         For Each r As Evdavia.Engines.cReportLayoutItemDataMetro In DataSource.DataColumns
             'something like THIS_12_1 or MAXIMUM_PRICE12
             Dim name As String = r.Name
-            ' Names shorter than two characters make Substring throw. A name ending in "12", such
+            ' Names shorter than two characters do not match. A name ending in "12", such
             ' as "MAXIMUM_PRICE12", gives the marker "MAXIMUM_PRICE". This test runs first, so
             ' "THIS_12_12" takes this branch.
-            If name.Substring(name.Length - 2).Contains("12") Then
+            If name.EndsWith("12") Then
                 Dim MarkerName As String = name.Substring(0, name.Length - 2)
                 gLstGroupMarkers.Add(MarkerName)
             ElseIf name.Contains("_12_") Then
