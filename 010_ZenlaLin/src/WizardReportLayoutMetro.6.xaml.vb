@@ -691,6 +691,7 @@ Partial Public Class WizardReportLayoutMetro
         'Used to restore PanelName to buttons after clearing them when filtering / changing Rows/Cols tabs
         For Each vobjItem In List.Items
             Dim vtbnButton As ToggleButton = GetToggleButton(vobjItem, List)
+            If IsNothing(vtbnButton) Then Continue For
             Dim strHeader As String = vtbnButton.Content
             ' The header compare ignores case. The loop does not stop at a match, so every
             ' button with that header is checked and tagged with the panel name.
