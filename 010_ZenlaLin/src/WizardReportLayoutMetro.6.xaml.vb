@@ -729,6 +729,7 @@ Partial Public Class WizardReportLayoutMetro
                     btnSelectReportingTree.Content = modResource.GetResValue("CLEAR_PROPERTYSETTER", "Clear")
                     btnSelectReportingTree.Tag = "X"
                 End If
+                vfrmSelect.Dispose()
 
             Else
 

@@ -37,7 +37,7 @@ Partial Public Class WizardReportLayoutMetro
             'Check the lookup type
             If obj.LookupType = LookupTypes.ReportingTreeUnitSelect Then
                 'Show the available reporting trees list
-                Dim frm As New frmInputSelect(GetTreeNamesList, GetResValue("SELECT_A_REPORTING_TREE_WIZARDREPORTLAYOUT_BTNSELECTREPORTINGTREE_CLICK", "Select a Reporting Tree"))
+                Using frm As New frmInputSelect(GetTreeNamesList, GetResValue("SELECT_A_REPORTING_TREE_WIZARDREPORTLAYOUT_BTNSELECTREPORTINGTREE_CLICK", "Select a Reporting Tree"))
                 frm.ShowDialog()
                 If frm.DialogResult = System.Windows.Forms.DialogResult.OK Then
                     'Get the selected tree name
@@ -52,6 +52,7 @@ Partial Public Class WizardReportLayoutMetro
                     'Update the saved value and update the UI
                     obj.Save(unitText)
                 End If
+                End Using
             Else
                 ' Without lookup data no selector is shown, so the option cannot be set from here.
                 If obj.LookupData Is Nothing Then
