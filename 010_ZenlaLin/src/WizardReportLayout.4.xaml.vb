@@ -366,6 +366,8 @@ Partial Public Class WizardReportLayout
             End If
         Catch ex As Exception
             AppErrorHandler(ex.Message, "DoSaveLayout1")
+            bRVal = False
+            Me.Cursor = System.Windows.Input.Cursors.Arrow
         End Try
         ' This second phase runs only while bRVal is still True after the checks above.
         If bRVal Then 'Everything fine so far... Let's try and save this stuff
