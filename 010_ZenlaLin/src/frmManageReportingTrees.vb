@@ -142,7 +142,7 @@ Public Class frmManageReportingTrees
         Try
             Dim selectedItem As Global.Evdavia.NET.WpfUi.Publishing.TreeMeta = ucManageTrees.SelectedReportingTree
             If Not selectedItem Is Nothing Then
-                If MsgBox(GetResValue("SURE_DEL_REP_TREE_FRMMANAGEREPORTINGTREES_UCDELETE_CLICK", "Are you sure you want to delete this Reporting Tree?"), MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, GetResValue("DEL_REP_TREE1_FRMMANAGEREPORTINGTREES_UCDELETE_CLICK", "Delete Reporting Tree")) = MsgBoxResult.Yes Then
+                If MsgBox(GetResValue("SURE_DEL_REP_TREE_FRMMANAGEREPORTINGTREES_UCDELETE_CLICK", "Are you sure you want to delete this Reporting Tree?"), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, GetResValue("DEL_REP_TREE1_FRMMANAGEREPORTINGTREES_UCDELETE_CLICK", "Delete Reporting Tree")) = MsgBoxResult.Yes Then
 
                     ' If layouts use the tree, a second confirmation lists them. Answering No
                     ' there leaves both the layouts and the file unchanged.
