@@ -43,7 +43,7 @@ Public Class frmTreeConfigWPF
 
     End Sub
     Private Sub frmTreeConfigWPF_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Me.Text = modResource.GetResValue("EDIT_REPORTING_TREE_FRMTREECONFIGWPF_LOAD", "Edit Reporting Tree")    'store this one in resource
+        Me.Text = modResource.GetResValue("EDIT_REPORTING_TREE_FRMTREECONFIGWPF_LOAD", "Edit Reporting Tree") & " - " & modCommon.GetFileNameFromPath(mstrTreeFileName).Replace(".tre", "")    'store this one in resource
 
         Me.BringFormToFront()
 
