@@ -93,7 +93,7 @@ Public Class frmManageReportingTrees
     Private Sub ucAdd_Click(ByVal sender As Object, ByVal e As EventArgs)
         Try
 
-            Dim frmGetName As New frmInputString(GetResValue("REPORTING_TREE_NAME_FRMMANAGEREPORTINGTREES_UCADD_CLICK", "Enter Reporting Tree Name"), "")
+            Using frmGetName As New frmInputString(GetResValue("REPORTING_TREE_NAME_FRMMANAGEREPORTINGTREES_UCADD_CLICK", "Enter Reporting Tree Name"), "")
             frmGetName.ShowDialog()
 
             If frmGetName.DialogResult = System.Windows.Forms.DialogResult.OK Then
@@ -117,6 +117,7 @@ Public Class frmManageReportingTrees
                 ' False.
                 UserConfigureReportingTrees(newReportingTree, True)
             End If
+            End Using
 
         Catch ex As Exception
             AppErrorHandler(ex.Message)
@@ -178,7 +179,7 @@ Public Class frmManageReportingTrees
     Private Sub ucRename_Click(ByVal sender As Object, ByVal e As EventArgs)
         Try
             If Not ucManageTrees.SelectedReportingTree Is Nothing Then
-                Dim frmGetName As New frmInputString(GetResValue("NEW_TREE_NAME_FRMMANAGEREPORTINGTREES_UCRENAME_CLICK", "Enter New Reporting Tree Name"), ucManageTrees.SelectedReportingTree.Name)
+                Using frmGetName As New frmInputString(GetResValue("NEW_TREE_NAME_FRMMANAGEREPORTINGTREES_UCRENAME_CLICK", "Enter New Reporting Tree Name"), ucManageTrees.SelectedReportingTree.Name)
                 frmGetName.ShowDialog()
                 If frmGetName.DialogResult = System.Windows.Forms.DialogResult.OK Then
                     Dim newName As String = frmGetName.InputValue
@@ -222,6 +223,7 @@ Public Class frmManageReportingTrees
                         originalTree = Nothing
                     End If
                 End If
+                End Using
             End If
         Catch ex As Exception
             AppErrorHandler(ex.Message)
@@ -231,7 +233,7 @@ Public Class frmManageReportingTrees
     Private Sub ucDuplicate_Click(ByVal sender As Object, ByVal e As EventArgs)
         Try
             If Not ucManageTrees.SelectedReportingTree Is Nothing Then
-                Dim frmGetName As New frmInputString(GetResValue("NEW_TREE_NAME_FRMMANAGEREPORTINGTREES_UCDUPLICATE_CLICK", "Enter New Reporting Tree Name"), GetResValue("COPY_OF_FRMMANAGEREPORTINGTREES_UCDUPLICATE_CLICK", "Copy of ") & ucManageTrees.SelectedReportingTree.Name)
+                Using frmGetName As New frmInputString(GetResValue("NEW_TREE_NAME_FRMMANAGEREPORTINGTREES_UCDUPLICATE_CLICK", "Enter New Reporting Tree Name"), GetResValue("COPY_OF_FRMMANAGEREPORTINGTREES_UCDUPLICATE_CLICK", "Copy of ") & ucManageTrees.SelectedReportingTree.Name)
                 frmGetName.ShowDialog()
                 If frmGetName.DialogResult = System.Windows.Forms.DialogResult.OK Then
                     Dim newName As String = frmGetName.InputValue
@@ -255,6 +257,7 @@ Public Class frmManageReportingTrees
                     End If
                     originalTree = Nothing
                 End If
+                End Using
             End If
         Catch ex As Exception
             AppErrorHandler(ex.Message)
