@@ -203,7 +203,7 @@ Public Class frmTreeConfigWPF
     End Sub
 
     ''' <summary>
-    ''' Yes saves and closes, and a failed save is reported but does not stop the close. No closes
+    ''' Yes saves and closes, and a failed save is reported and keeps the form open. No closes
     ''' without saving. Cancel keeps the form open.
     ''' </summary>
     Private Sub frmTreeConfigWPF_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
@@ -217,6 +217,7 @@ Public Class frmTreeConfigWPF
                     mucReportingTree.SaveTree()
                 Catch ex As Exception
                     AppErrorHandler(ex.Message)
+                    blnAllowClose = False
                 End Try
             ElseIf resp = MsgBoxResult.No Then
                 'OK dont save the tree
