@@ -192,6 +192,7 @@ Public Class frmTreeConfigWPF
 
                 mucReportingTree.UpdateDistributionListCell(CInt(e(6)), dlgData.GetDirectivesToUse())
             End If
+            dlgData.Dispose()
 
         Else
             AppInfoMessage(GetResValue("NO_DIST_INSTR_FRMTREECONFIGWPF_BTNCELL_CLICK", "No Distribution Instructions available."), GetResValue("SEL_DIST_INSTR_FRMTREECONFIGWPF_BTNCELL_CLICK", "Select Distribution Instruction(s)"))
