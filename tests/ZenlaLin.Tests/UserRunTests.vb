@@ -88,6 +88,37 @@ Partial Public Class ZenlaLinTests
     End Sub
 
     <Fact>
+    Public Sub SendNowSavesEachSheetWithTheInstructionItIsLinkedTo()
+        Dim strFolder As String = Path.Combine(Path.GetTempPath(), "send-" & Guid.NewGuid.ToString)
+        Dim book = OpenBook("send.xlsx", Sub(b)
+                                             b.Names.Add("ENG_BI_REPOS_PATH", "=""" & strFolder & """")
+                                             b.Worksheets(1).Name = "North"
+                                             b.Worksheets.Add(After:=b.Worksheets(1)).Name = "South"
+                                             b.Worksheets.Add(After:=b.Worksheets(2)).Name = "East"
+                                             Dim info As New Global.Evdavia.NET.Publishing.WorkbookPublishingInfo(b)
+                                             For Each link In {"North|Board", "South|Monthly", "East|Board"}
+                                                 info.PublishingDirectiveLinks.Add(New Global.Evdavia.NET.Publishing.WorksheetPublishingDirectiveLink With {.SheetName = link.Split("|"c)(0), .PublishingDirectiveName = link.Split("|"c)(1)})
+                                             Next
+                                             info.Save()
+                                         End Sub)
+        Directory.CreateDirectory(GetPublishingDirectivePath())
+        For Each strName In {"Board", "Monthly"}
+            Dim pd As New Global.Evdavia.NET.Publishing.PublishingDirective
+            pd.DirectoryDirective.isEnabled = True
+            pd.DirectoryDirective.Location = Directory.CreateDirectory(Path.Combine(strFolder, strName)).FullName
+            pd.DirectoryDirective.FileDetails = New Global.Evdavia.NET.Publishing.FileOutput With {.FileName = "Report", .DistributeSeparateDocs = True, .Format = New Global.Evdavia.NET.Publishing.Interfaces.eFileFormatInfo(Global.Evdavia.NET.Publishing.Interfaces.eFileFormat.eXLSX)}
+            Using s = File.Create(GetPublishingDirectivePath() & strName & ".rul")
+                Call New Xml.Serialization.XmlSerializer(GetType(Global.Evdavia.NET.Publishing.PublishingDirective)).Serialize(s, pd)
+            End Using
+        Next
+
+        DistributeReports(book)
+
+        Assert.Equal({"Report_East.xlsx", "Report_North.xlsx"}, Directory.GetFiles(Path.Combine(strFolder, "Board")).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
+        Assert.Equal({"Report_South.xlsx"}, Directory.GetFiles(Path.Combine(strFolder, "Monthly")).Select(Function(f) Path.GetFileName(f)))
+    End Sub
+
+    <Fact>
     Public Sub AQuickGenerateItemAddedWhileRunningIsClickedAsAHostMacro()
         Assert.True(App.Macros.ContainsKey("EvdaviaRibbon.btnServerSettings"))
         OpenBook("quick.xlsx", Sub(b) Call New XLBI.ReportDefinition With {.Name = "Sales"}.SaveToWorkbook(b))
