@@ -170,7 +170,7 @@ Public Class ucPreviewFilteredData
                         ' so the width set just before does not hold.
                         column.AutoSizeMode = DataGridViewAutoSizeColumnMode.AllCells
                         column.Resizable = DataGridViewTriState.True
-                    Case GetResValue("WINUIREPTREE_PREVIEW_COMPANY", "CompanyName") '"Company"
+                    Case GetResValue("WINUIREPTREE_PREVIEW_COMPANY", "Company") '"Company"
                         column.Width = width * 0.32
                     Case Else
                         column.Width = nonSizedColumn
