@@ -54,10 +54,12 @@ Public Class WorkbookPublisher
         ' A GUID name keeps calls running at the same time from using the same temporary file.
         Dim FileName As String = Path.GetTempPath() + Guid.NewGuid().ToString() + ".html"
 
-        theWB.PublishObjects.Add(xlSourceSheet, FileName, theWB.Worksheets(1).Name, "", xlHtmlStatic, "", "").Publish(True)
-
-        theWB.Saved = True
-        theWB.Close(SaveChanges:=False)
+        Try
+            theWB.PublishObjects.Add(xlSourceSheet, FileName, theWB.Worksheets(1).Name, "", xlHtmlStatic, "", "").Publish(True)
+        Finally
+            theWB.Saved = True
+            theWB.Close(SaveChanges:=False)
+        End Try
 
         Dim memoryStream = New System.IO.MemoryStream(File.ReadAllBytes(FileName))
         File.Delete(FileName)
@@ -171,7 +173,13 @@ Public Class WorkbookPublisher
             ' Alerts are off so SaveAs does not stop on a prompt.
             wb.Application.DisplayAlerts = False
 
-            theWB.SaveAs(FileName:=FileName, fileFormat:=fileFormat)
+            Try
+                theWB.SaveAs(FileName:=FileName, fileFormat:=fileFormat)
+            Catch
+                theWB.Saved = True
+                theWB.Close(SaveChanges:=False)
+                Throw
+            End Try
             wb.Application.DisplayAlerts = originalDisplayAlerts
 
             theWB.Saved = True
