@@ -20,7 +20,7 @@ Public Class WorkbookPublisherTests
     End Function
 
     Private Shared Function TempFiles() As String()
-        Return Directory.GetFiles(Path.GetTempPath()).Where(Function(f) Regex.IsMatch(Path.GetFileName(f), "^[0-9a-f-]{36}\.(html|pdf|xls)$")).ToArray()
+        Return Directory.GetFiles(Path.GetTempPath()).Where(Function(f) Regex.IsMatch(Path.GetFileName(f), "^[0-9a-f-]{36}\.(html|pdf|xlsx?|mht)$")).ToArray()
     End Function
 
     <Fact>
