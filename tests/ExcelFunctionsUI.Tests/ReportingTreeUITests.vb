@@ -102,6 +102,7 @@ Public Class ReportingTreeUITests
     <InlineData("A; B; C", "B", "A; C")>
     <InlineData("A; B; C", "a", "B; C")>
     <InlineData("A.B; AxB", "A.B", "AxB")>
+    <InlineData("Weekly; Monthly Sales; Monthly", "Monthly", "Weekly; Monthly Sales")>
     <InlineData("A", "A", "")>
     Public Sub InstructionIsTakenOutOfAUnitsList(ByVal list As String, ByVal name As String, ByVal expected As String)
         Dim unit As New ReportTreeEntity("1", "Unit") With {.DistributionDirective = list}

@@ -31,6 +31,8 @@ Public Class RangeSelectorTests
     <InlineData(eRangeSelectType.eColumn, "My Sheet", "'My Sheet'!$C:$C", "'My Sheet'!C", "$C:$C")>
     <InlineData(eRangeSelectType.eRow, "Data", "Data!$5:$5", "Data!5", "$5:$5")>
     <InlineData(eRangeSelectType.eCell, "Data", "Data!$C$5", "Data!$C$5", "$C$5")>
+    <InlineData(eRangeSelectType.eCell, "Q1-Sales", "'Q1-Sales'!$C$5", "'Q1-Sales'!$C$5", "$C$5")>
+    <InlineData(eRangeSelectType.eCell, "Tom's Data", "'Tom''s Data'!$C$5", "'Tom''s Data'!$C$5", "$C$5")>
     Public Sub SelectionIsTypedNamedAndReselected(ByVal kind As eRangeSelectType, ByVal sheet As String, ByVal tag As String, ByVal text As String, ByVal reselected As String)
         Dim book = NewBook(sheet)
         Dim picks As New List(Of String)

@@ -46,7 +46,8 @@ Public Class GARMEFENTests
         Assert.Equal(2, data.ExecuteScalar("SELECT COUNT(*) FROM saas_country"))
         Assert.False(again.GetByID(99))
 
-        ' Currency follows the country's currency row to its currency master.
+        ' Currency follows the country's currency row to its currency master; read before that row is stored, it fails.
+        Assert.ThrowsAny(Of Exception)(Function() again.Currency)
         data.ExecTransaction("INSERT INTO saas_currency_master (id) VALUES (5);" &
                              "INSERT INTO saas_country_currency (fk_country_id, fk_currency_master_id) VALUES (" & other.ID & ", 9);" &
                              "INSERT INTO saas_country_currency (fk_country_id, fk_currency_master_id) VALUES (" & country.ID & ", 5);")
