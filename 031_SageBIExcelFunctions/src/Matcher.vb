@@ -487,12 +487,12 @@ Friend Class Matcher
 
 		Dim alphaKey As Char
 
-		' Letters of either case become digits. Ranks under 10 get a leading "0", so "A" and
-		' "a" both become "065" while "K" becomes "75". This means "A1" is read as 0651.
+		' Letters of either case become digits. Each gets a leading "0", so "A" and "a" both
+		' become "065" and "K" becomes "075". This means "A1" is read as 0651.
 		For Each alphaKey In _caseinsensitivealphabetrankhash.Keys
-			frompatternstr = frompatternstr.Replace(alphaKey.ToString, If(_caseinsensitivealphabetrankhash(alphaKey) < 10, "0", "") & _asciicharscaseinsensitivehash(alphaKey).ToString())
-			topatternstr = topatternstr.Replace(alphaKey.ToString, If(_caseinsensitivealphabetrankhash(alphaKey) < 10, "0", "") & _asciicharscaseinsensitivehash(alphaKey).ToString())
-			checkstr = checkstr.Replace(alphaKey.ToString, If(_caseinsensitivealphabetrankhash(alphaKey) < 10, "0", "") & _asciicharscaseinsensitivehash(alphaKey).ToString())
+			frompatternstr = frompatternstr.Replace(alphaKey.ToString, "0" & _asciicharscaseinsensitivehash(alphaKey).ToString())
+			topatternstr = topatternstr.Replace(alphaKey.ToString, "0" & _asciicharscaseinsensitivehash(alphaKey).ToString())
+			checkstr = checkstr.Replace(alphaKey.ToString, "0" & _asciicharscaseinsensitivehash(alphaKey).ToString())
 		Next
 
 		' Converts the tocheck string into an integer based on the toPattern length.
