@@ -22,6 +22,7 @@ Friend Class MetroStyleErrorPanel
 
 #Region "Properties"
     Private Property SlideState() As SlideStates
+    Private mblnSlidingOut As Boolean
 
     Friend Function GetSlideState() As SlideStates
         Return SlideState
@@ -104,9 +105,10 @@ Friend Class MetroStyleErrorPanel
     ''' With noDoEvents True, the panel shrinks at once with no repaint or delay.
     ''' </summary>
     Public Sub SlideOut(Optional noDoEvents As Boolean = False)
-        If SlideState = SlideStates.SlidedOut Then
+        If SlideState = SlideStates.SlidedOut OrElse mblnSlidingOut Then
             Exit Sub
         End If
+        mblnSlidingOut = True
         ' This is recorded before shrinking because SlideIn grows back to this height.
         OrigHeight = Me.Height
         OrigTop = Me.Top
@@ -126,6 +128,7 @@ Friend Class MetroStyleErrorPanel
             End If
         Loop
         SlideState = SlideStates.SlidedOut
+        mblnSlidingOut = False
     End Sub
 
     Private Sub cmdClose_Click(sender As Object, e As EventArgs) Handles cmdClose.Click
