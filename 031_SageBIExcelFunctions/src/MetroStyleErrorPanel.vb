@@ -160,10 +160,14 @@ Friend Class MetroStyleErrorPanel
 
 
     Private Sub pbX_MouseEnter(sender As Object, e As EventArgs) Handles pbX.MouseEnter
+        Dim imgOld As Image = pbX.Image
         pbX.Image = My.Resources.greyX
+        If imgOld IsNot Nothing Then imgOld.Dispose()
     End Sub
 
     Private Sub pbX_MouseLeave(sender As Object, e As EventArgs) Handles pbX.MouseLeave
+        Dim imgOld As Image = pbX.Image
         pbX.Image = My.Resources.lightGreyX
+        If imgOld IsNot Nothing Then imgOld.Dispose()
     End Sub
 End Class 'MetroStyleErrorPanel
