@@ -101,10 +101,18 @@ Public Class PastelWorkbookTests
 
     <Fact>
     Public Sub ABalanceDrillListsEachActualOnceWithItsOwnCompanysAccount()
-        Dim wb = PastelBook.Open("=GLActualPastel(""C1"",""4000"",2024,""1 TO 2"","""","""","""")")
+        Dim wb = PastelBook.Open("=GLActualPastel(""C1"",""4000"",2024,""1 TO 2"","""","""","""")",
+                                 "=GLActualPastelRates!A1*GLActualPastel(""C1"",""4000"",2024,""1 TO 2"","""","""","""")")
         Dim rows = PastelBook.DrillDown(wb, "A1")
         Assert.Equal({"Sales C1", "Sales C1"}, PastelBook.Column(rows, 2))
         Assert.Equal({1.0, 2.0}, PastelBook.Column(rows, 5))
+        ' A sheet whose name starts with the function's name is no second call.
+        Host.App.EnableEvents = False
+        Dim rates As Excel.Worksheet = wb.Sheets.Add(After:=wb.Sheets(wb.Sheets.Count))
+        rates.Name = "GLActualPastelRates"
+        rates.Range("A1").Value = 1
+        Host.App.EnableEvents = True
+        Assert.Equal({"Sales C1", "Sales C1"}, PastelBook.Column(PastelBook.DrillDown(wb, "A2"), 2))
     End Sub
 
     <Fact>
