@@ -68,7 +68,7 @@ Friend Module PastelBook
         Return wb
     End Function
 
-    Private Sub AddTable(ByVal wb As Excel.Workbook, ByVal name As String, ByVal headings() As Object, ByVal ParamArray rows()() As Object)
+    Friend Sub AddTable(ByVal wb As Excel.Workbook, ByVal name As String, ByVal headings() As Object, ByVal ParamArray rows()() As Object)
         Dim ws As Excel.Worksheet = wb.Sheets.Add(After:=wb.Sheets(wb.Sheets.Count))
         ws.Name = name
         Dim cells(rows.Length, headings.Length - 1) As Object
@@ -126,6 +126,27 @@ Public Class PastelWorkbookTests
         Dim opening = PastelBook.DrillDown(wb, "A2")
         Assert.Equal({"Bank C1"}, PastelBook.Column(opening, 2))
         Assert.Equal({500.0}, PastelBook.Column(opening, 7))
+    End Sub
+
+    ''' <summary>A cross-tab without a column for a pivot value that another cross-tab has loads nothing for that measure there.</summary>
+    <Fact>
+    Public Sub ACrossTabsMissingPivotValueLeavesTheOtherMeasuresInTheirColumns()
+        Dim config = RDAConfiguration.LoadFromString(
+            "<configuration><datamodel><dimensiontables /><measuretables><measuretable name=""Plan"" datasourcename=""Plan"">" &
+            "<dimensioncolumns><column name=""Account"" datasourcecolumn=""Account"" /><column name=""Year"" iscrosstabpivot=""true"" /></dimensioncolumns>" &
+            "<measurecolumns><column name=""Qty"" crosstab=""Quantities"" /><column name=""Amount"" crosstab=""Amounts"" /></measurecolumns><datasourcecrosstabs>" &
+            "<crosstab name=""Quantities""><columns><column datasourcecolumn=""Qty2024"" pivotvalue=""2024"" /></columns></crosstab>" &
+            "<crosstab name=""Amounts""><columns><column datasourcecolumn=""Amt2024"" pivotvalue=""2024"" /><column datasourcecolumn=""Amt2025"" pivotvalue=""2025"" /></columns></crosstab>" &
+            "</datasourcecrosstabs></measuretable></measuretables></datamodel></configuration>")
+        Dim wb = Host.NewWorkbook()
+        PastelBook.AddTable(wb, "Plan", {"Account", "Qty2024", "Amt2024", "Amt2025"}, {"4000", 5, 100, 120})
+        Dim store As New MemStore(wb.Name, config)
+        Dim run = Sub(name As String, args() As Object) GetType(MemStore).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(store, args)
+        run("SetupMemDBFromDWDataModel", Nothing)
+        run("LoadMeasureTableFromExcelCrossTab", {wb, config.DataModel.MeasureTables(0)})
+        ' A column of values per measure, a row per year: 2024, then 2025.
+        Dim measures = store.ReportDB.GetTable("Plan").FilterAndGetColumnsValueList({"Account"}, {New Object() {"4000"}}, {"Year", "Qty", "Amount"})
+        Assert.Equal({New Object() {"2024", "2025"}, New Object() {5.0, 0.0}, New Object() {100.0, 120.0}}, measures.Select(Function(c) c.ToArray()).ToArray())
     End Sub
 
     ''' <summary>The details of missing accounts, as the add-in asks the plug-in's configuration for them.</summary>
