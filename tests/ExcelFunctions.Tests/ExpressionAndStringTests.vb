@@ -15,6 +15,9 @@ Public Class GLLinkExpressionTests
         Assert.Equal(55.0, Sum("(1000:1999 + 2500) - 3000", values))
         Assert.Equal(7.0, Sum("(1000 + 2000) - 2500", values))
         Assert.Equal(4.0, Sum("1000 - 2000 - 3000", values))
+        ' A group after a nested group ends at its own ")", and a link may start and end with different groups.
+        Assert.Equal(-13.0, Sum("-(1000 + (2000 + 3000) + 2500) + 1000", values))
+        Assert.Equal(5.0, Sum("(1000 + 2000) - (2500 + 3000)", values))
     End Sub
 
     <Fact>
@@ -42,13 +45,17 @@ Public Class LocalisationTests
     Public Sub TheStringTableReadsItsCsvFileAndFillsPlaceholders()
         Dim file = Path.GetTempFileName()
         Try
-            IO.File.WriteAllText(file, "GREETING,""Hello, %1 and %2""" & vbCrLf & "QUOTE,""say """"hi""""""" & vbCrLf & "LINES,one\ntwo" & vbCrLf & "LONELY" & vbCrLf)
+            IO.File.WriteAllText(file, "GREETING,""Hello, %1 and %2""" & vbCrLf & "QUOTE,""say """"hi""""""" & vbCrLf & "LINES,one\ntwo" & vbCrLf & "LONELY" & vbCrLf &
+                              "START,""""""%1"""" not found""" & vbCrLf & "TEN,""%1-%10""" & vbCrLf & "lines,one\ntwo" & vbCrLf)
             Dim strings = New StringResourceLoader().GetStringsFromCSVResourceFile(file)
-            Assert.Equal(3, strings.Count)
+            Assert.Equal(6, strings.Count)
             StringResourceTable.Load("xx", strings)
             Assert.Equal("Hello, Ann and Bob", StringResourceTable.GetStringByResourceID("greeting", "Ann", "Bob"))
             Assert.Equal("say ""hi""", StringResourceTable.GetStringByResourceID("QUOTE"))
             Assert.Equal("one" & vbLf & "two", StringResourceTable.GetStringByResourceID("LINES"))
+            ' A value may start with a quote, a tenth placeholder is read whole, and a key may repeat.
+            Assert.Equal("""x"" not found", StringResourceTable.GetStringByResourceID("START", "x"))
+            Assert.Equal("a-j", StringResourceTable.GetStringByResourceID("TEN", "a", "b", "c", "d", "e", "f", "g", "h", "i", "j"))
             ' Loading a table drops the strings of the one before.
             Assert.Equal("MISSING RESOURCE: LABEL_EXCEL_ADDINSMENU_RDA_TITLE", StringResourceTable.GetStringByResourceID("LABEL_EXCEL_ADDINSMENU_RDA_TITLE"))
         Finally
