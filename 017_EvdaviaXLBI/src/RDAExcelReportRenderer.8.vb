@@ -130,7 +130,7 @@ Partial Public Class RDAExcelReportRenderer
                         'this means if there are 2 columns, it will be this expression grouped to form a full formula
 
                         'column names in the expression are replaced with references to the columns of the same group
-                        strFormulaXLSubtotal = "IFERROR(" & strFormulaXLSubtotal & ", 0)"
+                        strFormulaXLSubtotal = "IFERROR(" & If(Left(strFormulaXLSubtotal, 1) = "=", Mid(strFormulaXLSubtotal, 2), strFormulaXLSubtotal) & ", 0)"
 
                         For Each renderCol2 In mobjRenderCols.ColumnList
                             If renderCol2 Is renderCol Then Continue For
@@ -150,9 +150,7 @@ Partial Public Class RDAExcelReportRenderer
                         Next renderCol2
 
 
-                        ' The leading "=" is added only when the column's original ValueCalc does
-                        ' not already start with one.
-                        strFormulaXLSubtotal = IIf(Left(renderCol.ValueCalc, 1) <> "=", "=", "") & strFormulaXLSubtotal
+                        strFormulaXLSubtotal = "=" & strFormulaXLSubtotal
 
                         If Not blnDefaultPercent Then
                             If Not strFormulaXL = "" Then
