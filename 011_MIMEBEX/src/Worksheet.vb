@@ -594,7 +594,7 @@ Public Class Worksheet
             Case TypeCode.DateTime
                 Dim ndte As Date = CDate(val)
                 Dim odte As Double = ndte.ToOADate
-                val = odte.ToString
+                val = odte.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 cellTextValue = New XElement(nm_Cell)
                 cellTextValue.Add(New XAttribute(nm_CellName, GetColumnNameFromInt(colIndex + 1) & rowNum))  'add r attribute to row
 
@@ -610,7 +610,7 @@ Public Class Worksheet
                 cellTextValue.Add(New XAttribute(nm_CellName, GetColumnNameFromInt(colIndex + 1) & rowNum))  'add r attribute to row
 
                 cellTextValue.Add(New XAttribute(nm_XMLAttribute, ns))
-                cellTextValue.Add(New XElement(nm_CellValue, val.ToString))
+                cellTextValue.Add(New XElement(nm_CellValue, Convert.ToString(val, System.Globalization.CultureInfo.InvariantCulture)))
                 readyCell = cellTextValue
         End Select
         Return readyCell
