@@ -628,6 +628,8 @@ Public Class Worksheet
 
         ' FileMode.Create truncates the part, so the in-memory document replaces the old sheet XML
         ' instead of being written over it.
-        SheetXDoc.Save(New StreamWriter(mobjWB.OXMLDocument.WorkbookPart.GetPartById(mstrSheetRelID).GetStream(System.IO.FileMode.Create, System.IO.FileAccess.Write)))
+        Using sw As New StreamWriter(mobjWB.OXMLDocument.WorkbookPart.GetPartById(mstrSheetRelID).GetStream(System.IO.FileMode.Create, System.IO.FileAccess.Write))
+            SheetXDoc.Save(sw)
+        End Using
     End Sub
 End Class
