@@ -22,9 +22,12 @@ Public Class ExcelFileTests
             Assert.Equal("Data", New MIMEBEX.Application() With {.ActiveWorkbook = wb}("Block").Worksheet.Name)
             Assert.Equal(Environment.UserName, wb.BuiltinDocumentProperties("Author").Value)
             wb.BuiltinDocumentProperties("Author").Value = "Ann"
+            ' Excel's file has no title element yet
+            wb.BuiltinDocumentProperties("Title").Value = "Quarter"
             wb.Save()
             wb.Close()
-            Assert.Equal("Ann", New MIMEBEX.ExcelOpenXML().OpenWorkbook(file).BuiltinDocumentProperties("Author").Value)
+            Dim reopened = New MIMEBEX.ExcelOpenXML().OpenWorkbook(file)
+            Assert.Equal({"Ann", "Quarter"}, {reopened.BuiltinDocumentProperties("Author").Value, reopened.BuiltinDocumentProperties("Title").Value})
         Finally
             IO.File.Delete(file)
         End Try

@@ -53,11 +53,29 @@ Public Class WorkbookTests
         Assert.Equal("xlsx", mobjXL.GetWorkbookExtensionFromTemplate(template))
         Dim bookName = mobjXL.MakeWorkbookFromTemplate(template, Path.Combine(mstrDir, "Report"))
         Assert.Equal(Path.Combine(mstrDir, "Report.xlsx"), bookName)
+        ' a formula with the value Excel keeps beside it
+        Using doc = SpreadsheetDocument.Open(bookName, True)
+            CType(doc.WorkbookPart.GetPartById("rId2"), WorksheetPart).Worksheet.GetFirstChild(Of S.SheetData)().Append(
+                New S.Row(New S.Cell(New S.CellFormula("2*3"), New S.CellValue("6")) With {.CellReference = "A1"}) With {.RowIndex = 1UI})
+        End Using
 
         Dim wb = mobjXL.OpenWorkbook(bookName)
+        Assert.Equal("6", wb.Sheets("Sheet2").Cells(1, 1).Value)
         Dim ws = wb.Sheets("Sheet1")
-        ws.Cells(1, 2).Value = 12.5
+        ' on a machine whose decimal separator is a comma
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            ws.Cells(1, 2).Value = 12.5
+            ws.Cells(3, 2).Value = New Date(2024, 3, 15, 12, 0, 0)
+            Assert.Equal(New Date(2024, 3, 15, 12, 0, 0), ws.Cells(3, 2).Value)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
         ws.Cells(1, 1).Value = "Total"
+        ws.Cells(2, 1).Value = "gone"
+        ws.Cells(2, 1).Value = Nothing
+        Assert.Null(ws.Cells(2, 1).Value)
         ws.Cells(3, 1).Value = New Date(2024, 3, 15)
         ws.Cells(2, 2).Value = "=B1*2"
         Assert.Equal("Total", ws.Cells(1, 1).Value)
@@ -87,6 +105,8 @@ Public Class WorkbookTests
             Assert.Equal(SpreadsheetDocumentType.Workbook, doc.DocumentType)
             Assert.Equal("Total", CellOf(doc, "rId1", "A1").InlineString.Text.Text)
             Assert.Equal("12.5", CellOf(doc, "rId1", "B1").CellValue.Text)
+            Assert.Equal("45366.5", CellOf(doc, "rId1", "B3").CellValue.Text)
+            Assert.Null(CellOf(doc, "rId1", "A2"))
             Assert.Equal("B1*2", CellOf(doc, "rId1", "B2").CellFormula.Text)
             Dim dateCell = CellOf(doc, "rId1", "A3")
             Assert.Equal(New Date(2024, 3, 15).ToOADate().ToString(), dateCell.CellValue.Text)
@@ -156,6 +176,8 @@ Public Class WorkbookTests
         Using doc = SpreadsheetDocument.Open(changed, False)
             Assert.Equal(SpreadsheetDocumentType.MacroEnabledWorkbook, doc.DocumentType)
         End Using
+        ' a type whose extension the file already has keeps its name
+        Assert.Equal(macroBook, mobjXL.ChangeWorkbookType(macroBook, SpreadsheetDocumentType.MacroEnabledWorkbook))
         Using doc = SpreadsheetDocument.Open(macroBook, False)
             Assert.Equal(SpreadsheetDocumentType.MacroEnabledWorkbook, doc.DocumentType)
         End Using
