@@ -198,6 +198,11 @@ Public Class RendererTests
         Assert.StartsWith("You are unable to use", sheet.Range("B1").Comment.Text())
         ' the pivot table's word for all items is kept for the workbook
         Assert.Equal("=""(All)""", book.Names("XLGENIE_GLOBAL_PIVOT_ALLWORD").RefersTo)
+        ' eight values push the report down past where the pivot table would have gone before the insert
+        RenderBehindLicenceCheck(book, "Profit", pageFieldValues:=Enumerable.Range(1, 8).Select(Function(i) "Co" & i).ToList)
+        sheet = book.Worksheets(3)
+        Assert.Equal({"Company", "Company", "Co8", "Actual", "Profit"}, {sheet.Range("A1").Value, sheet.Range("B2").Value, sheet.Range("B10").Value, sheet.Range("C11").Value, sheet.Range("B15").Value})
+        Assert.Equal(15, CInt(sheet.UsedRange.Rows.Count))
     End Sub
 
     <Fact>
