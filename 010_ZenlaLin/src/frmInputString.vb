@@ -53,9 +53,9 @@ Public Class frmInputString
             Exit Sub
         End If
         ' The sum does not count a separator. E.g. a 100-character folder plus a 161-character
-        ' name gives 261 and is rejected. A folder over 248 characters is rejected whatever the
+        ' name gives 261 and is rejected. A folder of 248 characters or more is rejected whatever the
         ' name.
-        If (modReportingTrees.GetReportingTreesPath.Length + inputString.txtInput.Text.Length) > 260 Or modReportingTrees.GetReportingTreesPath.Length > 248 Then
+        If (modReportingTrees.GetReportingTreesPath.Length + inputString.txtInput.Text.Length) >= 260 Or modReportingTrees.GetReportingTreesPath.Length >= 248 Then
 
             AppInfoMessage(GetResValue("THE_SPECIFIED_PATH_FRMINPUTSTRING_BTNOK_CLICK", "The specified path, file name or both are too long. The fully qualified file name must be less than 260 characters, and the directory name must be less than 248 characters."), GetResValue("FILE_NAME_TOO_LONG_FRMINPUTSTRING_BTNOK_CLICK", "File Name too long"))
 

@@ -55,7 +55,7 @@ Public Class frmInputStringMetro
         End If
         ' Same limits as frmInputString. E.g. a 100-character folder plus a 161-character name
         ' gives 261 and is rejected, and no separator is counted.
-        If (modReportingTrees.GetReportingTreesPath.Length + inputString.txtInput.Text.Length) > 260 Or modReportingTrees.GetReportingTreesPath.Length > 248 Then
+        If (modReportingTrees.GetReportingTreesPath.Length + inputString.txtInput.Text.Length) >= 260 Or modReportingTrees.GetReportingTreesPath.Length >= 248 Then
 
             AppInfoMessage(GetResValue("THE_SPECIFIED_PATH_FRMINPUTSTRING_BTNOK_CLICK", "The specified path, file name or both are too long. The fully qualified file name must be less than 260 characters, and the directory name must be less than 248 characters."), GetResValue("FILE_NAME_TOO_LONG_FRMINPUTSTRING_BTNOK_CLICK", "File Name too long"))
 
