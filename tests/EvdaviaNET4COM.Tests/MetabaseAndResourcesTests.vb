@@ -1,5 +1,8 @@
 Imports Xunit
 
+' Under Mono, DataSet.ReadXml's first read of the configuration can fail while another test thread loads it too.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class MetabaseAndResourcesTests
 
     Private ReadOnly mstrFolder As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c) & "\"
