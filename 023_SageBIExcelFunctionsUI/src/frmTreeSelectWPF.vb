@@ -138,7 +138,7 @@ Public Class frmTreeSelectWPF
 
         'Load trees
 
-        For Each strCurTree As String In Me._existingItems
+        For Each strCurTree As String In If(Me._existingItems, New String() {})
 
             With Me.reportingTreeSelect.cboReportTrees
 
