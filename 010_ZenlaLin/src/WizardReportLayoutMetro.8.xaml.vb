@@ -38,20 +38,20 @@ Partial Public Class WizardReportLayoutMetro
             If obj.LookupType = LookupTypes.ReportingTreeUnitSelect Then
                 'Show the available reporting trees list
                 Using frm As New frmInputSelect(GetTreeNamesList, GetResValue("SELECT_A_REPORTING_TREE_WIZARDREPORTLAYOUT_BTNSELECTREPORTINGTREE_CLICK", "Select a Reporting Tree"))
-                frm.ShowDialog()
-                If frm.DialogResult = System.Windows.Forms.DialogResult.OK Then
-                    'Get the selected tree name
-                    Dim strTree = frm.InputValue
-                    'Get the entity stored in the list against that name
-                    Dim rptTreeEntity As ReportTreeEntity = modReportingTrees.GetUserSelectedReportTreeUnit(strTree)
-                    ' Cancelling or failing to resolve the tree unit leaves the saved value
-                    ' unchanged.
-                    If rptTreeEntity Is Nothing Then Exit Sub
-                    'Build the report tree unit path text from the reporting tree unit
-                    Dim unitText As String = modReportingTrees.GetReportingTreeUnitPathText(rptTreeEntity)
-                    'Update the saved value and update the UI
-                    obj.Save(unitText)
-                End If
+                    frm.ShowDialog()
+                    If frm.DialogResult = System.Windows.Forms.DialogResult.OK Then
+                        'Get the selected tree name
+                        Dim strTree = frm.InputValue
+                        'Get the entity stored in the list against that name
+                        Dim rptTreeEntity As ReportTreeEntity = modReportingTrees.GetUserSelectedReportTreeUnit(strTree)
+                        ' Cancelling or failing to resolve the tree unit leaves the saved value
+                        ' unchanged.
+                        If rptTreeEntity Is Nothing Then Exit Sub
+                        'Build the report tree unit path text from the reporting tree unit
+                        Dim unitText As String = modReportingTrees.GetReportingTreeUnitPathText(rptTreeEntity)
+                        'Update the saved value and update the UI
+                        obj.Save(unitText)
+                    End If
                 End Using
             Else
                 ' Without lookup data no selector is shown, so the option cannot be set from here.

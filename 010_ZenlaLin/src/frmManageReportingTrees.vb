@@ -94,29 +94,29 @@ Public Class frmManageReportingTrees
         Try
 
             Using frmGetName As New frmInputString(GetResValue("REPORTING_TREE_NAME_FRMMANAGEREPORTINGTREES_UCADD_CLICK", "Enter Reporting Tree Name"), "")
-            frmGetName.ShowDialog()
+                frmGetName.ShowDialog()
 
-            If frmGetName.DialogResult = System.Windows.Forms.DialogResult.OK Then
-                Dim newReportingTree As String = frmGetName.InputValue
-                ' A name that already exists reopens the prompt through a nested call. Cancel ends
-                ' the chain. This existence check runs before the illegal-character check.
-                If System.IO.File.Exists(GetReportingTreesPath() & "\\" & newReportingTree & ".tre") Then
-                    AppInfoMessage(GetResValue("REPORTING_TREE_FRMMANAGEREPORTINGTREES_UCADD_CLICK", "The Reporting Tree """) & newReportingTree & GetResValue("ALREADY_EXISTS_FRMMANAGEREPORTINGTREES_UCADD_CLICK", """ already exists. Please use a different name."), GetResValue("REP_TREE_EXISTS_FRMMANAGEREPORTINGTREES_UCADD_CLICK", "Reporting Tree already exists"))
-                    ucAdd_Click(sender, e) 'Show the dialog again so the user can enter another name.
-                    Exit Sub
+                If frmGetName.DialogResult = System.Windows.Forms.DialogResult.OK Then
+                    Dim newReportingTree As String = frmGetName.InputValue
+                    ' A name that already exists reopens the prompt through a nested call. Cancel ends
+                    ' the chain. This existence check runs before the illegal-character check.
+                    If System.IO.File.Exists(GetReportingTreesPath() & "\\" & newReportingTree & ".tre") Then
+                        AppInfoMessage(GetResValue("REPORTING_TREE_FRMMANAGEREPORTINGTREES_UCADD_CLICK", "The Reporting Tree """) & newReportingTree & GetResValue("ALREADY_EXISTS_FRMMANAGEREPORTINGTREES_UCADD_CLICK", """ already exists. Please use a different name."), GetResValue("REP_TREE_EXISTS_FRMMANAGEREPORTINGTREES_UCADD_CLICK", "Reporting Tree already exists"))
+                        ucAdd_Click(sender, e) 'Show the dialog again so the user can enter another name.
+                        Exit Sub
 
+                    End If
+
+                    ' This throws UserError, which the Catch reports while the form stays open.
+                    AssertNoInvalidFileNameChars(newReportingTree)
+
+                    Me.Hide()
+                    System.Windows.Forms.Application.DoEvents()
+                    Me.Close()
+                    ' A new tree is passed as a bare name with True. Edit passes a full TreePath with
+                    ' False.
+                    UserConfigureReportingTrees(newReportingTree, True)
                 End If
-
-                ' This throws UserError, which the Catch reports while the form stays open.
-                AssertNoInvalidFileNameChars(newReportingTree)
-
-                Me.Hide()
-                System.Windows.Forms.Application.DoEvents()
-                Me.Close()
-                ' A new tree is passed as a bare name with True. Edit passes a full TreePath with
-                ' False.
-                UserConfigureReportingTrees(newReportingTree, True)
-            End If
             End Using
 
         Catch ex As Exception
@@ -180,49 +180,49 @@ Public Class frmManageReportingTrees
         Try
             If Not ucManageTrees.SelectedReportingTree Is Nothing Then
                 Using frmGetName As New frmInputString(GetResValue("NEW_TREE_NAME_FRMMANAGEREPORTINGTREES_UCRENAME_CLICK", "Enter New Reporting Tree Name"), ucManageTrees.SelectedReportingTree.Name)
-                frmGetName.ShowDialog()
-                If frmGetName.DialogResult = System.Windows.Forms.DialogResult.OK Then
-                    Dim newName As String = frmGetName.InputValue
+                    frmGetName.ShowDialog()
+                    If frmGetName.DialogResult = System.Windows.Forms.DialogResult.OK Then
+                        Dim newName As String = frmGetName.InputValue
 
-                    ' An invalid name throws here. An empty name then does nothing, with no
-                    ' message.
-                    AssertNoInvalidFileNameChars(newName)
+                        ' An invalid name throws here. An empty name then does nothing, with no
+                        ' message.
+                        AssertNoInvalidFileNameChars(newName)
 
-                    If Not newName = String.Empty Then
-                        Dim originalTree As Global.Evdavia.NET.WpfUi.Publishing.TreeMeta = ucManageTrees.SelectedReportingTree
-                        Dim newReportingTreePath As String = GetReportingTreesPath() & newName & ".tre"
-                        If System.IO.File.Exists(newReportingTreePath) = False Then
+                        If Not newName = String.Empty Then
+                            Dim originalTree As Global.Evdavia.NET.WpfUi.Publishing.TreeMeta = ucManageTrees.SelectedReportingTree
+                            Dim newReportingTreePath As String = GetReportingTreesPath() & newName & ".tre"
+                            If System.IO.File.Exists(newReportingTreePath) = False Then
 
-                            ' The original is deleted only after the copy succeeds. File.Copy
-                            ' without overwrite also throws if the target appeared after the
-                            ' existence check.
-                            System.IO.File.Copy(originalTree.TreePath, newReportingTreePath)
-                            System.IO.File.Delete(originalTree.TreePath)
+                                ' The original is deleted only after the copy succeeds. File.Copy
+                                ' without overwrite also throws if the target appeared after the
+                                ' existence check.
+                                System.IO.File.Copy(originalTree.TreePath, newReportingTreePath)
+                                System.IO.File.Delete(originalTree.TreePath)
 
-                            Dim oRptTree As New Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity(newReportingTreePath)
-                            oRptTree.Name = newName
+                                Dim oRptTree As New Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity(newReportingTreePath)
+                                oRptTree.Name = newName
 
-                            If Not oRptTree.Children Is Nothing Then
-                                For Each rptChild As Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity In oRptTree.Children
-                                    ' The comparison uses the old ID, so it has to run before
-                                    ' oRptTree.ID is changed below. Only the immediate Children
-                                    ' are checked.
-                                    If rptChild.ParentID = oRptTree.ID Then
-                                        rptChild.ParentID = newName
-                                    End If
-                                Next
+                                If Not oRptTree.Children Is Nothing Then
+                                    For Each rptChild As Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity In oRptTree.Children
+                                        ' The comparison uses the old ID, so it has to run before
+                                        ' oRptTree.ID is changed below. Only the immediate Children
+                                        ' are checked.
+                                        If rptChild.ParentID = oRptTree.ID Then
+                                            rptChild.ParentID = newName
+                                        End If
+                                    Next
+                                End If
+
+                                oRptTree.ID = newName
+
+                                oRptTree.Save(newReportingTreePath)  'update the rptTree metadata to the new name.
+                                SetUpucManageTrees()
+                            Else
+                                MessageBox.Show(GetResValue("REP_TREE_ALREADY_EXISTS_FRMMANAGEREPORTINGTREES_UCRENAME_CLICK", "A Reporting tree with that name already exists."), GetResValue("REP_TREE_EXISTS_FRMMANAGEREPORTINGTREES_UCRENAME_CLICK", "Report Tree Exists"), MessageBoxButtons.OK, MessageBoxIcon.Information)
                             End If
-
-                            oRptTree.ID = newName
-
-                            oRptTree.Save(newReportingTreePath)  'update the rptTree metadata to the new name.
-                            SetUpucManageTrees()
-                        Else
-                            MessageBox.Show(GetResValue("REP_TREE_ALREADY_EXISTS_FRMMANAGEREPORTINGTREES_UCRENAME_CLICK", "A Reporting tree with that name already exists."), GetResValue("REP_TREE_EXISTS_FRMMANAGEREPORTINGTREES_UCRENAME_CLICK", "Report Tree Exists"), MessageBoxButtons.OK, MessageBoxIcon.Information)
+                            originalTree = Nothing
                         End If
-                        originalTree = Nothing
                     End If
-                End If
                 End Using
             End If
         Catch ex As Exception
@@ -234,29 +234,29 @@ Public Class frmManageReportingTrees
         Try
             If Not ucManageTrees.SelectedReportingTree Is Nothing Then
                 Using frmGetName As New frmInputString(GetResValue("NEW_TREE_NAME_FRMMANAGEREPORTINGTREES_UCDUPLICATE_CLICK", "Enter New Reporting Tree Name"), GetResValue("COPY_OF_FRMMANAGEREPORTINGTREES_UCDUPLICATE_CLICK", "Copy of ") & ucManageTrees.SelectedReportingTree.Name)
-                frmGetName.ShowDialog()
-                If frmGetName.DialogResult = System.Windows.Forms.DialogResult.OK Then
-                    Dim newName As String = frmGetName.InputValue
+                    frmGetName.ShowDialog()
+                    If frmGetName.DialogResult = System.Windows.Forms.DialogResult.OK Then
+                        Dim newName As String = frmGetName.InputValue
 
-                    AssertNoInvalidFileNameChars(newName)
+                        AssertNoInvalidFileNameChars(newName)
 
-                    Dim originalTree As Global.Evdavia.NET.WpfUi.Publishing.TreeMeta = ucManageTrees.SelectedReportingTree
-                    Dim newReportingTreePath As String = GetReportingTreesPath() & newName & ".tre"
-                    If System.IO.File.Exists(newReportingTreePath) = False Then
-                        System.IO.File.Copy(originalTree.TreePath, newReportingTreePath)
+                        Dim originalTree As Global.Evdavia.NET.WpfUi.Publishing.TreeMeta = ucManageTrees.SelectedReportingTree
+                        Dim newReportingTreePath As String = GetReportingTreesPath() & newName & ".tre"
+                        If System.IO.File.Exists(newReportingTreePath) = False Then
+                            System.IO.File.Copy(originalTree.TreePath, newReportingTreePath)
 
-                        Dim oRptTree As New Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity(newReportingTreePath)
-                        oRptTree.Name = newName
-                        ' A duplicate gets only a new Name. Its ID and the children's ParentID
-                        ' values stay as in the source tree.
-                        oRptTree.Save(newReportingTreePath)  'update the rptTree metadata to the new name.
+                            Dim oRptTree As New Global.Evdavia.NET.ReportTreeInterfaces.ReportTreeEntity(newReportingTreePath)
+                            oRptTree.Name = newName
+                            ' A duplicate gets only a new Name. Its ID and the children's ParentID
+                            ' values stay as in the source tree.
+                            oRptTree.Save(newReportingTreePath)  'update the rptTree metadata to the new name.
 
-                        SetUpucManageTrees()
-                    Else
-                        MessageBox.Show(GetResValue("REP_TREE_ALREADY_EXISTS_FRMMANAGEREPORTINGTREES_UCDUPLICATE_CLICK", "A Reporting tree with that name already exists."), GetResValue("REP_TREE_EXISTS_FRMMANAGEREPORTINGTREES_UCDUPLICATE_CLICK", "Report Tree Exists"), MessageBoxButtons.OK, MessageBoxIcon.Information)
+                            SetUpucManageTrees()
+                        Else
+                            MessageBox.Show(GetResValue("REP_TREE_ALREADY_EXISTS_FRMMANAGEREPORTINGTREES_UCDUPLICATE_CLICK", "A Reporting tree with that name already exists."), GetResValue("REP_TREE_EXISTS_FRMMANAGEREPORTINGTREES_UCDUPLICATE_CLICK", "Report Tree Exists"), MessageBoxButtons.OK, MessageBoxIcon.Information)
+                        End If
+                        originalTree = Nothing
                     End If
-                    originalTree = Nothing
-                End If
                 End Using
             End If
         Catch ex As Exception
