@@ -323,7 +323,7 @@ Friend Class frmTreeConfigWPF
                         ' The "; "-joined text loses the whole matching entry. For example,
                         ' removing "B" from "A; B; C" gives "A; C". When only the entry itself
                         ' remains, it is cleared to "".
-                        curList = RemoveDirectiveFromList(curList, strCurDirective)
+                        curList = String.Join("; ", curList.Split(";"c).Select(Function(s) s.Trim).Where(Function(s) s.Length > 0 AndAlso s <> strCurDirective.Trim))
 
                     End If
 
@@ -356,22 +356,6 @@ Friend Class frmTreeConfigWPF
         End If
 
     End Sub
-
-    Private Function RemoveDirectiveFromList(ByVal List As String, ByVal Directive As String) As String
-
-        Dim strResult As String = ""
-        For Each strEntry As String In List.Split(";"c)
-            If strEntry.Trim <> "" AndAlso strEntry.Trim <> Directive.Trim Then
-                If strResult = "" Then
-                    strResult = strEntry.Trim
-                Else
-                    strResult = strResult & "; " & strEntry.Trim
-                End If
-            End If
-        Next
-        Return strResult
-
-    End Function
 
     Private Sub frmTreeConfigWPF_HelpRequested(ByVal sender As Object, ByVal hlpevent As System.Windows.Forms.HelpEventArgs) Handles Me.HelpRequested
 
