@@ -77,37 +77,31 @@ Public Class WorkbookPublisher
 
         workSheet.Application.Calculation = xlCalculationManual
 
-        Dim theWB As Object = Nothing
-
         Try
             workSheet.Copy()
 
-            theWB = workSheet.Application.ActiveWorkBook
+            Dim theWB = workSheet.Application.ActiveWorkBook
 
             Dim FileName As String = Path.GetTempPath() + Guid.NewGuid().ToString() + ".pdf"
 
             ' Print areas set on the sheet are kept in the PDF.
-            theWB.Worksheets(1).ExportAsFixedFormat(Type:=xlTypePDF,
-                                                    Filename:=FileName,
-                                                    Quality:=xlQualityStandard,
-                                                    IncludeDocProperties:=True,
-                                                    IgnorePrintAreas:=False,
-                                                    OpenAfterPublish:=False)
-
-            theWB.Saved = True
-            theWB.Close(SaveChanges:=False)
+            Try
+                theWB.Worksheets(1).ExportAsFixedFormat(Type:=xlTypePDF,
+                                                        Filename:=FileName,
+                                                        Quality:=xlQualityStandard,
+                                                        IncludeDocProperties:=True,
+                                                        IgnorePrintAreas:=False,
+                                                        OpenAfterPublish:=False)
+            Finally
+                theWB.Saved = True
+                theWB.Close(SaveChanges:=False)
+            End Try
 
             Dim memoryStream = New System.IO.MemoryStream(File.ReadAllBytes(FileName))
             File.Delete(FileName)
             Return memoryStream.ToArray()
         Catch ex As Exception
-            If theWB IsNot Nothing Then
-                Try
-                    theWB.Saved = True
-                    theWB.Close(SaveChanges:=False)
-                Catch
-                End Try
-            End If
+
             Throw
         Finally
             workSheet.Application.Calculation = originalWorkBookCalculation
@@ -175,17 +169,13 @@ Public Class WorkbookPublisher
 
             Try
                 theWB.SaveAs(FileName:=FileName, fileFormat:=fileFormat)
-            Catch
+                wb.Application.DisplayAlerts = originalDisplayAlerts
+            Finally
                 theWB.Saved = True
+                ' Marking the copy as saved and closing it stops Excel from asking to save. It also
+                ' releases the file before it is read and deleted.
                 theWB.Close(SaveChanges:=False)
-                Throw
             End Try
-            wb.Application.DisplayAlerts = originalDisplayAlerts
-
-            theWB.Saved = True
-            ' Marking the copy as saved and closing it stops Excel from asking to save. It also
-            ' releases the file before it is read and deleted.
-            theWB.Close(SaveChanges:=False)
 
             Dim memoryStream = New System.IO.MemoryStream(File.ReadAllBytes(FileName))
             File.Delete(FileName)
