@@ -112,13 +112,7 @@ Partial Public Class RDAExcelReportRenderer
                                         Exit For
                                     End If
                                 Next
-                                For Each addedRow As RowSetRowBase In listAddToGroupOrder
-                                    If addedRow.ID = (CType(rowObj, RowSetRowBase)).ID Then
-                                        addToGroup = True
-                                        Exit For
-                                    End If
-                                Next
-                                If addToGroup = False Then
+                                If addToGroup = False AndAlso Not listAddToGroupOrder.Exists(Function(addedRow) addedRow.ID = CType(rowObj, RowSetRowBase).ID) Then
                                     listAddToGroupOrder.Add(CType(rowObj, RowSetRowBase))
                                     changedGroupBy = False
                                 End If
