@@ -42,13 +42,15 @@ Public Class DiskIcon
             Exit Sub
         End If
 
-        ' Tag "ON" means a shown message has not started fading yet, so clicks are ignored until
-        ' the tick clears it.
+        ' Tag "ON" means a message is growing or shown and has not started fading yet, so clicks
+        ' are ignored until the tick clears it.
         If IsNothing(dtCloser) = False Then
             If dtCloser.Tag = "ON" Then
                 Exit Sub
             End If
         End If
+        If IsNothing(dtCloser) Then dtCloser = New System.Windows.Threading.DispatcherTimer()
+        dtCloser.Tag = "ON"
 
         Dim MouseAt As Point
         MouseAt = Mouse.GetPosition(Me)
