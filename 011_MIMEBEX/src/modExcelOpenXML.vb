@@ -188,7 +188,7 @@ Module modExcelOpenXML
             Dim xmlAttr As XmlAttribute = sheetReference.Attributes("r:id")
             If xmlAttr Is Nothing = False Then
                 Dim workSheetRelID As String = xmlAttr.Value
-                workSheetXmlDoc = New XDocument(nt)
+                workSheetXmlDoc = XDocument.Load(gMainWorkbook.OXMLDocument.WorkbookPart.GetPartById(workSheetRelID).GetStream)
                 sheetRelID = workSheetRelID
             End If
         End If
