@@ -40,21 +40,21 @@ Class RDACommsIPCServer
     End Sub
 
     Private Shared Sub ListenForRequest()
-        'success, or failure are both okay, just so long as the awaiter doesn't time out
-        '(and we don't throw an exception because the server is already running)
-        _npserver.WaitForConnection()
-        Protocol.WaitForPipeDrain(_npserver)
-        'Why the call above instead of asynchronous":
-        'BeginWaitForConnection used BeginWaitForPipeDrain, which ALWAYS throws a timeout exception
-        '(so even if the client connects and sends data, we fall to this next statement)
-        _npserver.ReadMode = PipeTransmissionMode.Byte
-        Dim data() As Byte = Answer(_npserver)
-        _npserver.Write(data, 0, data.Length)
-        ' Waits until the client has read the reply, so disconnecting does not cut it off.
-        Protocol.WaitForPipeDrain(_npserver)
-        _npserver.Disconnect()
-        ' Listens for the next client, so requests are served one after another.
-        ListenForRequest()
+        Do
+            'success, or failure are both okay, just so long as the awaiter doesn't time out
+            '(and we don't throw an exception because the server is already running)
+            _npserver.WaitForConnection()
+            Protocol.WaitForPipeDrain(_npserver)
+            'Why the call above instead of asynchronous":
+            'BeginWaitForConnection used BeginWaitForPipeDrain, which ALWAYS throws a timeout exception
+            '(so even if the client connects and sends data, we fall to this next statement)
+            _npserver.ReadMode = PipeTransmissionMode.Byte
+            Dim data() As Byte = Answer(_npserver)
+            _npserver.Write(data, 0, data.Length)
+            ' Waits until the client has read the reply, so disconnecting does not cut it off.
+            Protocol.WaitForPipeDrain(_npserver)
+            _npserver.Disconnect()
+        Loop
     End Sub
 
     ''' <summary>

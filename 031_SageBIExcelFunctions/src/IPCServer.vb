@@ -99,95 +99,93 @@ Class IPCServer
     ''' carrying its message, so the client still gets a reply.
     ''' </summary>
     Private Shared Sub ListenForRequest()
-
-        'Wait for the RDA to establish a connection
-        _npserver.WaitForConnection()
-        Protocol.WaitForPipeDrain(_npserver) 'For good measure
-
-
-        ' Set to byte or message transmission mode according to pipe connection.
-        _npserver.ReadMode = PipeTransmissionMode.Byte
-        Dim rc() As Byte
-        rc = {} 'Default the response to Nothing
-
-        Try
-
-            Dim req As Request = Protocol.GetRequest(_npserver)
-
-            Select Case req.RequestType
-                Case Request.RequestTypes.ExecuteXMLQuery
-                    rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, ExecuteIMDBXMLQueryRequestAndGetSerializedResultSet(req.Data))
-                    Exit Select
-
-                Case Request.RequestTypes.ShowTaskPane
-                    ' Task pane and data-load work goes through ThisAddIn.Invoke instead of
-                    ' running on this pipe thread. A single space is sent as the payload.
-                    ThisAddIn.Invoke(New MethodInvoker(AddressOf ShowRDATaskPane))
-                    rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, " ")
-
-                Case Request.RequestTypes.GetConfigFileText
-                    Dim fullPath As String = ""
-                    fullPath = ThisAddIn.CurrentWorkbookRDAConfigFilePath
-                    ' If the path is empty or the file is missing, the exception is returned to
-                    ' the client as FAIL.
-                    Dim fileContents = IO.File.ReadAllText(fullPath)
-                    fileContents = IntegratedStringResourceTable.ReplaceTemplateStringResourceID(fileContents)
-                    rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, fileContents)
-
-                Case Request.RequestTypes.GetAccountsForLink
-                    Dim lines As String = ThisAddIn.Invoke2(New Del2(AddressOf GetAccountsForLink), req.Data)
-                    rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, lines)
-
-                Case Request.RequestTypes.GetMaxSizeInBytesForAllAccountsLink
-                    Dim result As String = ThisAddIn.Invoke2(New Del2(AddressOf GetMaxSizeInBytesForAllAccountsLink), " ")
-                    rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, result)
+        Do
+            'Wait for the RDA to establish a connection
+            _npserver.WaitForConnection()
+            Protocol.WaitForPipeDrain(_npserver) 'For good measure
 
 
-                Case Request.RequestTypes.StartRDAddInDataLoad
-                    ThisAddIn.Invoke(New MethodInvoker(AddressOf StartRDAddInDataLoad))
-                    rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, " ")
+            ' Set to byte or message transmission mode according to pipe connection.
+            _npserver.ReadMode = PipeTransmissionMode.Byte
+            Dim rc() As Byte
+            rc = {} 'Default the response to Nothing
 
-                Case Request.RequestTypes.TurnOnAutoDataLoad
-                    ' Only the flag is set here, directly on the pipe thread and without Invoke.
-                    ThisAddIn.AutoLoadData = True
-                    rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, " ")
+            Try
 
-                Case Request.RequestTypes.TurnOffAutoDataLoad
-                    ThisAddIn.AutoLoadData = False
-                    rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, " ")
+                Dim req As Request = Protocol.GetRequest(_npserver)
 
-                Case Request.RequestTypes.GetAccountsForAttribute
-                    Dim lines As String = ThisAddIn.Invoke2(New Del2(AddressOf GetAccountsForAttribute), req.Data)
-                    rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, lines)
+                Select Case req.RequestType
+                    Case Request.RequestTypes.ExecuteXMLQuery
+                        rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, ExecuteIMDBXMLQueryRequestAndGetSerializedResultSet(req.Data))
+                        Exit Select
 
-                Case Request.RequestTypes.UpdateLayoutsList
-                    ' Success is returned at once. The layout list is filled later on a separate
-                    ' STA thread, so errors raised while filling it are never sent back over this
-                    ' pipe.
-                    Dim ms = New ThreadStart(Sub() BeginUpdateListOfLayouts())
-                    Dim mth = New Thread(ms)
-                    mth.SetApartmentState(ApartmentState.STA)
-                    mth.Start()
-                    rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, " ")
+                    Case Request.RequestTypes.ShowTaskPane
+                        ' Task pane and data-load work goes through ThisAddIn.Invoke instead of
+                        ' running on this pipe thread. A single space is sent as the payload.
+                        ThisAddIn.Invoke(New MethodInvoker(AddressOf ShowRDATaskPane))
+                        rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, " ")
 
-                Case Else
-                    Throw New Exception("Unhandled IPC request type " & req.RequestType.ToString())
-            End Select
+                    Case Request.RequestTypes.GetConfigFileText
+                        Dim fullPath As String = ""
+                        fullPath = ThisAddIn.CurrentWorkbookRDAConfigFilePath
+                        ' If the path is empty or the file is missing, the exception is returned to
+                        ' the client as FAIL.
+                        Dim fileContents = IO.File.ReadAllText(fullPath)
+                        fileContents = IntegratedStringResourceTable.ReplaceTemplateStringResourceID(fileContents)
+                        rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, fileContents)
 
-        Catch ex As Exception
-            rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.FAIL, ex.Message)
-        End Try
+                    Case Request.RequestTypes.GetAccountsForLink
+                        Dim lines As String = ThisAddIn.Invoke2(New Del2(AddressOf GetAccountsForLink), req.Data)
+                        rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, lines)
 
-        'Send the response
-        _npserver.Write(rc, 0, rc.Length)
-
-        Protocol.WaitForPipeDrain(_npserver) 'Ensures the data is flushed and read by the other party
+                    Case Request.RequestTypes.GetMaxSizeInBytesForAllAccountsLink
+                        Dim result As String = ThisAddIn.Invoke2(New Del2(AddressOf GetMaxSizeInBytesForAllAccountsLink), " ")
+                        rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, result)
 
 
-        _npserver.Disconnect() 'Disconnects it not the connection, this implies that when the GUI trie to reestablish the connection it will be ready to wait on this availability  
-        ' Calls itself to wait for the next client on the same pipe instance, which Disconnect has
-        ' made available again.
-        ListenForRequest()
+                    Case Request.RequestTypes.StartRDAddInDataLoad
+                        ThisAddIn.Invoke(New MethodInvoker(AddressOf StartRDAddInDataLoad))
+                        rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, " ")
+
+                    Case Request.RequestTypes.TurnOnAutoDataLoad
+                        ' Only the flag is set here, directly on the pipe thread and without Invoke.
+                        ThisAddIn.AutoLoadData = True
+                        rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, " ")
+
+                    Case Request.RequestTypes.TurnOffAutoDataLoad
+                        ThisAddIn.AutoLoadData = False
+                        rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, " ")
+
+                    Case Request.RequestTypes.GetAccountsForAttribute
+                        Dim lines As String = ThisAddIn.Invoke2(New Del2(AddressOf GetAccountsForAttribute), req.Data)
+                        rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, lines)
+
+                    Case Request.RequestTypes.UpdateLayoutsList
+                        ' Success is returned at once. The layout list is filled later on a separate
+                        ' STA thread, so errors raised while filling it are never sent back over this
+                        ' pipe.
+                        Dim ms = New ThreadStart(Sub() BeginUpdateListOfLayouts())
+                        Dim mth = New Thread(ms)
+                        mth.SetApartmentState(ApartmentState.STA)
+                        mth.Start()
+                        rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.Success, " ")
+
+                    Case Else
+                        Throw New Exception("Unhandled IPC request type " & req.RequestType.ToString())
+                End Select
+
+            Catch ex As Exception
+                rc = Protocol.MakeResponseMessage(RDAtoRDBridge.Response.ResponseTypes.FAIL, ex.Message)
+            End Try
+
+            'Send the response
+            _npserver.Write(rc, 0, rc.Length)
+
+            Protocol.WaitForPipeDrain(_npserver) 'Ensures the data is flushed and read by the other party
+
+
+            _npserver.Disconnect() 'Disconnects it not the connection, this implies that when the GUI trie to reestablish the connection it will be ready to wait on this availability  
+        Loop
 
     End Sub
 
