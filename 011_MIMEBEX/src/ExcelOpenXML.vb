@@ -155,13 +155,21 @@ Public Class ExcelOpenXML
 
         Dim newAppDomain As AppDomain = System.AppDomain.CreateDomain("MIMEBEXAppDomain", anAppEvidence, aSetup)
 
+        mlstAppDomains.Add(newAppDomain)
         'Now that we have the new appdomain ready, create an instance of this class in it
         Dim newObject As ExcelOpenXML = CType(newAppDomain.CreateInstanceAndUnwrap(strongName, "MIMEBEX.ExcelOpenXML"), ExcelOpenXML)
         Return newObject
 
     End Function
 
+    ''' <summary>The domains that GetNewAppDomainInstance made; Close unloads them.</summary>
+    Private ReadOnly mlstAppDomains As New List(Of AppDomain)
+
     Public Sub Close()
+        For Each ad As AppDomain In mlstAppDomains
+            AppDomain.Unload(ad)
+        Next
+        mlstAppDomains.Clear()
         ' Forces a collection and waits for pending finalizers, so unreachable objects awaiting
         ' finalization are finalized before Close returns.
         GC.Collect()

@@ -188,6 +188,9 @@ Public Class WorkbookTests
         Dim other = mobjXL.GetNewAppDomainInstance()
         Assert.True(System.Runtime.Remoting.RemotingServices.IsTransparentProxy(other))
         Assert.Equal("xlsx", other.GetWorkbookExtensionFromTemplate(MakeTemplate("Other.xltx", SpreadsheetDocumentType.Template)))
+        ' Close unloads the domain, so the proxy no longer reaches an instance.
+        mobjXL.Close()
+        Assert.Throws(Of AppDomainUnloadedException)(Sub() other.GetWorkbookExtensionFromTemplate(MakeTemplate("Third.xltx", SpreadsheetDocumentType.Template)))
     End Sub
 
 End Class
