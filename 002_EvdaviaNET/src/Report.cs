@@ -557,11 +557,14 @@ namespace Evdavia.NET
                                    string strPassword, int iFileFormat, string strParamCmd,
                                    string strExternalDataFile, int tenantID)
         {
-            Al.CData objData;
+            Al.CData objData = null;
             int iRequestId = 0;
             try
             {
                 objData = new Al.CData(ConnectionString);
+                // The insert and the read below share one open connection, so @@IDENTITY gives
+                // this session's new request.
+                objData.Connection.Open();
 
                 string strCommand = GetInsertRequestCommand(iReportID, strReportName, strTimeLogged, strStartTime,
                                                              strUser, strPassword, iFileFormat, strParamCmd, strExternalDataFile, tenantID);
@@ -569,9 +572,6 @@ namespace Evdavia.NET
                 objData.ExecuteScalar(strCommand);
 
                 string sMaxId = GetMaxRequestIdCommand();
-                // The new ID is taken as MAX(ID) after the insert, so a concurrent insert by
-                // another session can return that session's request number. If the table is empty,
-                // the result is NULL and GetInt32 throws.
                 using (IDataReader reader = objData.GetDataReader(sMaxId))
                 {
                     iRequestId = GetFirstValue(reader);
@@ -583,6 +583,7 @@ namespace Evdavia.NET
             }
             finally
             {
+                if (objData != null) objData.DisConnect();
                 objData = null;
             }
             return iRequestId;
@@ -636,7 +637,7 @@ namespace Evdavia.NET
 
         private string GetMaxRequestIdCommand()
         {
-            return "Select MAX(ID) from Request";
+            return "SELECT @@IDENTITY";
         }
 
         private string GetCorePath()
