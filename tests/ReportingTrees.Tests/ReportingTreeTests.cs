@@ -13,14 +13,14 @@ public class ReportingTreeTests
     {
         var root = new ReportTreeEntity("1", "Company");
         root.AddChild(new ReportTreeEntity("2", "Sales", "4???") { SimpleFilterValue = "C1" });
-        root.AddChild(new ReportTreeEntity("3", "Costs", "5000 TO 5999"));
+        root.AddChild(new ReportTreeEntity("3", "Costs | Overheads", "5000 TO 5999"));
         return root;
     }
 
     static void AssertSample(ReportTreeEntity tree, string name)
     {
         Assert.Equal(name, tree.Name);
-        Assert.Equal(new[] { "Sales", "Costs" }, tree.Children.Select(c => c.Name));
+        Assert.Equal(new[] { "Sales", "Costs | Overheads" }, tree.Children.Select(c => c.Name));
         Assert.Equal("5000 TO 5999", ((ReportTreeEntity)tree.Children["3"]).BusinessRule);
         Assert.Equal("4??? OR 5000 TO 5999", tree.BusinessRules());
     }

@@ -167,7 +167,8 @@ namespace Evdavia.NET.ReportTreeInterfaces
         {
             string val = "";
 
-            val = ObjectSerializer.Serialize(this, typeof(ReportTreeEntity));
+            // A "|" in a value is written as a character reference, so it cannot split a node.
+            val = ObjectSerializer.Serialize(this, typeof(ReportTreeEntity)).Replace("|", "&#124;");
             val += Environment.NewLine;
             val += Environment.NewLine;
             val += "|";
