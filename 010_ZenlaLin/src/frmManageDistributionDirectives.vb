@@ -186,6 +186,8 @@ Public Class frmManageDistributionDirectives
                         End If
                         pubDirManager.RenameDirective(selectedItem.Name, newInstructionName)
 
+                        ' As on delete, the old name no longer exists, so trees and links drop it.
+                        DeleteDirectiveFromAllFoundReportingTrees(oldName)
                         RemoveLinksFromWorkbook(selectedItem.Name)
                         SetUpucManageDistDirectives()
                     End If
