@@ -659,10 +659,14 @@ namespace SQL_Planner
           mber.IsMatch = false;
           break;
         }
-        // Running out of parts ends the loop with IsMatch still true, even when later slots were
-        // never tried.
+        // Running out of parts ends the loop; it is a match only when every later slot is
+        // optional (holds a null).
         if (mber.Remaining.Count == 0)
         {
+          for (int k = i + 1; k < mixedBag.Length; k++)
+          {
+            if (Array.IndexOf(mixedBag[k], null) < 0) mber.IsMatch = false;
+          }
           break;
         }
         if (!(mber.IsMatch))
