@@ -73,6 +73,8 @@ namespace ExtendedMAPIWrapper
             {
                 hRes = MAPI.LogonEx(IntPtr.Zero, null, null, MAPI.FLAGS.LOGON_UI | MAPI.FLAGS.EXTENDED | MAPI.FLAGS.NO_MAIL, out pIMAPISession);
             }
+            if (hRes != Error.SUCCESS)
+                throw new Exception("Error: " + hRes);
             hRes = pIMAPISession.GetMsgStoresTable(IMAPISession.FLAGS.NONE, out pIMAPITable);
             // Only the entry ID and default-store flag are needed, in this order. The loop below
             // relies on column 0 being the ID and column 1 being the flag.
@@ -314,6 +316,8 @@ namespace ExtendedMAPIWrapper
             pPropArray[0] = new MapiTypes.MapiBoolean(Tags.PR_DELETE_AFTER_SUBMIT, true);
             hRes = pIMessage.SetProps( pPropArray, out pSPpropProblems);
             hRes = pIMessage.SubmitMessage(Message.FLAGS.NONE);
+            if (hRes != Error.SUCCESS)
+                throw new Exception("Error: " + hRes);
             
             // Objects are released before logoff. MAPI.Uninitialize comes last, pairing the
             // Initialize call at the start.
