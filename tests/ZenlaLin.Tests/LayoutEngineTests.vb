@@ -141,6 +141,20 @@ Public Class LayoutEngineTests
     End Sub
 
     <Fact>
+    Public Sub TogglingARowsSignAfterABlankRowSwitchesThatRowInTheDesigner()
+        Dim book = OpenGenieBook()
+        Dim rows As XLBI.RowSet = New XLBI.RowSetManager(book).GetNewRowSet("Spaced")
+        rows.AddRow(New XLBI.RowSetDataRow(" ", "", XLBI.RowSetDataRow.DataLinkTypes.rule, ""))
+        rows.AddRow(New XLBI.RowSetDataRow("Costs", "5000", XLBI.RowSetDataRow.DataLinkTypes.rule, ""))
+        rows.SaveToWorkbook(book)
+        Dim engine As New cReportLayoutMetro
+        engine.InitEngine("Profit", True)
+        engine.ReloadRowSet("Spaced", "Spaced")
+        engine.ToggleGroupSetSign("Costs")
+        Assert.True(engine.DataRows.Single.SwitchSign)
+    End Sub
+
+    <Fact>
     Public Sub ACalculationThatDoesNotParseIsRefused()
         OpenGenieBook()
         Dim engine = NewProfitLayout()

@@ -1099,8 +1099,8 @@ Namespace Evdavia.Engines
 
         ''' <summary>
         ''' The row is found by its display text, and the first data row with that text is toggled.
-        ''' Count counts the data rows before it, so DataRows must hold the row set's data rows in
-        ''' the same order, with none missing, for Count to point at the right item.
+        ''' Count counts the data rows before it that LoadRowSet puts in DataRows (those whose text is
+        ''' not empty or only whitespace), so DataRows must hold those rows in the same order.
         ''' </summary>
         Public Sub ToggleGroupSetSign(ByVal Name As String)
             Dim Count As Integer = 0 'for changing the datarows
@@ -1131,7 +1131,7 @@ Namespace Evdavia.Engines
                             DataRows.Item(Count).SwitchSign = DirectCast(row, XLBI.RowSetDataRow).SwitchSign
 
                             Exit For
-                        Else
+                        ElseIf Not String.IsNullOrEmpty(Trim(DirectCast(row, XLBI.RowSetDataRow).Text)) Then
                             Count += 1
                         End If
                     End If
