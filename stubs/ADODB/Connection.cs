@@ -1,7 +1,8 @@
 // Stands in for ADODB (ActiveX Data Objects, COM): a Connection that hands the SQL to the
 // ADO.NET provider that its OLE DB provider name stands for (SQL Server Compact, Jet through the
-// Jet stand-in System.Data.Jet), a Command, and the enums the code uses.
+// Jet stand-in System.Data.Jet), a Command with its ? parameters, and the enums the code uses.
 using System;
+using System.Collections.Generic;
 using System.Data;
 using System.Data.Common;
 
@@ -55,12 +56,20 @@ namespace ADODB
             return rs;
         }
 
-        internal void Fill(Recordset rs, string sql)
+        /// <summary>Runs the SQL, its ? marks bound to the parameters' values in order, into the recordset.</summary>
+        internal void Fill(Recordset rs, string sql, Parameters parameters = null)
         {
             using (DbCommand cmd = _db.CreateCommand())
             {
                 cmd.CommandText = sql;
                 cmd.CommandTimeout = CommandTimeout;
+                if (parameters != null)
+                    foreach (Parameter p in parameters.Items)
+                    {
+                        DbParameter dp = cmd.CreateParameter();
+                        dp.Value = p.Value ?? DBNull.Value;
+                        cmd.Parameters.Add(dp);
+                    }
                 using (DbDataReader r = cmd.ExecuteReader())
                 {
                     DataTable schema = r.GetSchemaTable();
@@ -98,13 +107,33 @@ namespace ADODB
         }
     }
 
-    /// <summary>SQL text to run on a connection (a recordset's Open takes it as its source).</summary>
+    /// <summary>SQL text to run on a connection (a recordset's Open takes it as its source), with the values of its ? marks.</summary>
     public class Command
     {
         public object ActiveConnection { get; set; }
         public string CommandText { get; set; }
         public int CommandTimeout { get; set; } = 30;
         public object CommandType { get; set; } = CommandTypeEnum.adCmdText;
+        public Parameters Parameters { get; } = new Parameters();
+
+        public Parameter CreateParameter(string Name, DataTypeEnum Type, ParameterDirectionEnum Direction, int Size, object Value)
+        {
+            // Only input parameters are used, and their values are bound as they are given.
+            return new Parameter { Value = Value };
+        }
+    }
+
+    /// <summary>A command's parameters, in the order of its ? marks.</summary>
+    public class Parameters
+    {
+        internal readonly List<Parameter> Items = new List<Parameter>();
+
+        public void Append(object Object) => Items.Add((Parameter)Object);
+    }
+
+    public class Parameter
+    {
+        public object Value { get; set; }
     }
 
     public enum DataTypeEnum
@@ -122,4 +151,6 @@ namespace ADODB
     public enum LockTypeEnum { adLockReadOnly = 1, adLockOptimistic = 3 }
 
     public enum CommandTypeEnum { adCmdText = 1 }
+
+    public enum ParameterDirectionEnum { adParamInput = 1 }
 }

@@ -36,21 +36,24 @@ namespace ADODB
 
         /// <summary>
         /// With a Connection (given, else the recordset's own) and SQL text or a Command (on its own
-        /// connection), runs the query there and holds its fields and rows; with neither, opens the
-        /// fields appended so far as an empty recordset to add rows to.
+        /// connection, its parameters bound to its ? marks), runs the query there and holds its
+        /// fields and rows; with neither, opens the fields appended so far as an empty recordset to
+        /// add rows to.
         /// </summary>
         public void Open(object Source = null, object ActiveConnection = null, object CursorType = null, object LockType = null, int Options = -1)
         {
             Rows.Clear();
             Position = 0;
             if (!(ActiveConnection is Connection)) ActiveConnection = this.ActiveConnection;
+            Parameters parameters = null;
             if (Source is Command cmd)
             {
                 if (cmd.ActiveConnection is Connection) ActiveConnection = cmd.ActiveConnection;
                 Source = cmd.CommandText;
+                parameters = cmd.Parameters;
             }
             if (Source is string && ActiveConnection is Connection)
-                ((Connection)ActiveConnection).Fill(this, (string)Source);
+                ((Connection)ActiveConnection).Fill(this, (string)Source, parameters);
         }
 
         /// <summary>Adds an empty row and makes it the current one.</summary>
