@@ -329,11 +329,18 @@ Friend Class SDKInfo
                 con.CommandTimeout = 300 'wait up to 5 minutes for commands
                 con.Open()
 
-                For Each p As TransactionDrillDownParameter In parameters
-                    SQLStatement = SQLStatement.replace(p.Name, p.Value)
-                Next
-
                 cmd = mobjADODBFactory.NewADODBCommand()
+                'Each placeholder, with its quotes where the query quotes it, becomes a ? whose value is appended in the order they occur
+                If parameters.Count > 0 Then
+                    Dim names As String = String.Join("|", parameters.Select(Function(p) System.Text.RegularExpressions.Regex.Escape(p.Name)))
+                    SQLStatement = System.Text.RegularExpressions.Regex.Replace(SQLStatement, "'(" & names & ")'|" & names,
+                        Function(m)
+                            Dim p As TransactionDrillDownParameter = parameters.Find(Function(x) x.Name = m.Value.Trim("'"c))
+                            cmd.Parameters.Append(cmd.CreateParameter(p.Name, DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Math.Max(1, Len(p.Value)), p.Value))
+                            Return "?"
+                        End Function)
+                End If
+
                 With cmd
                     .ActiveConnection = con
                     .CommandTimeout = 300

@@ -35,22 +35,22 @@ Public Class TransactionDrillDownTests
         End Using
     End Sub
 
-    Private Function Drill(ByVal App As Excel.Application) As Excel.Worksheet
+    Private Function Drill(ByVal App As Excel.Application, Optional ByVal Account As String = "1000") As Excel.Worksheet
         Dim drillDown As New AccountTransactionDrillDownViaIntelligence(App, "ACME", DrillReport)
         drillDown.AddParameter("@CONAME@", "ACME")
-        drillDown.AddParameter("@ACCOUNT@", "1000")
+        drillDown.AddParameter("@ACCOUNT@", Account)
         drillDown.AddParameter("@GLYEAR@", "2024")
         drillDown.AddParameter("@PERIOD@", "03")
         drillDown.Execute()
         Return App.ActiveSheet
     End Function
 
-    <Fact>
-    Public Sub AnAccountCellDrillsToItsTransactionsInANewSheet()
+    ''' <summary>The company's transactions and the metabase whose drill-down report selects an account's in a period; returns the metabase.</summary>
+    Private Function NewRepository() As CData
         Directory.CreateDirectory(mstrRepos)
         TestLicensor.Reset(mstrRepos)
         Dim company = NewDatabase("acme.db", "CREATE TABLE gl_transaction (account TEXT(20), period INTEGER, tx_date DATETIME, reference TEXT(20), amount DOUBLE)")
-        For Each row As Object() In {New Object() {"1000", 3, #3/9/2024#, "INV2", 50.5}, New Object() {"1000", 3, #3/5/2024#, "INV1", 100.0}, New Object() {"2000", 3, #3/5/2024#, "PAY1", -20.0}, New Object() {"1000", 4, #4/1/2024#, "INV3", 10.0}}
+        For Each row As Object() In {New Object() {"1000", 3, #3/9/2024#, "INV2", 50.5}, New Object() {"1000", 3, #3/5/2024#, "INV1", 100.0}, New Object() {"2000", 3, #3/5/2024#, "PAY1", -20.0}, New Object() {"1000", 4, #4/1/2024#, "INV3", 10.0}, New Object() {"O'Neil", 3, #3/6/2024#, "INV5", 7.0}}
             Exec(company, "INSERT INTO gl_transaction VALUES (?, ?, ?, ?, ?)", row)
         Next
         Dim metabase = NewDatabase("evdavia.svd", File.ReadAllText(Path.Combine(Host.Folder, "Metabase.sql")))
@@ -63,7 +63,12 @@ Public Class TransactionDrillDownTests
         Exec(metabase, "INSERT INTO tenant (id, code) VALUES (?, ?)", 1, "ACME")
         Exec(metabase, "INSERT INTO tenant_conn_cache (tenant_id, conn_type_id, db_server, db_catalog) VALUES (?, ?, ?, ?)", 1, 2, mstrRepos, "acme.db")
         metabase.DisConnect()
+        Return metabase
+    End Function
 
+    <Fact>
+    Public Sub AnAccountCellDrillsToItsTransactionsInANewSheet()
+        Dim metabase = NewRepository()
         Dim loadIni = Path.Combine(Host.Folder, "LOAD.INI")
         File.WriteAllText(loadIni, "[Main]" & vbCrLf & "Loader=ExcelFunctions.Tests.dll" & vbCrLf & "LoaderClass=ExcelFunctions.Tests.TestLicensor" & vbCrLf)
         Try
@@ -82,6 +87,20 @@ Public Class TransactionDrillDownTests
             Dim ex = Assert.Throws(Of DrillDownException)(Sub() Drill(Host.App))
             Assert.Equal(StringResourceTable.GetStringByResourceID("ERR_DRILL_COULDNT_LOCATE_DRILLDOWN_REPORT", DrillReport), ex.Message)
             Assert.Equal(count, book.Worksheets.Count)
+        Finally
+            File.Delete(loadIni)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnAccountWithAnApostropheDrillsToItsTransactions()
+        NewRepository()
+        Dim loadIni = Path.Combine(Host.Folder, "LOAD.INI")
+        File.WriteAllText(loadIni, "[Main]" & vbCrLf & "Loader=ExcelFunctions.Tests.dll" & vbCrLf & "LoaderClass=ExcelFunctions.Tests.TestLicensor" & vbCrLf)
+        Try
+            Host.NewWorkbook("ENG_BI_CORE_LOCATION", "=""" & Host.Folder & """")
+            Dim sheet = Drill(Host.App, "O'Neil")
+            Assert.Equal({"INV5", Nothing}, {sheet.Range("B2").Value, sheet.Range("B3").Value})
         Finally
             File.Delete(loadIni)
         End Try
