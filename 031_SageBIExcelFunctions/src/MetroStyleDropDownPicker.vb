@@ -172,9 +172,9 @@ Friend Class MetroStyleDropDownPicker
 
     Private Function GetTopRelativeToContainer() As Double
         Dim p As Control = Me.Parent, top As Double = Me.Top
-        While p IsNot Nothing
-            ' Tops are summed up the whole parent chain, including the outermost ancestor's own
-            ' Top.
+        While p IsNot Nothing AndAlso p.Parent IsNot Nothing
+            ' Tops are summed up the parent chain, leaving out the outermost ancestor's own Top
+            ' (for a form, its place on the screen).
             top += p.Top
             p = p.Parent
         End While

@@ -36,4 +36,20 @@ Public Class TaskPaneTreeTests
         Assert.Equal({"Sales"}, view.tvwReportingTree.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray())
         Directory.Delete(folder, True)
     End Sub
+
+    ''' <summary>
+    ''' On a window placed 600 px down the screen, a click on the picker opens its list (header and three items) as
+    ''' tall as the items need.
+    ''' </summary>
+    <Fact>
+    Public Sub APickerOnAWindowLowOnTheScreenOpensItsWholeList()
+        Using form As New Form With {.StartPosition = FormStartPosition.Manual, .Top = 600, .Height = 400}
+            Dim picker As New MetroStyleDropDownPicker With {.Top = 10}
+            picker.Items.AddRange({"North", "South", "East"})
+            form.Controls.Add(picker)
+            Dim intHeight As Integer = picker.Height
+            GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(picker.lblSelectedText, {EventArgs.Empty})
+            Assert.Equal(intHeight + 30 * 4 - 2, picker.Height)
+        End Using
+    End Sub
 End Class
