@@ -68,7 +68,7 @@ Partial Public Class RDAExcelReportRenderer
                     strFormula = strFormula.Replace("@" & mobjRST.Rows(introwdetail).RowCode & "@", "R" & CType(DataStartRow + introwdetail, String) & "C")
                 Next introwdetail
                 'now deal with the zero divide issue
-                strFormula = "IFERROR(" & strFormula & ", 0)"
+                strFormula = "IFERROR(" & If(Left(strFormula, 1) = "=", Mid(strFormula, 2), strFormula) & ", 0)"
                 strFormula = IIf(Left(strFormula, 1) <> "=", "=", "") & strFormula
 
                 strSafeFormula = MINUSTOPLUS(strFormula)

@@ -16,13 +16,13 @@ Public Class RendererTests
         "<globalreportvariables><variable name=""Year"" calculation=""YEAR(TODAY())"" /></globalreportvariables></ColumnSet>"
 
     ''' <summary>A workbook file (saved and opened again) with the row set Income, the column set and the report Profit.</summary>
-    Private Shared Function NewBook(report As ReportDefinition, Optional columnSet As String = COLUMN_SET) As Excel.Workbook
+    Private Shared Function NewBook(report As ReportDefinition, Optional columnSet As String = COLUMN_SET, Optional profit As String = "@S@-@C@") As Excel.Workbook
         Dim book = New Excel.Application().Workbooks.Add()
         Dim rs As RowSet = New RowSetManager(book).GetNewRowSet("Income")
         rs.AddRow(New RowSetDataRow("Sales", "4000", RowSetDataRow.DataLinkTypes.rule, "") With {.RowCode = "S"})
         rs.AddRow(New RowSetDataRow("Costs", "5000", RowSetDataRow.DataLinkTypes.rule, "") With {.RowCode = "C", .SwitchSign = True})
         rs.AddRow(New RowSetTextRow(""))
-        rs.AddRow(New RowSetCalcRow("Profit", "@S@-@C@") With {.RowCode = "P"})
+        rs.AddRow(New RowSetCalcRow("Profit", profit) With {.RowCode = "P"})
         rs.SaveToWorkbook(book)
         book.CustomXMLParts.Add(columnSet)
         report.ID = ReportDefinition.BASE_ID & "|" & report.Name
@@ -161,6 +161,13 @@ Public Class RendererTests
         Assert.Equal({"=IFERROR(($E4-$D4) * -1, 0)", "=IFERROR($E5-$D5, 0)", "=IFERROR(($H4-$G4) * -1, 0)"}, {sheet.Range("F4").Formula, sheet.Range("F5").Formula, sheet.Range("I4").Formula})
         ' the calc row: its variance cells add the rows (minus turned to plus)
         Assert.Equal({"=IFERROR(E$4-E$5, 0)", "=IFERROR(F$4+F$5,0)"}, {sheet.Range("E7").Formula, sheet.Range("F7").Formula})
+    End Sub
+
+    <Fact>
+    Public Sub ACalcRowWhoseCalculationStartsWithEqualsIsWrappedInIFERRORWithoutIt()
+        Dim book = NewBook(ProfitReport(), profit:="=@S@-@C@")
+        RenderBehindLicenceCheck(book, "Profit")
+        Assert.Equal("=IFERROR(C$3-C$4, 0)", book.Worksheets(2).Range("C6").Formula)
     End Sub
 
     <Theory>
