@@ -200,17 +200,25 @@ Partial Public Class RDAExcelReportRenderer
                     End If
 
 
-                    If Len(strFormulaXL) > 190 Then
+                    ' A percent cell is written before the next column, because its formula and
+                    ' number format are its own column's and refer to that column's group.
+                    If Not strFormulaXL = "" Then
 
                         Try
                             mobjSheetTarget.Range(strFormulaXL).FormulaR1C1 = strFormulaXLSubtotal
-                            If Not String.IsNullOrEmpty(strNumberFormat) Then
-                                Dim objStyleInfo As New StyleInfo
-                                objStyleInfo.Format = strNumberFormat
+                            ' If applying the number format fails, the error is ignored and the
+                            ' formula that was already written stays in place.
+                            Try
+                                If Not String.IsNullOrEmpty(strNumberFormat) Then
+                                    Dim objStyleInfo As New StyleInfo
+                                    objStyleInfo.Format = strNumberFormat
 
-                                RenderDisplayStyle(mobjWB, mobjSheetTarget.Range(strFormulaXL), objStyleInfo)
+                                    RenderDisplayStyle(mobjWB, mobjSheetTarget.Range(strFormulaXL), objStyleInfo)
 
-                            End If
+                                End If
+                            Catch ex As Exception
+
+                            End Try
                         Catch oError As Exception
                             mobjSheetTarget.Range(strFormulaXL).Value = "ERROR in Formula : " & strFormulaXLSubtotal
                         End Try
@@ -245,8 +253,8 @@ Partial Public Class RDAExcelReportRenderer
                 End If
 
 
-                ' Every percent cell collected since the last flush gets the formula and number
-                ' format of the most recently processed percent column.
+                ' Percent cells are written in the column loop, each with its own column's formula
+                ' and number format, so none are pending here.
                 If Not strFormulaXL = "" Then
 
                     Try

@@ -170,6 +170,20 @@ Public Class RendererTests
         Assert.Equal("=IFERROR(C$3-C$4, 0)", book.Worksheets(2).Range("C6").Formula)
     End Sub
 
+    <Fact>
+    Public Sub EachGroupsRatioCellInACalcRowRefersToItsOwnGroup()
+        Dim report As New ReportDefinition With {.Name = "Budget",
+            .LeftColumns = {New ReportColumn With {.Name = "AccNo"}},
+            .MeasureColumns = {New ReportColumn With {.Name = "Budget"}, New ReportColumn With {.Name = "VarPct"}},
+            .HorizontalGroupByColumn = New ReportColumn With {.Name = "Year"},
+            .HorizontalGroupByValues = {"2025", "2026"}, .HorizontalGroupByDisplayValues = {"FY25", "FY26"}}
+        Dim book = NewBook(report)
+        RenderBehindLicenceCheck(book, "Budget")
+        Dim sheet As Excel.Worksheet = book.Worksheets(2)
+        ' the calc row's VarPct cells (E, H): each refers to its own group's Actual and Budget
+        Assert.Equal({"=IFERROR(($D7-$C7)/$D7, 0)", "=IFERROR(($G7-$F7)/$G7, 0)"}, {sheet.Range("E7").Formula, sheet.Range("H7").Formula})
+    End Sub
+
     <Theory>
     <InlineData(False, 2, "=SUBTOTAL(9, C3:C4)")>
     <InlineData(True, 4, "=SUBTOTAL(9, C3:C2)")>
